@@ -21,3 +21,59 @@ v = ET.SubElement(root, 'value', name=name, type=kind); v.text = value
 ET.ElementTree(root).write(path)
 PY
 }
+
+# --- 004-007 CBT libraries and 030 STW Launchpad: what the SIS DVD, CBT and STW installers leave ---
+# (uses $here and regval from stubs/setup.sh)
+cbt_data=/usr/share/Bellatec
+regval 'SOFTWARE\Bellatec Inc.\SIS\Paths' appfiles.path "$cbt_data/appfiles"
+regval 'SOFTWARE\Bellatec Inc.\SIS\Paths' Path.to.config "$cbt_data/SIS/sis.ini"
+regval 'SOFTWARE\Bellatec\CBT' Log_Location "$cbt_data/CBT/Log"
+regval 'SOFTWARE\Bellatec\CBT' Log_MaxLogNum 3
+mkdir -p "$cbt_data/appfiles/Indexes" "$cbt_data/appfiles/cbt" "$cbt_data/CBT/Log" "$cbt_data/STW/STWLaunchpadLog" \
+  "$cbt_data/SIS/DVD" "$cbt_data/SIS/Network" "/Bellatec/STW/Application XML"
+# SIS library index: DVD volume label per serial-number prefix.
+cat > "$cbt_data/appfiles/Indexes/libvolum.xml" <<'XML'
+<libvolum>
+  <volume prefix="ABC" Label="SISDVD01012" />
+  <volume prefix="XYZ" Label="SISDVD01012" />
+  <volume prefix="DEF" Label="SISDVD02105" />
+</libvolum>
+XML
+# SIS config: where SIS DVDs (or their copies) are found. The DVD drive stand-in is the folder
+# SIS/DVD, holding the tag file of volume SISDVD01012 (DEF's volume SISDVD02105 is not inserted).
+printf '[PATHS]\ndata.locations.list=%s\n' "$cbt_data/SIS/DVD" > "$cbt_data/SIS/sis.ini"
+touch "$cbt_data/SIS/DVD/SISDVD012.tag"
+# CBT data archive on the DVD app files (stand-in stubs/CBTData/cbtdata.exe) and its ini.
+install -m 755 "$here/stubs/CBTData/cbtdata.exe" "$cbt_data/appfiles/cbt/cbtdata.exe"
+printf '[spacereq]\n4096=52428800\n[version]\nminsw=1.0\ncurrdata=2024A\n' > "$cbt_data/appfiles/cbt/cbtdata.ini"
+# Settings files as the installers leave them (kept when present).
+[ -f "$cbt_data/CBT/CBTSettings.xml" ] || cat > "$cbt_data/CBT/CBTSettings.xml" <<XML
+<?xml version="1.0"?>
+<CBTSettings>
+  <Setting key="InstalLocation" value="" />
+  <Setting key="FlashDrive" value="" />
+  <Setting key="FlashDriveIndex" value="" />
+  <Setting key="ETInstalLocation" value="" />
+  <Setting key="ETFDLocation" value="" />
+  <Setting key="CBTDVDAppFilesUNCPath" value="" />
+  <Setting key="CBTNetworkAppFilesUNCPath" value="$cbt_data/appfiles" />
+  <Setting key="CBTNetworkDataUNCPath" value="$cbt_data/SIS/Network" />
+</CBTSettings>
+XML
+[ -f "$cbt_data/STW/STWSettings.xml" ] || cat > "$cbt_data/STW/STWSettings.xml" <<'XML'
+<?xml version="1.0"?>
+<STWSettings>
+  <Setting key="GlobalDataPref" value="dvd" />
+  <Setting key="CBTWebPath" value="https://cbt.example" />
+  <Setting key="SISWebPath" value="https://sis.example" />
+  <Setting key="SISNetworkPath" value="https://sisnet.example" />
+  <Setting key="AutoChangeETSelDisk" value="" />
+</STWSettings>
+XML
+# STW Application XML (one per suite program on the launchpad; CBT reads sis.exe from cat06.xml).
+# Mono's CommonProgramFiles is "", so the folder <CommonProgramFiles>\Bellatec\STW\Application XML is at /.
+appxml() { printf '<application>\n  <launch name="%s" exe="%s" parameters="" url="" />\n</application>\n' "$2" "$3" > "/Bellatec/STW/Application XML/$1.xml"; }
+appxml cat01 "SR" "$here/025_BellatecServiceReportServer/src/bin/Debug/net48/RptServer.exe"
+appxml cat03 "TA" "$here/031_TechnicalAnalysis/src/bin/Debug/net48/TA.exe"
+appxml cat06 "SIS" "$cbt_data/SIS/bin/sis.exe"
+chmod -R a+rwX "$cbt_data/CBT" "$cbt_data/STW" "$cbt_data/appfiles/cbt"

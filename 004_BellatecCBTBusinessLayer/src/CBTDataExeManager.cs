@@ -5,6 +5,7 @@ using System.Runtime.InteropServices;
 using Bellatec.CBT.Common;
 using Bellatec.CBT.DataLayer;
 using Bellatec.CBT.ExceptionManagement;
+using static Kernel32.DiskSpace;
 
 namespace Bellatec.CBT.BusinessLayer
 {
@@ -13,21 +14,13 @@ namespace Bellatec.CBT.BusinessLayer
     /// </summary>
     public class CBTDataExeManager
     {
-        [DllImport("kernel32.dll", SetLastError = true, CharSet = CharSet.Auto)]
-        [return: MarshalAs(UnmanagedType.Bool)]
-        static extern bool GetDiskFreeSpace(string lpRootPathName,
-           out uint lpSectorsPerCluster,
-           out uint lpBytesPerSector,
-           out uint lpNumberOfFreeClusters,
-           out uint lpTotalNumberOfClusters);
-
         public void ExpandCBTDataExe(bool blnModeChangeRequest)
         {
             CBTMode currMode = CBTCommon.GetCurrentExecutionMode();
             //CBT data will need to be expanded:
             //1. When launched from the DVD
             //2. When the admin wants to change from network to DVD
-            if ((currMode == CBTMode.Disc) || blnModeChangeRequest)
+            if ((currMode == CBTMode.dvd) || blnModeChangeRequest)
             {
                 string strAppFilesPath;
                 string strCBTFolderPath;

@@ -5,17 +5,17 @@ namespace Bellatec.CBT.BusinessLayer
     public static class CBTModeFactory
     {
         /// <summary>
-        /// Only Network gets the network manager. Disc, Web and any other mode fall back to the
+        /// Only network gets the network manager. dvd, web and any other mode fall back to the
         /// disc manager.
         /// </summary>
         public static CBTModeManager GetModeManager()
         {
             CBTMode cbtMode = CBTCommon.GetCurrentExecutionMode();
-            if (cbtMode == CBTMode.Disc)
+            if (cbtMode == CBTMode.dvd)
             {
                 return new DVDManager();
             }
-            else if (cbtMode == CBTMode.Network)
+            else if (cbtMode == CBTMode.network)
             {
                 return new NetworkManager();
             }

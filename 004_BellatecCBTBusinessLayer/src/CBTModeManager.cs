@@ -151,12 +151,12 @@ namespace Bellatec.CBT.BusinessLayer
 
                 // For a split prefix no single dataset is known, so only the synopsis link is
                 // returned and no code page is looked up.
-                dictFolderAndCodePages.Add(ETCBTNavigData.ETDataSynopsis, strDataSynopsisLink);                
+                dictFolderAndCodePages.Add(ETCBTNavigData.NavigPath, strDataSynopsisLink);                
             }
             else
             {
                 //2.2 add data synopsis link and codepage link
-                dictFolderAndCodePages.Add(ETCBTNavigData.ETDataSynopsis, strDataSynopsisLink);
+                dictFolderAndCodePages.Add(ETCBTNavigData.NavigPath, strDataSynopsisLink);
 
                 //2.3 add the codepage link only if an ET code was passed in the instance settings
                 if (CBTProperties.ETCode != string.Empty)
@@ -169,7 +169,7 @@ namespace Bellatec.CBT.BusinessLayer
                     if (strCodePageLink != null)
                     {
                         //Child dataset does not contain Code_Pages for all the incoming codes (e.g. ACERT), hence do not enforce Code_Page in all datasets
-                        dictFolderAndCodePages.Add(ETCBTNavigData.ETCodeDoc, strCodePageLink);
+                        dictFolderAndCodePages.Add(ETCBTNavigData.CodePage, strCodePageLink);
                     }
                 }
             }
@@ -196,7 +196,7 @@ namespace Bellatec.CBT.BusinessLayer
             strDataSynopsisLink = GetDatasetHomePagePath(strSNPrefix, strDatasetID);
 
             //2. prepare dictionary entries
-            dictFolderAndCodePages.Add(ETCBTNavigData.ETDataSynopsis, strDataSynopsisLink);
+            dictFolderAndCodePages.Add(ETCBTNavigData.NavigPath, strDataSynopsisLink);
             
             //3. if ET instance settings file was not setup correctly, throw exception
             if (CBTProperties.ETCode != string.Empty)
@@ -209,7 +209,7 @@ namespace Bellatec.CBT.BusinessLayer
                 if (strCodePageLink != null)
                 {
                     //Child dataset does not contain Code_Pages for all the incoming codes (e.g. ACERT), hence do not enforce Code_Page in all datasets
-                    dictFolderAndCodePages.Add(ETCBTNavigData.ETCodeDoc, strCodePageLink);
+                    dictFolderAndCodePages.Add(ETCBTNavigData.CodePage, strCodePageLink);
                 }
                 else
                 {

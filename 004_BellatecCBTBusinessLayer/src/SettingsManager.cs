@@ -32,38 +32,38 @@ namespace Bellatec.CBT.BusinessLayer
         private void SetCBTProperties(Dictionary<CBTSettings, string> dictSettings)
         {
             //1. Set the execution mode            
-            string strExecMode = dictSettings[CBTSettings.ExecutionMode];
-            CBTMode cbtMode = CBTMode.Disc;
+            string strExecMode = dictSettings[CBTSettings.GlobalDataPref];
+            CBTMode cbtMode = CBTMode.dvd;
             // Enum.IsDefined is case-sensitive, so a differently cased name fails it and falls
-            // back to Disc, even though Parse ignores case.
+            // back to dvd, even though Parse ignores case.
             if (Enum.IsDefined(typeof(CBTMode), strExecMode))
             {
                 cbtMode = (CBTMode)Enum.Parse(typeof(CBTMode), strExecMode, true);
             }
             switch (cbtMode)
             {
-                case CBTMode.Disc:
-                    CBTProperties.CurrentExecutionMode = CBTMode.Disc;
+                case CBTMode.dvd:
+                    CBTProperties.CurrentExecutionMode = CBTMode.dvd;
                     break;
-                case CBTMode.Network:
-                    CBTProperties.CurrentExecutionMode = CBTMode.Network;
+                case CBTMode.network:
+                    CBTProperties.CurrentExecutionMode = CBTMode.network;
                     break;
-                case CBTMode.Web:
-                    CBTProperties.CurrentExecutionMode = CBTMode.Web;
+                case CBTMode.web:
+                    CBTProperties.CurrentExecutionMode = CBTMode.web;
                     break;
                 default:
-                    CBTProperties.CurrentExecutionMode = CBTMode.Disc;
+                    CBTProperties.CurrentExecutionMode = CBTMode.dvd;
                     break;
             }
 
-            CBTProperties.CBTWebURL = dictSettings[CBTSettings.CBTWebURL];            
+            CBTProperties.CBTWebURL = dictSettings[CBTSettings.CBTWebPath];            
             CBTProperties.CBTNetworkDataUNCPath = dictSettings[CBTSettings.CBTNetworkDataUNCPath];
 
             // The disc path is resolved in order: settings value, then registry value, then
             // CommonApplicationData\Bellatec\appfiles.
-            if (dictSettings[CBTSettings.SISDVDAppFilesUNCPath] != string.Empty)
+            if (dictSettings[CBTSettings.CBTDVDAppFilesUNCPath] != string.Empty)
             {
-                CBTProperties.SISDVDAppFilesUNCPath = dictSettings[CBTSettings.SISDVDAppFilesUNCPath];
+                CBTProperties.SISDVDAppFilesUNCPath = dictSettings[CBTSettings.CBTDVDAppFilesUNCPath];
             }
             else
             {
@@ -79,8 +79,8 @@ namespace Bellatec.CBT.BusinessLayer
                     CBTProperties.SISDVDAppFilesUNCPath = strAllUsersAppPath + @"\Bellatec\appfiles";
                 }
             }            
-            CBTProperties.SISNetworkAppFilesUNCPath = dictSettings[CBTSettings.SISNetworkAppFilesUNCPath];
-            CBTProperties.SISNetworkURL = dictSettings[CBTSettings.SISNetworkURL];
+            CBTProperties.SISNetworkAppFilesUNCPath = dictSettings[CBTSettings.CBTNetworkAppFilesUNCPath];
+            CBTProperties.SISNetworkURL = dictSettings[CBTSettings.SISNetworkPath];
             
             //4. Implement CatET                        
             if (dictSettings.ContainsKey(CBTSettings.ETSNPrefix))

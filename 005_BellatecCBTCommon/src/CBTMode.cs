@@ -22,6 +22,10 @@ namespace Bellatec.CBT.Common
         /// Defines data source mode as web.
         /// </summary>
         web = 3,
+        /// <summary>
+        /// Default data source written to a new STWSettings.xml; read back, it runs as dvd.
+        /// </summary>
+        External = 4,
     }
 
 }

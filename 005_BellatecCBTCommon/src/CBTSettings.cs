@@ -40,7 +40,17 @@ namespace Bellatec.CBT.Common
         /// <summary>
         /// ETCode in preferences
         /// </summary>
-        ETCode
+        ETCode,
+        /// <summary>
+        /// Keys of CBTSettings.xml (install and flash-drive locations, ET instance) and of
+        /// STWSettings.xml (ET disk change), spelled as stored.
+        /// </summary>
+        InstalLocation,
+        FlashDrive,
+        FlashDriveIndex,
+        ETInstalLocation,
+        ETFDLocation,
+        AutoChangeETSelDisk
     }
 
 }

@@ -40,11 +40,10 @@ namespace Bellatec.CBT.DataLayer
             // INIDAO uses.
             String strDBPath = strSISPath + "\\cbt\\cbtdata\\cbt.mdb";
 
-            if (File.Exists(strDBPath))
+            // cbt.mdb is an SQLite file here, created from cbt.sql when missing.
+            if (File.Exists(strDBPath) || OleDbHelper.CreateDatabase(strDBPath))
             {
-                // Jet 4.0 is a 32-bit-only provider, so this code needs a 32-bit process. "Share
-                // Deny None" lets other processes keep the .mdb open while it is read.
-                strConnString = "Provider=Microsoft.Jet.OLEDB.4.0;User ID=Admin;Mode=Share Deny None;Data Source=" + strDBPath;
+                strConnString = "Data Source=" + strDBPath;
                 return strConnString;
             }
 
@@ -73,6 +72,13 @@ namespace Bellatec.CBT.DataLayer
         /// <returns></returns>
         public Boolean IsSNPrefixCoveredInCBT(String strSNPrefix)
         {
+            // A full serial number is checked by its prefix (first three characters), as
+            // GetDatasetIDs splits it.
+            if (strSNPrefix.Length > 3)
+            {
+                strSNPrefix = strSNPrefix.Substring(0, 3);
+            }
+
             StringBuilder sbSelect = new StringBuilder();
 
             sbSelect.Append(" SELECT Count(*) ");
@@ -85,7 +91,7 @@ namespace Bellatec.CBT.DataLayer
 
             String strConnString = GetConnectionString();
 
-            // Jet returns COUNT(*) as Int32, which is why the direct cast to int works.
+            // OleDbHelper hands COUNT(*) back as Int32, so the direct cast to int works.
             int count = (int)OleDbHelper.ExecuteScaler(strConnString, sbSelect.ToString());
 
             if (count > 0)
@@ -211,7 +217,7 @@ namespace Bellatec.CBT.DataLayer
         public String GetPickListRoot()
         {
             // The enum member name itself is the Key text stored in CBTSettings.
-            return GetCBTSetting(DBCBTSettings.PICKLIST_ROOT.ToString());
+            return GetCBTSetting(DBCBTSettings.PicklistRoot.ToString());
         }
 
 
@@ -221,7 +227,7 @@ namespace Bellatec.CBT.DataLayer
         /// <returns></returns>
         public String GetDVDDatasetRelativeRoot()
         {
-            return GetCBTSetting(DBCBTSettings.DVD_DATASET_RELATIVE_ROOT.ToString());
+            return GetCBTSetting(DBCBTSettings.DVDDatasetRoot.ToString());
         }
 
         /// <summary>
@@ -230,7 +236,7 @@ namespace Bellatec.CBT.DataLayer
         /// <returns></returns>
         public String GetPickListIndex()
         {
-            return GetCBTSetting(DBCBTSettings.PICKLIST_INDEXFN.ToString());
+            return GetCBTSetting(DBCBTSettings.PicklistIndex.ToString());
         }
 
         /// <summary>

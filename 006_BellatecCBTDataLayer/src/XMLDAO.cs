@@ -66,6 +66,8 @@ namespace Bellatec.CBT.DataLayer
 			// Single quotes are doubled so a prefix containing ' stays inside the DataTable.Select
 			// string literal. A null prefix becomes an empty string and matches only rows whose
 			// prefix is empty.
+			// A full serial number is looked up by its three-character prefix.
+			strSNPrefix = strSNPrefix != null && strSNPrefix.Length > 3 ? strSNPrefix.Substring(0, 3) : strSNPrefix;
 			drVolumeLabel = dtLibVolum.Select(" prefix = '" + (strSNPrefix ?? string.Empty).Replace("'", "''") + "'");
 			// When several rows share a prefix, the first row in file order supplies the label.
 			if (drVolumeLabel.Length > 0)
@@ -138,15 +140,13 @@ namespace Bellatec.CBT.DataLayer
 		/// <summary>
 		/// Creates the file or fills in missing keys before reading, so each of the five keys
 		/// normally has an entry. A key still absent, for example when write access was refused,
-		/// reads as an empty string.
+		/// reads as an empty string, as do the three optional UNC path keys when not set.
 		/// </summary>
 		public Dictionary<CBTSettings, string> GetCBTSettings()
 		{
 			string strCommonAppDataFolder = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
 			string strCBTSettingsXMLPath = strCommonAppDataFolder + @"\Bellatec\CBT\CBTSettings.xml";
 
-			// Windows paths are case-insensitive, so the "\cbt" folder made in
-			// CreateCBTSettingsXML is the same folder as "\CBT" here.
 			if (!File.Exists(strCBTSettingsXMLPath))
 			{
 				CreateCBTSettingsXML(strCBTSettingsXMLPath);
@@ -167,6 +167,9 @@ namespace Bellatec.CBT.DataLayer
 			dictSettings.Add(Bellatec.CBT.Common.CBTSettings.FlashDriveIndex, GetValueForKey(Bellatec.CBT.Common.CBTSettings.FlashDriveIndex.ToString(), dsCBTSettings));
 			dictSettings.Add(Bellatec.CBT.Common.CBTSettings.ETInstalLocation, GetValueForKey(Bellatec.CBT.Common.CBTSettings.ETInstalLocation.ToString(), dsCBTSettings));
 			dictSettings.Add(Bellatec.CBT.Common.CBTSettings.ETFDLocation, GetValueForKey(Bellatec.CBT.Common.CBTSettings.ETFDLocation.ToString(), dsCBTSettings));
+			dictSettings.Add(Bellatec.CBT.Common.CBTSettings.CBTNetworkDataUNCPath, GetValueForKey(Bellatec.CBT.Common.CBTSettings.CBTNetworkDataUNCPath.ToString(), dsCBTSettings));
+			dictSettings.Add(Bellatec.CBT.Common.CBTSettings.CBTDVDAppFilesUNCPath, GetValueForKey(Bellatec.CBT.Common.CBTSettings.CBTDVDAppFilesUNCPath.ToString(), dsCBTSettings));
+			dictSettings.Add(Bellatec.CBT.Common.CBTSettings.CBTNetworkAppFilesUNCPath, GetValueForKey(Bellatec.CBT.Common.CBTSettings.CBTNetworkAppFilesUNCPath.ToString(), dsCBTSettings));
 
 			return dictSettings;
 		}
@@ -283,7 +286,7 @@ namespace Bellatec.CBT.DataLayer
 			{
 				Directory.CreateDirectory(strCBTParentFolder);
 			}
-			string strCBTSettingsFolder = strCBTParentFolder + @"\cbt";
+			string strCBTSettingsFolder = strCBTParentFolder + @"\CBT";
 			if (!Directory.Exists(strCBTSettingsFolder))
 			{
 				Directory.CreateDirectory(strCBTSettingsFolder);
@@ -410,7 +413,7 @@ namespace Bellatec.CBT.DataLayer
 		#region STW Settings
 
 		/// <summary>
-		/// Same pattern as GetCBTSettings, for the four STW keys.
+		/// Same pattern as GetCBTSettings, for the five STW keys.
 		/// </summary>
 		public Dictionary<CBTSettings, string> GetSTWSettings()
 		{
@@ -432,10 +435,11 @@ namespace Bellatec.CBT.DataLayer
 
 			Dictionary<CBTSettings, string> dictSettings = new Dictionary<CBTSettings, string>();
 
-			dictSettings.Add(Bellatec.CBT.Common.CBTSettings.CBTMode, GetValueForKey(Bellatec.CBT.Common.CBTSettings.CBTMode.ToString(), dsSTWSettings));
-			dictSettings.Add(Bellatec.CBT.Common.CBTSettings.CBTWebURL, GetValueForKey(Bellatec.CBT.Common.CBTSettings.CBTWebURL.ToString(), dsSTWSettings));
-            dictSettings.Add(Bellatec.CBT.Common.CBTSettings.SISWebURL, GetValueForKey(Bellatec.CBT.Common.CBTSettings.SISWebURL.ToString(), dsSTWSettings));
+			dictSettings.Add(Bellatec.CBT.Common.CBTSettings.GlobalDataPref, GetValueForKey(Bellatec.CBT.Common.CBTSettings.GlobalDataPref.ToString(), dsSTWSettings));
+			dictSettings.Add(Bellatec.CBT.Common.CBTSettings.CBTWebPath, GetValueForKey(Bellatec.CBT.Common.CBTSettings.CBTWebPath.ToString(), dsSTWSettings));
+            dictSettings.Add(Bellatec.CBT.Common.CBTSettings.SISWebPath, GetValueForKey(Bellatec.CBT.Common.CBTSettings.SISWebPath.ToString(), dsSTWSettings));
             dictSettings.Add(Bellatec.CBT.Common.CBTSettings.AutoChangeETSelDisk, GetValueForKey(Bellatec.CBT.Common.CBTSettings.AutoChangeETSelDisk.ToString(), dsSTWSettings));
+            dictSettings.Add(Bellatec.CBT.Common.CBTSettings.SISNetworkPath, GetValueForKey(Bellatec.CBT.Common.CBTSettings.SISNetworkPath.ToString(), dsSTWSettings));
 			return dictSettings;
 		}
 
@@ -469,13 +473,13 @@ namespace Bellatec.CBT.DataLayer
 				for (int i = 0; i < lstSettings.Count; i++)
 				{
 					string strKey = lstSettings[i].Attributes[m_key].Value.ToString();
-					if (strKey == Bellatec.CBT.Common.CBTSettings.CBTWebURL.ToString())
+					if (strKey == Bellatec.CBT.Common.CBTSettings.CBTWebPath.ToString())
 					{
-						lstSettings[i].Attributes[m_value].Value = dictSettings[Bellatec.CBT.Common.CBTSettings.CBTWebURL];
+						lstSettings[i].Attributes[m_value].Value = dictSettings[Bellatec.CBT.Common.CBTSettings.CBTWebPath];
 					}
-					else if (strKey == Bellatec.CBT.Common.CBTSettings.CBTMode.ToString())
+					else if (strKey == Bellatec.CBT.Common.CBTSettings.GlobalDataPref.ToString())
 					{
-						lstSettings[i].Attributes[m_value].Value = dictSettings[Bellatec.CBT.Common.CBTSettings.CBTMode];
+						lstSettings[i].Attributes[m_value].Value = dictSettings[Bellatec.CBT.Common.CBTSettings.GlobalDataPref];
 					}
                     else if (strKey == Bellatec.CBT.Common.CBTSettings.AutoChangeETSelDisk.ToString())
                     {
@@ -503,7 +507,7 @@ namespace Bellatec.CBT.DataLayer
 			{
 				Directory.CreateDirectory(strCBTParentFolder);
 			}
-			string strSTWSettingsFolder = strCBTParentFolder + @"\stw";
+			string strSTWSettingsFolder = strCBTParentFolder + @"\STW";
 			if (!Directory.Exists(strSTWSettingsFolder))
 			{
 				Directory.CreateDirectory(strSTWSettingsFolder);
@@ -520,10 +524,11 @@ namespace Bellatec.CBT.DataLayer
 			XmlElement STWSettingsNode = xmldocSTWSettings.CreateElement(m_STWSettings);
 
 			//Append Settings
-			AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.CBTMode.ToString(), CBTMode.External.ToString());
-			AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.CBTWebURL.ToString(), "https://cbt.vendor.example");
-            AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.SISWebURL.ToString(), "https://sis.vendor.example");
+			AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.GlobalDataPref.ToString(), CBTMode.External.ToString());
+			AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.CBTWebPath.ToString(), "https://cbt.vendor.example");
+            AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.SISWebPath.ToString(), "https://sis.vendor.example");
             AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.AutoChangeETSelDisk.ToString(), string.Empty);
+            AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.SISNetworkPath.ToString(), string.Empty);
 
 			//Add Settings to the main document
 			xmldocSTWSettings.AppendChild(STWSettingsNode);
@@ -542,6 +547,7 @@ namespace Bellatec.CBT.DataLayer
 			bool bOnlineURL = false;
             bool bSisURL = false;
             bool bAutoChangeETSelDisk = false;
+            bool bSisNetworkPath = false;
 
 			XmlDocument xmldocSTWSettings = new XmlDocument();
 			xmldocSTWSettings.XmlResolver = null;
@@ -559,15 +565,15 @@ namespace Bellatec.CBT.DataLayer
 				if (currNode.Name == m_Setting)
 				{
 					string strKey = currNode.Attributes[m_key].Value.ToString();
-					if (strKey == CBTSettings.CBTMode.ToString())
+					if (strKey == CBTSettings.GlobalDataPref.ToString())
 					{
 						bCBTMode = true;
 					}
-					else if (strKey == CBTSettings.CBTWebURL.ToString())
+					else if (strKey == CBTSettings.CBTWebPath.ToString())
 					{
 						bOnlineURL = true;
 					}
-                    else if (strKey == CBTSettings.SISWebURL.ToString())
+                    else if (strKey == CBTSettings.SISWebPath.ToString())
                     {
                         bSisURL = true;
                     }
@@ -575,10 +581,14 @@ namespace Bellatec.CBT.DataLayer
                     {
                         bAutoChangeETSelDisk = true;
                     }
+                    else if (strKey == CBTSettings.SISNetworkPath.ToString())
+                    {
+                        bSisNetworkPath = true;
+                    }
 				}
 			}
 
-            if (!bCBTMode || !bOnlineURL || !bSisURL || !bAutoChangeETSelDisk)
+            if (!bCBTMode || !bOnlineURL || !bSisURL || !bAutoChangeETSelDisk || !bSisNetworkPath)
 			{
 				bxmlOutdated = true;
 			}
@@ -591,21 +601,26 @@ namespace Bellatec.CBT.DataLayer
 					//Append Settings                    
 					if (!bCBTMode)
 					{
-                        AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.CBTMode.ToString(), CBTMode.External.ToString());
+                        AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.GlobalDataPref.ToString(), CBTMode.External.ToString());
 					}
 					if (!bOnlineURL)
 					{
-                        AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.CBTWebURL.ToString(), "https://cbt.vendor.example");
+                        AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.CBTWebPath.ToString(), "https://cbt.vendor.example");
 					}
 
                     if (!bSisURL)
                     {
-                        AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.SISWebURL.ToString(), "https://sis.vendor.example");
+                        AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.SISWebPath.ToString(), "https://sis.vendor.example");
                     }
 
                     if (!bAutoChangeETSelDisk)
                     {
                         AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.AutoChangeETSelDisk.ToString(), string.Empty);
+                    }
+
+                    if (!bSisNetworkPath)
+                    {
+                        AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.SISNetworkPath.ToString(), string.Empty);
                     }
 
 					xmldocSTWSettings.Save(strSTWSettingsXMLPath);
