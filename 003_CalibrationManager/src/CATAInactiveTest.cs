@@ -46,7 +46,7 @@ namespace CalibrationManager
 
             
 
-            if (TryGetTest(Type, CalibrationIdentifer.GetWORD(0), DATALINK.CCDL, MessageData.Message, out Test) == true)
+            if (TryGetTest(Type, CalibrationIdentifer.GetWORD(0), DATALINK.ATA, MessageData.Message, out Test) == true)
             {
                 // The new state sends its own first response from Start, so nothing is sent here.
                 Manager.StartNewState(Test);

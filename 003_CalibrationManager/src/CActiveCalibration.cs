@@ -528,7 +528,7 @@ namespace CalibrationManager
                 Double Value;
                 // The value is read in English units and nudged in the same units, then written
                 // back.
-                PIDValue.ExtractData(PIDAttributes, UNITS.English, out Value);
+                PIDValue.ExtractData(PIDAttributes, UNITS.ENGLISH, out Value);
 
                 switch (SlideChange)
                 {
@@ -549,7 +549,7 @@ namespace CalibrationManager
                         break;
                 }
 
-                PIDValue.UpdateData(Value, PIDAttributes, UNITS.English);
+                PIDValue.UpdateData(Value, PIDAttributes, UNITS.ENGLISH);
 
                 Manager<IPluginDatabaseInterfaceV1, CalibrationPluginManager>.ManagedObject.SetPIDValue(DataLink, PID, PIDValue, true);
                 

@@ -59,7 +59,7 @@ namespace CalibrationManager
             Type = (CTestBase.TestType.OneReadingActive);
          }
         
-         if(TryGetTest(Type,CalData.GetWORD(0),DATALINK.Diagnostics,MessageData.Message,out  Test))
+         if(TryGetTest(Type,CalData.GetWORD(0),DATALINK.CDL,MessageData.Message,out  Test))
          {
             Manager.StartNewState(Test);
          }

@@ -34,7 +34,7 @@ namespace CalibrationManager
                 EndOfData.Add(0x80);
                 // Set only after a reply is built, so no later handler touches a message already
                 // answered.
-                MessageData.Instructions = MessageProcessingInstructions.PreventAdditionalProcessing;
+                MessageData.Instructions = MessageProcessingInstructions.StopProcessingThisMessage;
                 Manager<IPluginHostV1, CalibrationPluginManager>.ManagedObject.Response(MessageData.Message);
             }
 
@@ -65,7 +65,7 @@ namespace CalibrationManager
                     Data.Add(0x00);
                 }
                 // Any other first byte is echoed back unchanged.
-                MessageData.Instructions = MessageProcessingInstructions.PreventAdditionalProcessing;
+                MessageData.Instructions = MessageProcessingInstructions.StopProcessingThisMessage;
                 Manager<IPluginHostV1, CalibrationPluginManager>.ManagedObject.Response(MessageData.Message);
             }
 

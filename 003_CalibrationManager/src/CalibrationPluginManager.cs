@@ -59,7 +59,7 @@ namespace CalibrationManager
             m_StateManager.ClearStates();
             switch (NewDL)
             {
-                case ECMPlugin.Views.Enums.DATALINK.CCDL_BLOCKDIAGNOSTICS:
+                case ECMPlugin.Views.Enums.DATALINK.CDL:
                     // On CCDL the special-cal manager, the injector pressure test and the inactive
                     // test all run side by side.
                     m_StateManager.StartNewState(new CCDLSpecialCalManager(m_StateManager));

@@ -85,7 +85,7 @@ namespace DiagnosticCodesManager
 
             m_PIDData.ClearData();
 
-            DiagnosticStatus = CDLATAStatusCodes.STATUS_INACTIVECODE;
+            DiagnosticStatus = CDLATAStatusCodes.STATUS_NOTACTIVECODE;
             bFMIData = 0;
 
             foreach (IDiagnosticCodesV1 Diag in Codes)

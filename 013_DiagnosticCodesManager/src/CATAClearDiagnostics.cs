@@ -173,7 +173,7 @@ namespace DiagnosticCodesManager
                                 }
                                 else
                                 {
-                                    m_LoggedCodes[nCounter].Status = (int)CDLATAStatusCodes.STATUS_INACTIVECODE;
+                                    m_LoggedCodes[nCounter].Status = (int)CDLATAStatusCodes.STATUS_NOTACTIVECODE;
                                 }
                                 CDiagnosticCodesPlugin.SetATACDLDiagnostic(m_LoggedCodes[nCounter]);
                             }

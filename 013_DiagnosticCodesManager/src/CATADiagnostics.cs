@@ -131,7 +131,7 @@ namespace DiagnosticCodesManager
                     case 0x9A:  // Request the number of previously active fault codes
                         LoggedCodes = CDiagnosticCodesPlugin.GetATACDLDiagnostics(new CDLATAStatusCodes[]
                             {
-                                CDLATAStatusCodes.STATUS_PREVIOUSACTIVECODE,
+                                CDLATAStatusCodes.previouslyActive,
                                 CDLATAStatusCodes.STATUS_NOTACTIVECODE
                             });
                         LoggedEnum = LoggedCodes.GetEnumerator();

@@ -114,7 +114,7 @@ namespace DiagnosticCodesManager
                     case 0x8B:          //  ECM Invented Codes
                         Codes = CDiagnosticCodesPlugin.GetATACDLDiagnostics( new CDLATAStatusCodes[]
                             {
-                                CDLATAStatusCodes.STATUS_PREVIOUSACTIVECODE,
+                                CDLATAStatusCodes.previouslyActive,
                                 CDLATAStatusCodes.STATUS_ANYCLEAREDCODE,
                                 CDLATAStatusCodes.STATUS_NOTACTIVECODE
                             } );
@@ -329,7 +329,7 @@ namespace DiagnosticCodesManager
                         // Get a list of any event codes
                         Codes = CDiagnosticCodesPlugin.GetATACDLDiagnostics( new CDLATAStatusCodes[]
                             {
-                                CDLATAStatusCodes.STATUS_PREVIOUSACTIVECODE,
+                                CDLATAStatusCodes.previouslyActive,
                                 CDLATAStatusCodes.STATUS_ANYCLEAREDCODE,
                                 CDLATAStatusCodes.STATUS_NOTACTIVECODE
                             } );
@@ -351,7 +351,7 @@ namespace DiagnosticCodesManager
                                  *  may have moved on to a different code, which would break our reference
                                  *  and link to the original CDL Code.
                                  */
-                                Code.Status = (int)CDLATAStatusCodes.STATUS_INACTIVECODE;
+                                Code.Status = (int)CDLATAStatusCodes.STATUS_NOTACTIVECODE;
                                 CDiagnosticCodesPlugin.SetATACDLDiagnostic( CurrentCode );
                             }
                         }
@@ -383,7 +383,7 @@ namespace DiagnosticCodesManager
                              *  may have moved on to a different code, which would break our reference
                              *  and link to the original CDL Code.
                              */
-                            Code.Status = (int)CDLATAStatusCodes.STATUS_INACTIVECODE;
+                            Code.Status = (int)CDLATAStatusCodes.STATUS_NOTACTIVECODE;
                             // The result of the store call is reused as ClearAll, and that value
                             // sets the status bit of the reply below.
                             ClearAll = CDiagnosticCodesPlugin.SetATACDLDiagnostic( Code );

@@ -370,7 +370,7 @@ namespace DiagnosticCodesManager
                 }
                 else
                 {
-                    CurrentCodeList = CDiagnosticCodesPlugin.GetATACDLDiagnostics(ECMPlugin.Views.Enums.CDLATAStatusCodes.previouslyActive, ECMPlugin.Views.Enums.CDLATAStatusCodes.Pending, ECMPlugin.Views.Enums.CDLATAStatusCodes.active);
+                    CurrentCodeList = CDiagnosticCodesPlugin.GetATACDLDiagnostics(ECMPlugin.Views.Enums.CDLATAStatusCodes.previouslyActive, ECMPlugin.Views.Enums.CDLATAStatusCodes.Pending, ECMPlugin.Views.Enums.CDLATAStatusCodes.STATUS_ACTIVECODE);
                     FMI = (byte)(PIDData[3] & 0x1F);
                     CodeSendType = 0x1f;
                 }
@@ -404,9 +404,9 @@ namespace DiagnosticCodesManager
                         // Each clear moves a status down one level: active or active-event goes to
                         // NotActive, pending to previouslyActive, previously-active-event to
                         // EvenNoLongerActive. Other statuses are left alone.
-                        if (Code.Status == (byte)CDLATAStatusCodes.active || Code.Status == (byte)CDLATAStatusCodes.ActiveEvent)
+                        if (Code.Status == (byte)CDLATAStatusCodes.STATUS_ACTIVECODE || Code.Status == (byte)CDLATAStatusCodes.ActiveEvent)
                         {
-                            Code.Status = (byte)CDLATAStatusCodes.NotActive;
+                            Code.Status = (byte)CDLATAStatusCodes.STATUS_NOTACTIVECODE;
                             bPlugInClearedCode = true;
                         }
                         else if (Code.Status == (byte)CDLATAStatusCodes.Pending)
@@ -501,7 +501,7 @@ namespace DiagnosticCodesManager
                             PID = PIDDiagRequest;
                             if (Baseline == true)
                             {
-                                m_CurrentDiagCodesList = CDiagnosticCodesPlugin.GetATACDLDiagnostics(ECMPlugin.Views.Enums.CDLATAStatusCodes.previouslyActive, ECMPlugin.Views.Enums.CDLATAStatusCodes.Pending, ECMPlugin.Views.Enums.CDLATAStatusCodes.active);
+                                m_CurrentDiagCodesList = CDiagnosticCodesPlugin.GetATACDLDiagnostics(ECMPlugin.Views.Enums.CDLATAStatusCodes.previouslyActive, ECMPlugin.Views.Enums.CDLATAStatusCodes.Pending, ECMPlugin.Views.Enums.CDLATAStatusCodes.STATUS_ACTIVECODE);
                                 MessageCodeList = m_CurrentDiagCodesList;
                             }
                             else if (Heartbeat == false)
@@ -581,7 +581,7 @@ namespace DiagnosticCodesManager
                                 CodeByte = 0xFF;
                                 switch ((CDLATAStatusCodes)MessageCodeList[CodeIndex].Status)
                                 {
-                                    case CDLATAStatusCodes.active:
+                                    case CDLATAStatusCodes.STATUS_ACTIVECODE:
                                         CodeByte &= 0xfe;
                                         break;
                                     case CDLATAStatusCodes.previouslyActive:
@@ -826,7 +826,7 @@ namespace DiagnosticCodesManager
             CodeSendType CodeType = CodeSendType.Diagnostic;
             switch (Code)
             {
-                case CDLATAStatusCodes.active:
+                case CDLATAStatusCodes.STATUS_ACTIVECODE:
                 case CDLATAStatusCodes.Pending:
                 case CDLATAStatusCodes.previouslyActive:
                     CodeType = CodeSendType.Diagnostic;
@@ -952,7 +952,7 @@ namespace DiagnosticCodesManager
 
                         CodeToUpdate.CID.CID = CID;
                         CodeToUpdate.FMI.FMI = FMI;
-                        CodeToUpdate.Status = (byte)CDLATAStatusCodes.NotActive;
+                        CodeToUpdate.Status = (byte)CDLATAStatusCodes.STATUS_NOTACTIVECODE;
 
                         RelevantList.Add(CodeToUpdate);
 
@@ -965,7 +965,7 @@ namespace DiagnosticCodesManager
                 
                 if (bDelete)
                 {
-                    CodeToUpdate.Status = (byte)CDLATAStatusCodes.NotActive;
+                    CodeToUpdate.Status = (byte)CDLATAStatusCodes.STATUS_NOTACTIVECODE;
                 }
                 bDelete = true;
                 if (!IsCodeInCurrentList(CID, FMI, OppositeCodeType))

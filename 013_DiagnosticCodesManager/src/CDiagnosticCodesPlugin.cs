@@ -143,7 +143,7 @@ namespace DiagnosticCodesManager
             m_StateManager.ClearStates();
             switch (NewDL)
             {
-                case ECMPlugin.Views.Enums.DATALINK.ATAC_DL:
+                case ECMPlugin.Views.Enums.DATALINK.ATA:
                     m_StateManager.StartNewState(new ATAPublicDiagnostic(m_StateManager));
                     m_StateManager.StartNewState(new CATADiagnostics(m_StateManager));
                     break;

@@ -97,7 +97,7 @@ namespace DiagnosticCodesManager
                         // acknowledgement instead of the zeros the base class would send.
                         FirstPIDData = CurrentPIDDataList[0]; 
                         // Update the PID with the exception bits in case of J1939.
-                        FirstPIDData.PIDInformation = Manager<IObjectFactoryV1, CDiagnosticCodesPlugin>.ManagedObject.CreateObject<IJ1939ProprietaryAckV1, J1939ProprietaryAckCodes>(J1939ProprietaryAckCodes.PGN_Not_Supported);
+                        FirstPIDData.PIDInformation = Manager<IObjectFactoryV1, CDiagnosticCodesPlugin>.ManagedObject.CreateObject<IJ1939ProprietaryAckV1, J1939ProprietaryAckCodes>(J1939ProprietaryAckCodes.UnsupportedCatExtID);
                     }
                     // Call the Response function to send the converted message back out into the world.
                     Manager<IPluginHostV1, CDiagnosticCodesPlugin>.ManagedObject.Response(MessageToProcess);

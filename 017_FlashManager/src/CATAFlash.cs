@@ -71,7 +71,7 @@ namespace FlashManager
 
             for (int I = 0; I < ExpectedID.Length; I++)
             {
-                if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.AgrShortatagrade, ExpectedID[I], out CurrentPID))
+                if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.ATA, ExpectedID[I], out CurrentPID))
                 {
                     // Only identifiers still holding default data are filled, with letters cycling
                     // from 'A'. For example, length 28 gives A through Z and then A, B.
@@ -80,7 +80,7 @@ namespace FlashManager
                     {
                         if (ExpectedID[I] == 0xFAA3 ||
                             ExpectedID[I] == 0xFAA2 ||
-                            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDAttributes(DATALINK.AgrShortatagrade, ExpectedID[I], out Attributes))
+                            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDAttributes(DATALINK.ATA, ExpectedID[I], out Attributes))
                         {
                             if(ExpectedID[I] == 0xFAA3)
                             {
@@ -198,8 +198,8 @@ namespace FlashManager
             IByteDataV1 SerialNumber = PIDData["ServiceToolSN"];
             IByteDataV1 FilePartNo = PIDData["FilePartNo"];
 
-            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.AgrShortatagrade, (ulong)64163, SerialNumber, false);
-            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.AgrShortatagrade, (ulong)64273, FilePartNo, false);
+            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.ATA, (ulong)64163, SerialNumber, false);
+            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.ATA, (ulong)64273, FilePartNo, false);
 
             RespondWithOK(MessageToProcess, PIDData);
 
@@ -212,7 +212,7 @@ namespace FlashManager
         {
             IByteDataV1 InternalFileID = PIDData["InternalFileID"];
 
-            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.AgrShortatagrade, (ulong)64162, InternalFileID, false);
+            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.ATA, (ulong)64162, InternalFileID, false);
 
             RespondWithOK(MessageToProcess, PIDData);
 
@@ -240,7 +240,7 @@ namespace FlashManager
             FlashSide.Clear();
 
             IByteDataV1 FileIDCode;
-            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.AgrShortatagrade, (ulong)64162, out FileIDCode);
+            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.ATA, (ulong)64162, out FileIDCode);
 
             // The two flash side bytes are bytes 5 and 6 of the stored internal file ID. A shorter
             // ID gives an empty FlashSide.

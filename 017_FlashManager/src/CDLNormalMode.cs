@@ -35,7 +35,7 @@ namespace FlashManager
             IByteDataV1 Data = PIDData["SerialNumber"];
             CState Return = this;
 
-            if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.Can, (ulong)63505, out CurrentPID))
+            if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.CDL, (ulong)63505, out CurrentPID))
             {
                 // A flash session starts only when the sent serial number matches the stored PID
                 // 63505.
@@ -165,12 +165,12 @@ namespace FlashManager
 
             for (int I = 0; I < ExpectedID.Length; I++)
             {
-                if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.Can, ExpectedID[I], out CurrentPID))
+                if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.CDL, ExpectedID[I], out CurrentPID))
                 {
                     // Identifiers still holding default data are filled with letters cycling from
                     // 'A' up to their maximum length, and then each is sent as its own reply.
                     if (CurrentPID.DefaultData == true &&
-                        Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDAttributes(DATALINK.Can, ExpectedID[I], out Attributes))
+                        Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDAttributes(DATALINK.CDL, ExpectedID[I], out Attributes))
                     {
                         CurrentPID.ClearData();
 
@@ -198,10 +198,10 @@ namespace FlashManager
             IByteDataV1 FileIDCode = PIDData["FileIDCode"];
 
             IPIDBaseV1 CurrentPID;
-            if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.Can, (ulong)63502, out CurrentPID))
+            if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.CDL, (ulong)63502, out CurrentPID))
             {
                 CurrentPID.UpdateData(FileIDCode.GetAllData(), false);
-                Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.Can, CurrentPID.PID, CurrentPID, false); 
+                Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.CDL, CurrentPID.PID, CurrentPID, false); 
 
                 RespondWithOK(MessageToProcess, PIDData);
             }
@@ -285,10 +285,10 @@ namespace FlashManager
             // 0xFF comes before the serial number in the location reply.
             Location.Add((byte)0xFF);
 
-            if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.Can, 63505, out SerialNumber))
+            if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.CDL, 63505, out SerialNumber))
             {
                 if (SerialNumber.DefaultData == true &&
-                    Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDAttributes(DATALINK.Can, 63505, out Attribute))
+                    Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDAttributes(DATALINK.CDL, 63505, out Attribute))
                 {
 
                     SerialNumber.ClearData();
@@ -330,7 +330,7 @@ namespace FlashManager
             {
                 if (PIDData.GetWORD(I) == NextPID)
                 {
-                    Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.Can, CurrentPID, Data, false);
+                    Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.CDL, CurrentPID, Data, false);
 
                     CurrentPID = NextPID;
                     Data.Clear();
@@ -354,7 +354,7 @@ namespace FlashManager
             // current ID.
             if (Data.Count > 0)
             {
-                Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.Can, CurrentPID, Data, false);
+                Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.CDL, CurrentPID, Data, false);
             }
 
 

@@ -73,10 +73,10 @@ namespace FlashManager
             CState Initial = null;
             switch(NewDL)
             {
-                case DATALINK.AgrShortatagrade:
+                case DATALINK.ATA:
                     Initial = new CATAFlash(m_StateManager);
                     break;
-                case DATALINK.Can:
+                case DATALINK.CDL:
                     Initial = new CCDLNormalMode(m_StateManager);
                     break;
                 case DATALINK.J1939:

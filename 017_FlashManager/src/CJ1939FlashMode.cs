@@ -170,8 +170,8 @@ namespace FlashManager
 
             if (cJ1939Message != null)
             {
-                cJ1939Message.PGN = J1939PGNs.PGN.DevicePGN;
-                cJ1939Message.CommandCode = J1939CommandCodes.CommandCodes.Write;
+                cJ1939Message.PGN = J1939PGNs.PGN.J1939_PGN_DM13;
+                cJ1939Message.CommandCode = J1939CommandCodes.CommandCodes.WRITE_EXTENDED;
                 cJ1939Message.SourceAddress = 0xFF;
                 cJ1939Message.PIDData.Add(0xFF);
                 cJ1939Message.PIDData.Add(0xFF);

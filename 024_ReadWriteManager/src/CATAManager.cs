@@ -155,7 +155,7 @@ namespace ReadWriteManager
 						{
 							// An empty password write does not start the password check, but it is
 							// still written and answered below.
-							Manager.StartNewState(new CPasswordManager(Manager, PID.GetAllData(), 0xFB44, 0xFB45, 0xFB46), StatePriority.Internal);
+							Manager.StartNewState(new CPasswordManager(Manager, PID.GetAllData(), 0xFB44, 0xFB45, 0xFB46), StatePriority.MediumHigh);
 						}
 					}
 					else if ( PID.PID == 0xFC06 ) //CDL Locked Parameters RAM Requests Access

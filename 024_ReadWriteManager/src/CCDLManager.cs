@@ -168,7 +168,7 @@ namespace ReadWriteManager
                     {
                         // The unlock is handed to a separate password state; the written bytes are
                         // still stored below like any other PID.
-                        Manager.StartNewState(new CPasswordManager(Manager, PID.GetAllData(), (uint)PIDs.SecurityCodeResponseUnlockKey, (uint)FactoryPIDs.InterlockA, (uint)FactoryPIDs.InterlockB), StatePriority.InformationalMessage);
+                        Manager.StartNewState(new CPasswordManager(Manager, PID.GetAllData(), (uint)PIDs.SecurityCodeResponseUnlockKey, (uint)FactoryPIDs.InterlockA, (uint)FactoryPIDs.InterlockB), StatePriority.MediumHigh);
                     }
                     else if (PID.PID == (uint)FactoryPIDs.LockParameters)
                     {
@@ -223,7 +223,7 @@ namespace ReadWriteManager
         /// <param name="MessageToProcess">The message to process.</param>
         /// <param name="PIDData">The quick program PID data.</param>
         /// <returns>The next state to process.</returns>
-        [CDLPIDDataQuickProgram(null, new CommandCodes[] { CommandCodes.QualifiedStoreRead }, "COPY(EndOfMessage)", new object[] { })]
+        [CDLPIDDataQuickProgram(null, new CommandCodes[] { CommandCodes.QUALIFIED_READ }, "COPY(EndOfMessage)", new object[] { })]
         protected CState ProcessQualifiedRead(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         {
             ulong PID;
@@ -276,7 +276,7 @@ namespace ReadWriteManager
             // acknowledged but starts nothing.
             if (Interlock.GetByte(0) == 0xAA)
             {
-                Manager.StartNewState(new CCDLOverrideManager(Manager), StatePriority.InformationalMessage);
+                Manager.StartNewState(new CCDLOverrideManager(Manager), StatePriority.MediumHigh);
             }
 
             CManager<IPluginHostV1>.ManagedObject.Response(MessageToProcess);

@@ -108,11 +108,11 @@ namespace ReadWriteManager
             CManager<IPluginHostV1>.ManagedObject.Response(Message);
             // After answering, further processing of this message is paused so the message is not
             // also handled by a lower state.
-            MessageData.Instructions = MessageProcessingInstructions.PAUSE;
+            MessageData.Instructions = MessageProcessingInstructions.StopProcessingThisMessage;
             return ReturnValue;
         }
 
-        [CDLPIDDataQuickProgram(null, new CommandCodes[] { CommandCodes.OverridePID }, "COPY(Data)", new object[] { })]
+        [CDLPIDDataQuickProgram(null, new CommandCodes[] { CommandCodes.WRITE }, "COPY(Data)", new object[] { })]
         protected CState ProcessOverridePID(CQuickProgramMessageData MessageData)
         {
             IByteDataV1 Data = MessageData.PIDData["Data"];
@@ -201,7 +201,7 @@ namespace ReadWriteManager
                         }
                     }
                     CManager<IPluginHostV1>.ManagedObject.Response(MessageData.Message);
-                    MessageData.Instructions = MessageProcessingInstructions.PAUSE;
+                    MessageData.Instructions = MessageProcessingInstructions.StopProcessingThisMessage;
                 }
             }
             return this;

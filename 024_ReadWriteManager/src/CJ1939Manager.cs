@@ -467,8 +467,8 @@ namespace ReadWriteManager
             IPIDBaseV1 PID;
             UInt32 Key;
 
-            if (J1939Message.CommandCode == ECMPlugin.Views.J1939CommandCodes.CommandCodes.WriteDataToPIDs ||
-                J1939Message.CommandCode == ECMPlugin.Views.J1939CommandCodes.CommandCodes.WriteDataToMemoryLocations)
+            if (J1939Message.CommandCode == ECMPlugin.Views.J1939CommandCodes.CommandCodes.WRITE_EXTENDED ||
+                J1939Message.CommandCode == ECMPlugin.Views.J1939CommandCodes.CommandCodes.RELAY_EXTENDED)
             {
                 if (PIDList.Count > 0)
                 {
@@ -485,11 +485,11 @@ namespace ReadWriteManager
 
                         GetPGNDataValue(Key, PID);
 
-                        PIDList[0].PIDInformation = Manager<IObjectFactoryV1, ReadWritePluginManager>.ManagedObject.CreateObject<IJ1939ProprietaryAckV1,J1939ProprietaryAckCodes>(J1939ProprietaryAckCodes.DataAccepted);
+                        PIDList[0].PIDInformation = Manager<IObjectFactoryV1, ReadWritePluginManager>.ManagedObject.CreateObject<IJ1939ProprietaryAckV1,J1939ProprietaryAckCodes>(J1939ProprietaryAckCodes.SuccessfulWrite);
                     }
                     else
                     {
-                        PIDList[0].PIDInformation = Manager<IObjectFactoryV1, ReadWritePluginManager>.ManagedObject.CreateObject<IJ1939ProprietaryAckV1, J1939ProprietaryAckCodes>(J1939ProprietaryAckCodes.PGNNotSupported);
+                        PIDList[0].PIDInformation = Manager<IObjectFactoryV1, ReadWritePluginManager>.ManagedObject.CreateObject<IJ1939ProprietaryAckV1, J1939ProprietaryAckCodes>(J1939ProprietaryAckCodes.UnsupportedCatExtID);
                     }
 
                     Manager<IPluginHostV1, ReadWritePluginManager>.ManagedObject.Response(J1939Message);
@@ -510,7 +510,7 @@ namespace ReadWriteManager
                 J1939Message.DestinationAddress = ECMAddress;
             }
 
-            if (J1939Message.CommandCode == ECMPlugin.Views.J1939CommandCodes.CommandCodes.RequestPGN)
+            if (J1939Message.CommandCode == ECMPlugin.Views.J1939CommandCodes.CommandCodes.READ)
             {
                 // A PGN request without a PID still needs a container to hold the response data.
                 if (PIDList.Count == 0)
@@ -536,7 +536,7 @@ namespace ReadWriteManager
                     GetPGNDataValue((uint)J1939Message.PGN, PID);
                 }
             }
-            else if (J1939Message.CommandCode == ECMPlugin.Views.J1939CommandCodes.CommandCodes.ReadPIDs)
+            else if (J1939Message.CommandCode == ECMPlugin.Views.J1939CommandCodes.CommandCodes.READ_EXTENDED)
             {
                 if (PIDList.Count > 0)
                 {
@@ -569,7 +569,7 @@ namespace ReadWriteManager
                         // reported as not supported.
                         if (PID.DataLength == 0)
                         {
-                            PIDList[0].PIDInformation = Manager<IObjectFactoryV1, ReadWritePluginManager>.ManagedObject.CreateObject<IJ1939ProprietaryAckV1, J1939ProprietaryAckCodes>(J1939ProprietaryAckCodes.PGNNotSupported);
+                            PIDList[0].PIDInformation = Manager<IObjectFactoryV1, ReadWritePluginManager>.ManagedObject.CreateObject<IJ1939ProprietaryAckV1, J1939ProprietaryAckCodes>(J1939ProprietaryAckCodes.UnsupportedCatExtID);
                         }
                     }
                 }
@@ -669,7 +669,7 @@ namespace ReadWriteManager
         /// </summary>
         /// <param name="MessageToProcess">Message that contains the request.</param>
         /// <returns>State information.</returns>
-        [J1939PIDDataQuickProgram(null, new PGN[] { PGN.PropAStandardRead }, new CommandCodes[] { CommandCodes.PropA_FunctionalRead }, "COPY(ReferenceTag, 1) COPY(ParameterType, 1) COPY(ParameterID, 4) COPY(QualifiedDataType, 1)")]
+        [J1939PIDDataQuickProgram(null, new PGN[] { PGN.PDU1UnKnown }, new CommandCodes[] { CommandCodes.READ_EXTENDED_FULL_LENGTH }, "COPY(ReferenceTag, 1) COPY(ParameterType, 1) COPY(ParameterID, 4) COPY(QualifiedDataType, 1)")]
         protected CState ProcessQualifiedRead(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         {
             IByteDataV1 ReferenceID = PIDData["ReferenceTag"];

@@ -97,7 +97,7 @@ namespace ReadWriteManager
                     m_StateManager.StartNewState(new CJ1939Manager(m_StateManager));
                     break;
             }
-            m_StateManager.StartNewState(new CDateTimeManager(m_StateManager, NewDL), StatePriority.SEND_POINT_WITH_ERROR);
+            m_StateManager.StartNewState(new CDateTimeManager(m_StateManager, NewDL), StatePriority.MediumHigh);
         }
 
         public static void UpdateGrid(DATALINK DataLink, ulong PID, uint PGNTag, List<byte> PIDValue)
@@ -110,7 +110,7 @@ namespace ReadWriteManager
 
         public override MessageProcessingInstructions ProcessMessage(IDataLinkMessageV1 MessageToProcess)
         {
-            MessageProcessingInstructions mpi = MessageProcessingInstructions.CONTINUE_PROCESSING;
+            MessageProcessingInstructions mpi = MessageProcessingInstructions.ContinueProcessingMessage;
             try
             {
                 mpi = m_StateManager.SendMessageToAllStates(MessageToProcess);

@@ -331,14 +331,14 @@ namespace ReadWriteManager
             // leaves its enabled state unchanged.
             switch (m_SecurityMode)
             {
-                case ECMPlugin.Views.Enums.SECURITYMODE.LEVEL:
+                case ECMPlugin.Views.Enums.SECURITYMODE.LOCAL:
                     // Enable the security level combo box
                     cmbSecLevel.Enabled = true;
                     break;
 
-                case ECMPlugin.Views.Enums.SECURITYMODE.ALL_READ_EXPLICIT:
-                case ECMPlugin.Views.Enums.SECURITYMODE.LEVEL_READ_EXPLICIT:
-                case ECMPlugin.Views.Enums.SECURITYMODE.ALL_READ_IMPLICIT:
+                case ECMPlugin.Views.Enums.SECURITYMODE.Level3_Only:
+                case ECMPlugin.Views.Enums.SECURITYMODE.Level2_Only:
+                case ECMPlugin.Views.Enums.SECURITYMODE.Level2_and_3:
                     // Disable the security level combo box
                     cmbSecLevel.Enabled = false;
                     break;

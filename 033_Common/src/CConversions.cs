@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using Views.Interfaces;
+using ECMPlugin.Views.Interfaces;
 using System.Globalization;
 
 namespace Common

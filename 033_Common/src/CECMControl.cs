@@ -4,7 +4,7 @@ using System.Windows.Forms;
 using System.ComponentModel;
 using System.Text.RegularExpressions;
 using System.Runtime.CompilerServices;
-using Views.Interfaces;
+using ECMPlugin.Views.Interfaces;
 
 namespace Common 
 {

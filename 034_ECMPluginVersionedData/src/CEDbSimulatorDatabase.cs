@@ -14,15 +14,7 @@ using UnversionedData.Functions;
 using UnversionedData.Constants;
 using ECMPlugin.Views;
 using ECMPlugin.Views.Enums;
-using ECMPlugin.Views.Enums.ECMEnums;
-using ECMPlugin.Views.Enums.ECMPerformance.BillOfMaterials;
-using ECMPlugin.Views.Enums.Faults;
-using ECMPlugin.Views.Enums.Gauges;
-using ECMPlugin.Views.Enums.UIProperties;
 using ECMPlugin.Views.Interfaces;
-using ECMPlugin.Views.Interfaces.ECMPerformance.BillOfMaterials;
-using ECMPlugin.Views.Interfaces.Faults;
-using ECMPlugin.Views.Interfaces.UIProperties;
 using Common.Logging;
 using Common.RuntimeUtility;
 using EDBXLib;
@@ -177,6 +169,9 @@ namespace ECMPlugin.VersionedData
         public void Dispose()
         {
             bool AcquiredMutex = m_DBMutex.WaitOne();
+
+            // Released once: a later finalizer run would count this instance off again.
+            GC.SuppressFinalize(this);
 
             try
             {
@@ -1725,11 +1720,9 @@ namespace ECMPlugin.VersionedData
 
                         for (int i = 0; i < Results.Count; i++)
                         {
-                            // The datalink is cast straight from the stored number to DATALINK,
-                            // without going back through the GetDatabaseDatalink mapping.
                             TempApplicationECMList.Add(new CApplicationECMV1(ApplicationID,
                                                                               (UInt64)Results[i].ECMTag,
-                                                                              (DATALINK)Results[i].Datalink,
+                                                                              GetProgramDatalink((int)Results[i].Datalink),
                                                                               (int)Results[i].SimulationNode));
                         }
 
@@ -2606,8 +2599,8 @@ namespace ECMPlugin.VersionedData
         }
 
         /// <summary>
-        /// Maps a program datalink to the number used in database rows: J1939 gives 1, J1708 gives
-        /// 2, VDIAG gives 4. Any other value goes to the logger as an argument error, and 0 is
+        /// Maps a program datalink to the number used in database rows: J1939 gives 1, ATA (J1708)
+        /// gives 2, CDL gives 3, VDIAG gives 4. Any other value goes to the logger as an argument error, and 0 is
         /// returned only if that call returns.
         /// </summary>
         public static int GetDatabaseDatalink(DATALINK ProgramDatalink)
@@ -2620,8 +2613,12 @@ namespace ECMPlugin.VersionedData
                     DBDatalink = 1;
                     break;
 
-                case DATALINK.J1708:
+                case DATALINK.ATA:
                     DBDatalink = 2;
+                    break;
+
+                case DATALINK.CDL:
+                    DBDatalink = 3;
                     break;
 
                 case DATALINK.VDIAG:
@@ -2636,6 +2633,22 @@ namespace ECMPlugin.VersionedData
             }
 
             return DBDatalink;
+        }
+
+        /// <summary>
+        /// The program datalink of a number used in database rows (the reverse of GetDatabaseDatalink).
+        /// </summary>
+        public static DATALINK GetProgramDatalink(int DBDatalink)
+        {
+            foreach (DATALINK ProgramDatalink in new DATALINK[] { DATALINK.CDL, DATALINK.ATA, DATALINK.J1939, DATALINK.VDIAG })
+            {
+                if (GetDatabaseDatalink(ProgramDatalink) == DBDatalink)
+                {
+                    return ProgramDatalink;
+                }
+            }
+
+            throw new ArgumentOutOfRangeException("DBDatalink", string.Format("Unknown database datalink: {0:d}", DBDatalink));
         }
 
         #endregion
@@ -2659,6 +2672,7 @@ namespace ECMPlugin.VersionedData
 
                 try
                 {
+                    CreateDatabaseFromScript(Path.Combine(DatabasePath, DatabaseName));
                     m_EdbDB.OpenDb(m_DBInst, Path.Combine(DatabasePath, DatabaseName),
                          8, ECMSimulatorConstants.DB_APP_NAME,
                          UserDatabasePath,
@@ -2717,6 +2731,40 @@ namespace ECMPlugin.VersionedData
                     }
                 }
             }
+        }
+
+        /// <summary>
+        /// A missing main database is built from the SQL script of the same name (.sql) beside it.
+        /// A script that fails leaves no database file behind.
+        /// </summary>
+        private void CreateDatabaseFromScript(string DatabaseFile)
+        {
+            string ScriptFile = Path.ChangeExtension(DatabaseFile, ".sql");
+            int ScriptDB;
+            int SelectID;
+            string SQLError;
+
+            if (File.Exists(DatabaseFile) || (File.Exists(ScriptFile) == false))
+            {
+                return;
+            }
+
+            m_EdbDB.CreateDb(m_DBInst, DatabaseFile, ECMSimulatorConstants.DB_APP_NAME, "edb2", 1);
+            m_EdbDB.OpenDb(m_DBInst, DatabaseFile, 2, ECMSimulatorConstants.DB_APP_NAME,
+                           Path.GetDirectoryName(DatabaseFile), Path.GetDirectoryName(DatabaseFile), 0, out ScriptDB);
+
+            try
+            {
+                m_EdbDB.ExecuteSQL(ScriptDB, File.ReadAllText(ScriptFile), out SelectID, out SQLError);
+            }
+            catch
+            {
+                m_EdbDB.CloseDb(ScriptDB);
+                File.Delete(DatabaseFile);
+                throw;
+            }
+
+            m_EdbDB.CloseDb(ScriptDB);
         }
 
         /// <summary>

@@ -48,12 +48,12 @@ namespace ECMPlugin.VersionedData
 
         public PIDInformationTypes PIDType
         {
-            get { return PIDInformationTypes.J1939ProprietaryAckV1; }
+            get { return PIDInformationTypes.J1939ProprietaryAck; }
         }
 
         public bool IsSuccess()
         {
-            return (m_AckCode == J1939ProprietaryAckCodes.SUCCESS);
+            return (m_AckCode == J1939ProprietaryAckCodes.SuccessfulWrite);
         }
 
         public List<byte> GetCode()

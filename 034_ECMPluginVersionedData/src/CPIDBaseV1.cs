@@ -482,11 +482,11 @@ namespace ECMPlugin.VersionedData
       }
       
       // Then we convert it units
-      if (UnitsToConvert == UNITS.UNITS_METRIC && PIDAttribute.Metric && PIDAttribute.UnitScaleFactor != 0)
+      if (UnitsToConvert == UNITS.METRIC && PIDAttribute.Metric && PIDAttribute.UnitScaleFactor != 0)
       {
         ExtractedValue = ExtractedValue * PIDAttribute.UnitScaleFactor + PIDAttribute.UnitOffset;
       }
-      else if (UnitsToConvert == UNITS.UNITS_ENGLISH && !PIDAttribute.Metric && PIDAttribute.UnitScaleFactor != 0)
+      else if (UnitsToConvert == UNITS.ENGLISH && !PIDAttribute.Metric && PIDAttribute.UnitScaleFactor != 0)
       {
         ExtractedValue = (ExtractedValue - PIDAttribute.UnitOffset) / PIDAttribute.UnitScaleFactor;
       }
@@ -501,11 +501,11 @@ namespace ECMPlugin.VersionedData
       ulong fTempByte = 0;
       List<byte> fData = new List<byte>(PIDAttribute.MaxDataLength);
 
-      if (ValueInUnits == UNITS.UNITS_METRIC && PIDAttribute.Metric && PIDAttribute.UnitScaleFactor != 0)
+      if (ValueInUnits == UNITS.METRIC && PIDAttribute.Metric && PIDAttribute.UnitScaleFactor != 0)
       {
         Data = (Data - PIDAttribute.UnitOffset) / PIDAttribute.UnitScaleFactor;
       }
-      else if (ValueInUnits == UNITS.UNITS_ENGLISH && !PIDAttribute.Metric && PIDAttribute.UnitScaleFactor != 0)
+      else if (ValueInUnits == UNITS.ENGLISH && !PIDAttribute.Metric && PIDAttribute.UnitScaleFactor != 0)
       {
         Data = (Data * PIDAttribute.UnitScaleFactor + PIDAttribute.UnitOffset);
       }

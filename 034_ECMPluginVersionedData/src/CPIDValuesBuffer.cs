@@ -1,5 +1,4 @@
 using System;
-using ECM_Views;
 
 namespace ECMPlugin.VersionedData
 {

@@ -4,7 +4,6 @@ using System.Collections;
 using System.Linq;
 using ECMPlugin.Views.Interfaces;
 using Common.Logging;
-using Diagnostics;
 using EDBXLib;
 using UnversionedData;
 
@@ -382,6 +381,7 @@ namespace ECMPlugin.VersionedData
     }
 
 
+    [Serializable]
     public class CSPNDescriptionsV1 : ISPNDescriptionsV1
     {
         /// <summary>

@@ -50,10 +50,10 @@ namespace BDTManager
         public CHistogramBlock()
         {
             this.m_HistogramID = 0;
-            this.m_ClearSecurity = Security.User;
-            this.m_ReadSecurity = Security.User;
-            this.m_WriteSecurity = Security.User;
-            this.m_Viewability = HistogramViewability.Hidden;
+            this.m_ClearSecurity = Security.None;
+            this.m_ReadSecurity = Security.None;
+            this.m_WriteSecurity = Security.None;
+            this.m_Viewability = HistogramViewability.NotViewable;
             this.m_Type = HistogramType.Generic;
             this.m_Description = 0;
             this.m_Independents = new List<CIndependentVarBlock>();

@@ -93,7 +93,7 @@ namespace BDTManager
                     // The read state gets its own copy, because MessageToProcess is changed and
                     // sent below.
                     MessageToProcess.Copy(out MessageToReply);
-                    Manager.StartNewState(new CBDTDataReadState(DataLink, ReplyList, MessageToReply, Manager), StatePriority.Normal);
+                    Manager.StartNewState(new CBDTDataReadState(DataLink, ReplyList, MessageToReply, Manager), StatePriority.Medium);
                 }
                 else
                 {

@@ -5,7 +5,6 @@ using Common;
 using Common.States;
 using Common.Static.Managers;
 using ECMPlugin.Views.Interfaces;
-using ECMPlugin.Views.CANData;
 using UnversionedData.BDT;
 
 namespace BDTManager

@@ -159,8 +159,8 @@ namespace BDTManager
             // Data links not listed here start no state.
             switch (NewDL)
             {
-                case DATALINK.PROTOCOL1: // PT1
-                case DATALINK.PROTOCOL2: // PT2
+                case DATALINK.CDL: // PT1
+                case DATALINK.ATA: // PT2
                     this.m_StateManager.StartNewState(
                         new BDTProtocolConnectionState(NewDL, this.m_StateManager, this.m_BDTFiles));
                     break;
@@ -202,7 +202,7 @@ namespace BDTManager
         /// message between other plugins.</returns>
         public override MessageProcessingInstructions ProcessMessage(IDataLinkMessageV1 MessageToProcess)
         {
-            MessageProcessingInstructions ReturnValue = MessageProcessingInstructions.Nothing;
+            MessageProcessingInstructions ReturnValue = MessageProcessingInstructions.None;
 
             try
             {

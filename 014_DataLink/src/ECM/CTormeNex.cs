@@ -17,7 +17,7 @@ namespace ECM
         private int m_Instance;
         private UInt64 m_ECM = 0;
         private ECMPlugin.Views.Enums.DATALINK m_DataLink = ECMPlugin.Views.Enums.DATALINK.ETHERNET;
-        private Common.Enums.COMPORT m_ComPort = Common.Enums.COMPORT.COMPORT1;
+        private Common.Enums.COMPORT m_ComPort = Common.Enums.COMPORT.COM1;
 
         public CTormeNex( ECMPlugin.VersionedData.CPluginDatabaseV1 DataManager, int Instance, ECMPlugin.VersionedData.CSettingsV1 Settings, ECMPlugin.Adapters.Loader.PluginFactory PFactory)
         {
@@ -67,7 +67,7 @@ namespace ECM
                 ecm = new CTormeNex(dataManager, StartingInstance, new ECMPlugin.VersionedData.CSettingsV1(SettingsManager, StartingInstance), PFactory);
 
                 //Start the TormeNex
-                ecm.StartECM(appECM.ECMTag, appECM.Datalink, COMPORT.COMPORT1, false);
+                ecm.StartECM(appECM.ECMTag, appECM.Datalink, COMPORT.COM1, false);
 
                 //add to temp list
                 temp.Add(ecm);
@@ -100,7 +100,7 @@ namespace ECM
             m_Settings.DataLink = DataLink;
 
             //Start the VSE
-            m_Comm.Startup(m_PluginManager, DataLink, ComPort, BAUDRATE.BAUD38400, ECM, (UInt32)m_Instance);
+            m_Comm.Startup(m_PluginManager, DataLink, ComPort, BAUDRATE.BAUDRATE_38400, ECM, (UInt32)m_Instance);
 
             return true;
         }
@@ -121,7 +121,7 @@ namespace ECM
             m_Settings.DataLink = DataLink;
 
             //Start the VSE
-            m_Comm.Startup(m_PluginManager, DataLink, ComPort, BAUDRATE.BAUD38400, ECM, (UInt32)m_Instance);
+            m_Comm.Startup(m_PluginManager, DataLink, ComPort, BAUDRATE.BAUDRATE_38400, ECM, (UInt32)m_Instance);
 
             return true;
         }
@@ -131,7 +131,7 @@ namespace ECM
         /// </summary>
         public bool StartECM(UInt64 ECM, ECMPlugin.Views.Enums.DATALINK DataLink)
         {
-            return StartECM(ECM, DataLink, COMPORT.COMPORT1);
+            return StartECM(ECM, DataLink, COMPORT.COM1);
         }
 
 

@@ -7,7 +7,8 @@ namespace Common.DataType
     {
         LSB,
         MSB,
-        None
+        None,
+        GID_DATA_LMSB = 0x08
     }
 
     public enum GIDDataTypes

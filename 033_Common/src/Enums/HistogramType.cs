@@ -9,6 +9,7 @@ namespace Common.Enums
         Event   = 0x00,
         Job     = 0x01,
         Trip    = 0x02,
+        Generic = 0x03,
         Total   = 0xFF
     };
 }

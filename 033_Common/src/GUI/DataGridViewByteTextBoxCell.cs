@@ -201,4 +201,46 @@ namespace Common.GUI
             }
         }
     }
+
+    /// <summary>
+    /// A text cell for byte values shown as hex: edited text is checked as hex and stored in upper
+    /// case without separators; byte lists and arrays are shown as hex.
+    /// </summary>
+    public class DataGridViewByteTextBoxCell : DataGridViewTextBoxCell
+    {
+        protected override object GetFormattedValue(object value, int rowIndex, ref DataGridViewCellStyle cellStyle,
+            System.ComponentModel.TypeConverter valueTypeConverter, System.ComponentModel.TypeConverter formattedValueTypeConverter,
+            DataGridViewDataErrorContexts context)
+        {
+            if (value is byte[])
+            {
+                value = new System.Collections.Generic.List<byte>((byte[])value);
+            }
+
+            if (value is System.Collections.Generic.List<byte>)
+            {
+                return UnversionedData.Functions.HelperFunctions.ByteListToHexString((System.Collections.Generic.List<byte>)value);
+            }
+
+            return base.GetFormattedValue(value, rowIndex, ref cellStyle, valueTypeConverter, formattedValueTypeConverter, context);
+        }
+
+        public override object ParseFormattedValue(object formattedValue, DataGridViewCellStyle cellStyle,
+            System.ComponentModel.TypeConverter formattedValueTypeConverter, System.ComponentModel.TypeConverter valueTypeConverter)
+        {
+            System.Collections.Generic.List<byte> Bytes = UnversionedData.Functions.HelperFunctions.HexStringToByteList(formattedValue as string);
+
+            if (ValueType == typeof(byte[]))
+            {
+                return Bytes.ToArray();
+            }
+
+            if (ValueType == typeof(System.Collections.Generic.List<byte>))
+            {
+                return Bytes;
+            }
+
+            return UnversionedData.Functions.HelperFunctions.ByteListToHexString(Bytes);
+        }
+    }
 }

@@ -870,14 +870,14 @@ namespace Common.States
         /// <summary>
         /// The handlers are tried in order, each on its own copy of the message, because a handler
         /// may change the copy. A handler that asks for ReprocessMessage lets the next one try.
-        /// Without a match, the state returned is this one and the instruction is CallNextFilter.
+        /// Without a match, the state returned is this one and the instruction is ContinueProcessingMessage.
         /// </summary>
         public CState ProcessMessage(IDataLinkMessageV1 MessageToProcess, out bool QuickProgramProcessed, out MessageProcessingInstructions Instructions)
         {
             CState ReturnState = this;
             bool MatchFound = false;
             QuickProgramProcessed = false;
-            Instructions = MessageProcessingInstructions.CallNextFilter;
+            Instructions = MessageProcessingInstructions.ContinueProcessingMessage;
 
             if (m_QuickProgramFunctions.Count > 0)
             {
@@ -903,7 +903,7 @@ namespace Common.States
                         if (Instructions == MessageProcessingInstructions.ReprocessMessage)
                         {
                             QuickProgramProcessed = false;
-                            Instructions = MessageProcessingInstructions.CallNextFilter;
+                            Instructions = MessageProcessingInstructions.ContinueProcessingMessage;
                         }
                         else
                         {

@@ -174,7 +174,7 @@ namespace Common.States
     public MessageProcessingInstructions SendMessageToAllStates(IDataLinkMessageV1 MessageToProcess)
     {
       CState                    CurrentState = null;
-      MessageProcessingInstructions Result     = MessageProcessingInstructions.ContinueMessageProcessing;
+      MessageProcessingInstructions Result     = MessageProcessingInstructions.ContinueProcessingMessage;
       Boolean                   ProcessedMSg = false;
 
       foreach (CState State in this)
@@ -196,7 +196,7 @@ namespace Common.States
           }
           //Keep track that a state processed the message - so calling apps know whether the stream was being watched.
           ProcessedMSg = true;
-          if (MessageData.Instructions == MessageProcessingInstructions.StopMessageProcessing)
+          if (MessageData.Instructions == MessageProcessingInstructions.StopProcessingThisMessage)
           {
             break;
           }
@@ -206,7 +206,7 @@ namespace Common.States
       // stop.
       if (ProcessedMSg)
       {
-        Result = MessageProcessingInstructions.StopMessageProcessing;
+        Result = MessageProcessingInstructions.StopProcessingThisMessage;
       }
       return Result;
     }

@@ -90,7 +90,7 @@ namespace ECMPlugin.VersionedData.Messages
         //Overriden Functions
         public override DATALINK DataLink
         {
-            get { return DATALINK.J1939_1; }
+            get { return DATALINK.J1939; }
         }
 
         public override bool IsReadRequest
@@ -271,7 +271,7 @@ namespace ECMPlugin.VersionedData.Messages
                             // otherwise nothing follows the echo.
                             if ((m_PIDData[Count].PIDInformation != null && !this.m_PIDData[Count].PIDInformation.IsSuccess()) || m_Command == CommandCodes.RELAY_EXTENDED)
                             {
-                                if (this.m_PIDData[Count].PIDInformation != null && m_PIDData[Count].PIDInformation.PIDType == PIDInformationTypes.CatExtPID)
+                                if (this.m_PIDData[Count].PIDInformation != null && m_PIDData[Count].PIDInformation.PIDType == PIDInformationTypes.J1939ProprietaryAck)
                                 {//Only extended PIDs can return a failure
                                     Response.m_RawData.AddRange(m_PIDData[Count].PIDInformation.GetCode());
                                 }
@@ -411,7 +411,7 @@ namespace ECMPlugin.VersionedData.Messages
                 PID = GetCatExtPID(ref Index);
                 this.m_Command = CommandCodes.UNDEFINED;
             }
-            else if (m_PGN == PGN.PDU1Read)
+            else if (m_PGN == PGN.J1939_PGN_READ_REQUEST)
             {
                 // For PDU1Read the command byte and the next two bytes are the requested PGN,
                 // least significant byte first. It replaces m_PGN, and READ is set as the command.

@@ -320,7 +320,7 @@ namespace MELVAVEL.Plugins
             {
                 // An exception keeps the previous instruction, so a failing plugin never stops the
                 // chain on its own.
-                MessageProcessingInstructions MessageInstructions = MessageProcessingInstructions.ProcessNextInList;
+                MessageProcessingInstructions MessageInstructions = MessageProcessingInstructions.ContinueProcessingMessage;
                 foreach (List<IPluginV1> Level in m_SortedPlugins.Values)
                 {
                     foreach (IPluginV1 Plugin in Level)
@@ -334,12 +334,12 @@ namespace MELVAVEL.Plugins
                             log.LogException(ex);
                         }
                         //if this plugin has set the instructions to stop processing the message, stop processing it here and continue the loop outside the foreach
-                        if (MessageInstructions == MessageProcessingInstructions.StopProcessing)
+                        if (MessageInstructions == MessageProcessingInstructions.StopProcessingThisMessage)
                             break;
 
                     }
                     //if this plugin has set the instructions to stop processing the message, stop processing it here and return.
-                    if (MessageInstructions == MessageProcessingInstructions.StopProcessing)
+                    if (MessageInstructions == MessageProcessingInstructions.StopProcessingThisMessage)
                         break;
                 }
                 

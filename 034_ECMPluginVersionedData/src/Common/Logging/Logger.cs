@@ -108,7 +108,7 @@ namespace Common.Logging
 
             // Second, generate the exception and capture the exception message.
 
-            Exception GenException = new Exception(Message);
+            Exception GenException = (Exception)typeof(ExceptionType).GetConstructor(new Type[] { typeof(string), typeof(Exception) }).Invoke(new object[] { Message, null });
 
             // Third, log the message in the logger message
             TempLogger.WriteLoggerMessage(Message, MessageType);
@@ -137,8 +137,8 @@ namespace Common.Logging
             string Message;
             bool Success = true;
 
-            // The catch below swallows the exception thrown on failure, so the method never
-            // throws, and false is the only failure signal.
+            // With ThrowOnFailure a failure throws to the caller; otherwise false is the only
+            // failure signal.
             try
             {
                 if (ExpectedReturn != ReceivedReturn)
@@ -155,7 +155,7 @@ namespace Common.Logging
                     }
                 }
             }
-            catch
+            catch when (ThrowOnFailure == false)
             {
             }
 

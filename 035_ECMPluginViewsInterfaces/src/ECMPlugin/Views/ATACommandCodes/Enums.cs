@@ -7,25 +7,25 @@ namespace ECMPlugin.Views.ATACommandCodes
     //These commands are public.  0xF0 Security Setup is used for diagnostics
     //special commands like Set Clock.  It is suggested that all commands supported
     //not use 0xF0 to reduce future command upgrade support.
-    SecuritySetup = 0xF0,
+    SEND_ID = 0xF0,
 
     //These commands are encrypted
-    EncryptedBroadcastRequest = 0xA0,
+    SELECTIVE_WRITE_ECHO = 0xA0,
     /// <summary>
     /// The encrypted codes sit 0x10 apart in the high nibble, from 0xA0 to 0xE0.
     /// </summary>
-    EncryptedBroadcastResponse = 0xB0,
-    EncryptedReadRequest = 0xC0,
-    EncryptedWriteRequest = 0xD0,
-    EncryptedReadWriteResponse = 0xE0,
+    QUALIFIED_WRITE_ECHO = 0xB0,
+    READ = 0xC0,
+    QUALIFIEDWRITE = 0xD0,
+    ENCRYPTED_RESPONSE = 0xE0,
 
     //These commands are not encrypted and are quivalent to CDL Up_LOAD/
     //Up_REQ/UP-PIG commands.  Security is enforced.
-    ReadRequest = 0x70,
+    QUALIFIED_READ = 0x70,
     /// <summary>
     /// The plain read, write and response codes follow the same 0x10 step, from 0x70 to 0x90.
     /// </summary>
-    WriteRequest = 0x80,
+    SELECTIVE_WRITE = 0x80,
     ReadWriteResponse = 0x90,
 
     /// <summary>
@@ -33,51 +33,51 @@ namespace ECMPlugin.Views.ATACommandCodes
     /// because it does not map it.  ATA was invented as a transport layer not a command
     /// layer, thus there are no ATA Protocol messages.
     /// </summary>
-    Public = 0x00
+    NULL = 0x00
   };
 }
 
 namespace ECMPlugin.Views.CDLCommandCodes
 {
   /// <summary>
-  /// Underlying type int, so Protocol must be cast with unchecked to hold 0xFFFF0001.
+  /// Underlying type int, so UNKNOWN must be cast with unchecked to hold 0xFFFF0001.
   /// </summary>
   public enum CommandCodes
   {
     /// <summary>
     /// Command to read unqualified data.
     /// </summary>
-    BasePIDRead = 0x20,
+    SHORT_READ = 0x20,
 
     /// <summary>
     /// Command to read unqualified data and a segment of qualified data if requested.
     /// </summary>
-    ExtendedPIDRead = 0x60,
+    READ = 0x60,
 
     /// <summary>
     /// Command to read unqualifed data; works identically to Extended PID Read but with
     /// subindexing added.
     /// </summary>
-    SublistedPIDRead = 0xCF,
+    SUBLISTED_READ = 0xCF,
 
     /// <summary>
     /// Command to read only qualified data; is designed to read large segments of data
     /// that are normally requesting several times.
     /// </summary>
-    QualifiedRead = 0xBF,
+    QUALIFIED_READ = 0xBF,
 
     /// <summary>
     /// Command to write unqualified data.
     /// </summary>
-    Write = 0xB2,
+    WRITE = 0xB2,
 
     /// <summary>
     /// Command sent to request destination exist.
     /// </summary>
-    BroadcastRequest = 0xBC,
+    SLAVE_RESPONSE = 0xBC,
 
     /// <summary>
-    /// Command sent in response to CDLCommandCodes.BroadcastRequest.
+    /// Command sent in response to CDLCommandCodes.SLAVE_RESPONSE.
     /// </summary>
     BroadcastResponse = 0xBD,
 
@@ -85,20 +85,20 @@ namespace ECMPlugin.Views.CDLCommandCodes
     /// Command sent when enabled by the destination any time a source PID is different from
     /// its corresponding destination value.
     /// </summary>
-    TattleTale = 0xBE,
+    ADD_TATTLE_TALE = 0xBE,
 
     /// <summary>
     /// If the message is for the Protocol layer then its command code will be this one
     /// because it does not map it.  
     /// </summary>
-    Protocol = unchecked((int)0xFFFF0001)
+    UNKNOWN = unchecked((int)0xFFFF0001)
   }
 }
 
 namespace ECMPlugin.Views.Enums
 {
   /// <summary>
-  /// Values 0x00 to 0x03 combine Active (0x01) and Logged (0x02) as bits, but 0x04 and above are
+  /// Values 0x00 to 0x03 combine STATUS_ACTIVECODE (0x01) and STATUS_LOGGEDCODE (0x02) as bits, but 0x04 and above are
   /// separate states, so do not test them with bit masks.
   /// </summary>
   public enum CDLATAStatusCodes : int
@@ -106,24 +106,24 @@ namespace ECMPlugin.Views.Enums
     /// <summary>
     /// Diagnostic is neither "Active" nor "Logged".
     /// </summary>
-    None = 0x00,
+    STATUS_NOTACTIVECODE = 0x00,
 
     /// <summary>
     /// Conditions are currently met for a diagnostic or event.
     /// </summary>
-    Active = 0x01,
+    STATUS_ACTIVECODE = 0x01,
 
     /// <summary>
     /// Diagnostic or event has been "Active" but is currently inactive. "Active" has gone
     /// false and the MIL is Off.
     /// </summary>
-    Logged = 0x02,
+    STATUS_LOGGEDCODE = 0x02,
 
     /// <summary>
     /// Diagnostic is both "Active" and "Logged"; this flag is applicable to regulated-
     /// emmissions-related diagnostic codes behaviour defined by CARB EMMEDS.
     /// </summary>
-    ActiveLogged = 0x03,
+    STATUS_LOGGEDANDACTIVECODE = 0x03,
 
     /// <summary>
     /// An event for diagnostics support only is active.
@@ -133,7 +133,7 @@ namespace ECMPlugin.Views.Enums
     /// <summary>
     /// Event is logged.
     /// </summary>
-    LoggedEvent = 0x05,
+    PreviouslyActiveEvent = 0x05,
 
     /// <summary>
     /// Event is logged and currently active.
@@ -160,7 +160,12 @@ namespace ECMPlugin.Views.Enums
     /// <summary>
     /// Diagnostic is both "Active" and "Logged".
     /// </summary>
-    ImmediateActiveLogged = 0x0A
+    ImmediateActiveLogged = 0x0A,
+
+    previouslyActive = 0x0B,
+    Pending = 0x0C,
+    EvenNoLongerActive = 0x0D,
+    STATUS_ANYCLEAREDCODE = 0x0E
   }//End Enum
 
   /// <summary>
@@ -181,7 +186,14 @@ namespace ECMPlugin.Views.Enums
     /// <summary>
     /// J1939
     /// </summary>
-    J1939 = 2
+    J1939 = 2,
+
+    VDIAG = 3,
+    ETHERNET = 4,
+    CARB = 5,
+    KWP2000 = 6,
+    CDL2 = 7,
+    NONE = 8
   }//End Enum
 
   /// <summary>
@@ -218,7 +230,9 @@ namespace ECMPlugin.Views.Enums
     /// <summary>
     /// Error validation. -> invalid exchanged seed/key value  and/or incorrect validation method (Refer 4.8.4.2.6 of J1939-71)
     /// </summary>
-    ErrorValidation = 4
+    ErrorValidation = 4,
+
+    FPS = 5
   }//End Enum
 
   /// <summary>
@@ -338,14 +352,23 @@ namespace ECMPlugin.Views.Enums
   {
     ContinueProcessingMessage,
     StopProcessingThisMessage,
-    MessageProcessingError
+    MessageProcessingError,
+    ReprocessMessage,
+    None,
+    PreventDefaultProcessing,
+    SendResponse,
+    DoNotSendResponse,
+    Ignore,
+    Abort = 0x10,
+    ReadFinished = 0x20
   }//End Enum
 
   /// <summary>
-  /// Numbering starts at 3, so a value of 0 is not a defined member.
+  /// None is 0; the data types start at 3.
   /// </summary>
   public enum QualifiedDataType : int
   {
+    None = 0,
     MaximumPossibleValueCalibrations = 3,
     MinimumPossibleValueCalibrations = 4,
     NominalValue = 5,
@@ -358,15 +381,15 @@ namespace ECMPlugin.Views.Enums
   }
 
   /// <summary>
-  /// Implicit values from 0 (Normal) up to 4 (SuperFactory), in increasing order, so inserting a
+  /// Implicit values from 0 (UNPRIVILAGED) up to 4 (SuperFactory), in increasing order, so inserting a
   /// member shifts the values that follow.
   /// </summary>
   public enum SECURITYLEVEL : int
   {
-    Normal,
-    ServiceTool,
-    Customer,
-    Factory,
+    UNPRIVILAGED,
+    Level1,
+    Level2,
+    Level3,
     SuperFactory
   }//End Enum
 
@@ -376,22 +399,22 @@ namespace ECMPlugin.Views.Enums
     /// Prompt for security level thinking it will
     /// remain in that mode.
     /// </summary>
-    Manual,
+    LOCAL,
 
     /// <summary>
     /// Sends security code for customer always regardless of level setting.
     /// </summary>
-    AutoCustomer,
+    Level2_Only,
 
     /// <summary>
     /// Sends factory security code for all commands from CEF and better.
     /// </summary>
-    AutoFactory,
+    Level3_Only,
 
     /// <summary>
     /// Tries factory and then customer for all commands from CEF and better.
     /// </summary>
-    AutoTrainer
+    Level2_and_3
   }
 
   /// <summary>
@@ -399,15 +422,18 @@ namespace ECMPlugin.Views.Enums
   /// </summary>
   public enum TESTCOMMAND : int
   {
-    Pause = 1,
-    GotoState,
-    Command
+    TESTCOMMAND_PAUSE = 1,
+    TESTCOMMAND_GOTOSTATE,
+    TESTCOMMAND_COMMAND
   }//End Enum
 
   public enum UNITS : int
   {
     METRIC,
-    ENGLISH
+    ENGLISH,
+    DEFAULT,
+    UNFORMATTED_SIMULATION,
+    COUNTS
   }//End Enum
 
 }//End Namespace

@@ -3,16 +3,16 @@ using System;
 namespace ECMPlugin.Views.J1939CommandCodes
 {
   /// <summary>
-  /// Values must fit an int, so Protocol uses an unchecked cast.
+  /// Values must fit an int, so UNDEFINED uses an unchecked cast.
   /// </summary>
   public enum CommandCodes
   {
-    PublicPGN = 0x01,
-    ProprietaryRead = 0x80,
-    ProprietaryWriteWithData = 0x81,
-    ProprietaryWriteWithAck = 0x82,
+    READ = 0x01,
+    READ_EXTENDED = 0x80,
+    WRITE_EXTENDED = 0x81,
+    RELAY_EXTENDED = 0x82,
     ProprietaryWriteResponse = 0x83,
-    QualifiedReadData = 0x96,
+    READ_EXTENDED_FULL_LENGTH = 0x96,
     QualifiedReadDataResponse = 0x97,
     /// <summary>
     /// Larger than one byte, unlike the other command codes.
@@ -21,9 +21,9 @@ namespace ECMPlugin.Views.J1939CommandCodes
 
     /// <summary>
     /// If the message is for the Protocol layer then its command code will be this one
-    /// because it does not map it.  It has the same value as the CDL Protocol command code.
+    /// because it does not map it.  It has the same value as the CDL UNKNOWN command code.
     /// </summary>
-    Protocol = unchecked((int)0xFFFF0001)
+    UNDEFINED = unchecked((int)0xFFFF0001)
   }//End Enum
 }
 
@@ -39,7 +39,7 @@ namespace ECMPlugin.Views.J1939PGNs
     /// J1939 proprietary data structure (PGN 61184);contains proprietary read and
     /// write commands as per J1939 specifications
     /// </summary>
-    J1939_PGN_PROPRIETARY_DS = 0x00EF00u,
+    PDU1UnKnown = 0x00EF00u,
 
     /// <summary>
     /// J1939 name (PGN 60928)
@@ -150,4 +150,41 @@ namespace ECMPlugin.Views.J1939Codes
     /// </summary>
     IOConfigurationConflict = 0x000A
   }//End Enum
+
+  /// <summary>
+  /// Fixed top two bits of the second byte of the event-diagnostic version reply.
+  /// </summary>
+  public enum J1939CodesVersionBits : byte
+  {
+    J1939CodesVersionSecondByteFirst2Bits = 0xC0
+  }
+
+  /// <summary>
+  /// J1939 event-diagnostic PIDs (033 PIDDefinitions J1939_PID_EVENT_DIAG_*).
+  /// </summary>
+  public enum J1939PIDs : ushort
+  {
+    Version = 0xF010,
+    UpdateRate = 0xF011,
+    DiagRequest = 0xF012,
+    EventRequest = 0xF013,
+    ClearRequest = 0xF014,
+    ClearResponse = 0xF015
+  }
+}
+
+namespace ECMPlugin.Views.CDLCodes
+{
+  /// <summary>
+  /// CDL event-diagnostic PIDs (033 PIDDefinitions CDL_PID_EVENT_DIAG_*).
+  /// </summary>
+  public enum DMPIDs : ushort
+  {
+    DM_PID_Version = 0xF5DF,
+    DM_PID_SetUpdateRate = 0xF62A,
+    DM_PID_DiagRequest = 0xFA0D,
+    DM_PID_EventRequest = 0xFA0E,
+    DM_PID_ClearRequest = 0xFC78,
+    DM_PID_ClearResponse = 0xFC79
+  }
 }
