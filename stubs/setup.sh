@@ -3,6 +3,7 @@
 # data folders and sample inputs. Run once, as root, before a program or the tests start (README).
 set -eu
 here=$(cd "$(dirname "$0")/.." && pwd)
+cd "$here"
 reg=/etc/mono/registry/LocalMachine
 
 # regval KEY NAME VALUE [TYPE]: one HKLM value, written as Mono's registry keeps it (key names lower-cased).
@@ -77,3 +78,43 @@ appxml cat01 "SR" "$here/025_BellatecServiceReportServer/src/bin/Debug/net48/Rpt
 appxml cat03 "TA" "$here/031_TechnicalAnalysis/src/bin/Debug/net48/TA.exe"
 appxml cat06 "SIS" "$cbt_data/SIS/bin/sis.exe"
 chmod -R a+rwX "$cbt_data/CBT" "$cbt_data/STW" "$cbt_data/appfiles/cbt"
+
+# 016 SRUpload / 015 DBSUpload: the dealer database (DBS) stand-in, a SQLite database reached through
+# unixODBC (libsqliteodbc) under the system DSN "DBS", built fresh from stubs/DealerDatabase/DBS.sql.
+# Run from the repository root (as root).
+DBS_DIR=/var/lib/dbs-standin
+mkdir -p "$DBS_DIR"
+odbcinst -q -d -n SQLite3 >/dev/null 2>&1 || printf '[SQLite3]\nDescription=SQLite3 ODBC Driver\nDriver=libsqlite3odbc.so\nSetup=libsqlite3odbc.so\n' | odbcinst -i -d -r
+printf '[DBS]\nDescription=Dealer business system stand-in (SQLite)\nDriver=SQLite3\nDatabase=%s/DBS.sqlite\nTimeout=20000\n' "$DBS_DIR" | odbcinst -i -s -l -r
+rm -f "$DBS_DIR/DBS.sqlite"
+grep -v '^--' stubs/DealerDatabase/DBS.sql | isql -b DBS >/dev/null
+chmod 666 "$DBS_DIR/DBS.sqlite"; chmod 777 "$DBS_DIR"
+# The usage-statistics web service of 016 is a placeholder host: point its names at this machine, so no
+# request leaves it (nothing listens there; the code only logs the failed request).
+grep -q 'licensing.example' /etc/hosts || echo '127.0.0.1 licensing.example licensing-test.example devhost.example' >> /etc/hosts
+
+# 021 VistaMigrationTool: what the old Service Tool left on the machine, for the migration to move:
+# its registry settings (a few of the 132 entries the tool reads, under the debrand key
+# HKLM\SOFTWARE\Bellatec Inc.\STW\Bellatec Electronic Technician and
+# HKLM\SOFTWARE\Offboard Information Products\Common|Comet) and its data files (stubs/OldServiceTool:
+# the program folder under "/Program Files" and the Comet data folder). PUBLIC (Vista+) /
+# ALLUSERSPROFILE (XP) name the shared data folder; the README sets them when starting the tool.
+# Uses regval from stubs/setup.sh. Run from the repository root.
+cp -r stubs/OldServiceTool/"Program Files"/. "/Program Files/"
+chmod -R a+rwX "/Program Files/Bellatec" "/Program Files/Offboard Information Products"
+mkdir -p /home/Public && chmod a+rwx /home/Public
+et='SOFTWARE\Bellatec Inc.\STW\Bellatec Electronic Technician'
+regval "$et" Path "/Program Files/Bellatec/Electronic Technician/ET.exe"
+regval "$et" ShowDecimalMismatchWarning 1
+regval "$et\\CalInjectorTrim" Feedback True
+regval "$et\\CustomerFlash" "Flash Directory" "/Program Files/Bellatec/Electronic Technician/Files/Flash"
+regval "$et\\DatalogViewer" FILE "/Program Files/Bellatec/Electronic Technician/Datalog/run1.dlg"
+regval "$et\\Driver Reward Settings\\Long Haul Settings" "Min Bonus" 5
+regval "$et\\Toolbar" Button1 Flash
+regval "$et\\Toolbar" Button2 Datalog
+regval "$et\\EngineTuning" DisplayType Graph
+regval "$et\\EngineTuning\\Mode:A1" Speed 1200
+regval 'SOFTWARE\Offboard Information Products\Common' Language en-US
+regval 'SOFTWARE\Offboard Information Products\Common' ComPortNum 3
+regval 'SOFTWARE\Offboard Information Products\Common' ComAdaptType CA2
+regval 'SOFTWARE\Offboard Information Products\Comet' DataDirectory "/Program Files/Offboard Information Products/Comet/Data"

@@ -648,8 +648,6 @@ Friend Class DBS
 
             m_UploadOptions.ErrorLog.WriteInformationMessage(My.Resources.RES_DBS_UPLOAD_BEGIN)
 
-            m_IsCancelled = False
-
 
             'Step 1
             'Validate the service report itself
@@ -2630,6 +2628,8 @@ ExitPartCreate:
     End Function
 
 #Region "SQL Functions"
+    ' Numeric parameters are bound as Double: ODBC drivers without descriptor support (such as the
+    ' SQLite one) refuse the Decimal binding.
     ''' <summary>
     ''' ODBC text commands use positional '?' markers. The parameter names are only labels, so every
     ''' builder must add its parameters in the same order as the markers in its SQL.
@@ -2649,13 +2649,13 @@ ExitPartCreate:
         Dim WorkOrderCommand As OdbcCommand = New OdbcCommand(WORKORDER_UPDATE_SQL, m_cn)
         Dim WorkOrderParameter As OdbcParameter
 
-        WorkOrderParameter = WorkOrderCommand.Parameters.Add("@SVMTHR", OdbcType.Decimal, 8, "SVMTHR")
+        WorkOrderParameter = WorkOrderCommand.Parameters.Add("@SVMTHR", OdbcType.Double, 8, "SVMTHR")
         WorkOrderParameter.Direction = ParameterDirection.Input
 
         WorkOrderParameter = WorkOrderCommand.Parameters.Add("@HRMII", OdbcType.Char, 1, "HRMII")
         WorkOrderParameter.Direction = ParameterDirection.Input
 
-        WorkOrderParameter = WorkOrderCommand.Parameters.Add("@SMUDA8", OdbcType.Decimal, 8, "SMUDA8")
+        WorkOrderParameter = WorkOrderCommand.Parameters.Add("@SMUDA8", OdbcType.Double, 8, "SMUDA8")
         WorkOrderParameter.Direction = ParameterDirection.Input
 
         WorkOrderParameter = WorkOrderCommand.Parameters.Add("@WONO", OdbcType.Char, 10, "WONO")
@@ -2668,7 +2668,7 @@ ExitPartCreate:
         Const WORKORDER_UPDATE_SQL As String = "UPDATE WOPHDRS0 SET NONOTE = ? WHERE WONO=?"
         Dim WorkOrderCommand As OdbcCommand = New OdbcCommand(WORKORDER_UPDATE_SQL, m_cn)
 
-        WorkOrderCommand.Parameters.Add("@NONOTE", OdbcType.Decimal, 2, "NONOTE")
+        WorkOrderCommand.Parameters.Add("@NONOTE", OdbcType.Double, 2, "NONOTE")
 
         WorkOrderCommand.Parameters.Add("@WONO", OdbcType.Char, 10, "WONO")
 
@@ -2725,7 +2725,7 @@ ExitPartCreate:
         Const SEGMENTNOTES_UPDATE_SQL As String = "UPDATE WOPSEGS0 SET NONOTE = ? WHERE WONO=? AND WOSGNO=?"
         Dim SgeNotComm As OdbcCommand = New OdbcCommand(SEGMENTNOTES_UPDATE_SQL, m_cn)
 
-        SgeNotComm.Parameters.Add("@NONOTE", OdbcType.Decimal, 2, "NONOTE")
+        SgeNotComm.Parameters.Add("@NONOTE", OdbcType.Double, 2, "NONOTE")
         SgeNotComm.Parameters.Add("@WONO", OdbcType.Char, 10, "WONO")
         SgeNotComm.Parameters.Add("@WOSGNO", OdbcType.Char, 2, "WOSGNO")
 
@@ -2772,7 +2772,7 @@ ExitPartCreate:
         Const OPERATIONNOTES_UPDATE_SQL As String = "UPDATE WOPOPER0 SET NONOTE = ? WHERE WONO=? AND WOSGNO=? AND WOOPNO=?"
         Dim OpeNotComm As OdbcCommand = New OdbcCommand(OPERATIONNOTES_UPDATE_SQL, m_cn)
 
-        OpeNotComm.Parameters.Add("@NONOTE", OdbcType.Decimal, 2, "NONOTE")
+        OpeNotComm.Parameters.Add("@NONOTE", OdbcType.Double, 2, "NONOTE")
         OpeNotComm.Parameters.Add("@WONO", OdbcType.Char, 10, "WONO")
         OpeNotComm.Parameters.Add("@WOSGNO", OdbcType.Char, 2, "WOSGNO")
         OpeNotComm.Parameters.Add("@WOOPNO", OdbcType.Char, 2, "WOOPNO")
@@ -2787,19 +2787,19 @@ ExitPartCreate:
         LabCommand.Parameters.Add("@LABSEG", OdbcType.Char, 2, "LABSEG")
         LabCommand.Parameters.Add("@LABOP", OdbcType.Char, 3, "LABOP")
         LabCommand.Parameters.Add("@LABCC", OdbcType.Char, 3, "LABCC")
-        LabCommand.Parameters.Add("@LABSEQ", OdbcType.Decimal, 5, "LABSEQ")
+        LabCommand.Parameters.Add("@LABSEQ", OdbcType.Double, 5, "LABSEQ")
         LabCommand.Parameters.Add("@LABEMP", OdbcType.Char, 4, "LABEMP")
         LabCommand.Parameters.Add("@LABBAD", OdbcType.Char, 4, "LABBAD")
         LabCommand.Parameters.Add("@LABBRN", OdbcType.Char, 9, "LABBRN")
         LabCommand.Parameters.Add("@LABAGP", OdbcType.Char, 4, "LABAGP")
         LabCommand.Parameters.Add("@LABSHF", OdbcType.Char, 1, "LABSHF")
         LabCommand.Parameters.Add("@LABOTI", OdbcType.Char, 1, "LABOTI")
-        LabCommand.Parameters.Add("@LABDA8", OdbcType.Decimal, 8, "LABDA8")
-        LabCommand.Parameters.Add("@LABST", OdbcType.Decimal, 5, "LABST")
-        LabCommand.Parameters.Add("@LABSTP", OdbcType.Decimal, 5, "LABSTP")
-        LabCommand.Parameters.Add("@LABELT", OdbcType.Decimal, 5, "LABELT")
-        LabCommand.Parameters.Add("@LABRS", OdbcType.Decimal, 5, "LABRS")
-        LabCommand.Parameters.Add("@LABRSP", OdbcType.Decimal, 5, "LABRSP")
+        LabCommand.Parameters.Add("@LABDA8", OdbcType.Double, 8, "LABDA8")
+        LabCommand.Parameters.Add("@LABST", OdbcType.Double, 5, "LABST")
+        LabCommand.Parameters.Add("@LABSTP", OdbcType.Double, 5, "LABSTP")
+        LabCommand.Parameters.Add("@LABELT", OdbcType.Double, 5, "LABELT")
+        LabCommand.Parameters.Add("@LABRS", OdbcType.Double, 5, "LABRS")
+        LabCommand.Parameters.Add("@LABRSP", OdbcType.Double, 5, "LABRSP")
         LabCommand.Parameters.Add("@LABCLK", OdbcType.Char, 6, "LABCLK")
         LabCommand.Parameters.Add("@LBCHGI", OdbcType.Char, 1, "LBCHGI")
         LabCommand.Parameters.Add("@EMPRNR", OdbcType.Char, 1, "EMPRNR")
@@ -2904,12 +2904,12 @@ ExitPartCreate:
 
         SimsParameter = SimsCommand.Parameters.Add("@EPIDNO", OdbcType.Char, 4, "EPIDNO")
         SimsParameter.Direction = ParameterDirection.Input
-        SimsParameter = SimsCommand.Parameters.Add("@PIPDHR", OdbcType.Decimal, 7, "PIPDHR")
+        SimsParameter = SimsCommand.Parameters.Add("@PIPDHR", OdbcType.Double, 7, "PIPDHR")
         SimsParameter.Direction = ParameterDirection.Input
-        SimsParameter = SimsCommand.Parameters.Add("@PIPDMI", OdbcType.Decimal, 7, "PIPDMI")
+        SimsParameter = SimsCommand.Parameters.Add("@PIPDMI", OdbcType.Double, 7, "PIPDMI")
         SimsParameter.Direction = ParameterDirection.Input
 
-        SimsParameter = SimsCommand.Parameters.Add("@DOCDT8", OdbcType.Decimal, 8, "DOCDT8")
+        SimsParameter = SimsCommand.Parameters.Add("@DOCDT8", OdbcType.Double, 8, "DOCDT8")
         SimsParameter.Direction = ParameterDirection.Input
         SimsParameter = SimsCommand.Parameters.Add("@RPTYP", OdbcType.Char, 1, "RPTYP")
         SimsParameter.Direction = ParameterDirection.Input
@@ -2918,7 +2918,7 @@ ExitPartCreate:
         SimsParameter = SimsCommand.Parameters.Add("@DS18", OdbcType.Char, 18, "DS18")
         SimsParameter.Direction = ParameterDirection.Input
 
-        SimsParameter = SimsCommand.Parameters.Add("@QTY4", OdbcType.Decimal, 5, "QTY4")
+        SimsParameter = SimsCommand.Parameters.Add("@QTY4", OdbcType.Double, 5, "QTY4")
         SimsParameter.Direction = ParameterDirection.Input
         SimsParameter = SimsCommand.Parameters.Add("@PPDC", OdbcType.Char, 2, "PPDC")
         SimsParameter.Direction = ParameterDirection.Input
@@ -2929,7 +2929,7 @@ ExitPartCreate:
 
         SimsParameter = SimsCommand.Parameters.Add("@CMNT", OdbcType.Char, 20, "CMNT")
         SimsParameter.Direction = ParameterDirection.Input
-        SimsParameter = SimsCommand.Parameters.Add("@LSMN8", OdbcType.Decimal, 8, "LSMN8")
+        SimsParameter = SimsCommand.Parameters.Add("@LSMN8", OdbcType.Double, 8, "LSMN8")
         SimsParameter.Direction = ParameterDirection.Input
         SimsParameter = SimsCommand.Parameters.Add("@PCSSUI", OdbcType.Char, 1, "PCSSUI")
         SimsParameter.Direction = ParameterDirection.Input
@@ -2962,9 +2962,9 @@ ExitPartCreate:
         MiscParameter.Direction = ParameterDirection.Input
         MiscParameter = MiscCommand.Parameters.Add("@CGCD", OdbcType.Char, 3, "CGCD")
         MiscParameter.Direction = ParameterDirection.Input
-        MiscParameter = MiscCommand.Parameters.Add("@SQNO1", OdbcType.Decimal, 3, "SQNO1")
+        MiscParameter = MiscCommand.Parameters.Add("@SQNO1", OdbcType.Double, 3, "SQNO1")
         MiscParameter.Direction = ParameterDirection.Input
-        MiscParameter = MiscCommand.Parameters.Add("@UNCS", OdbcType.Decimal, 7, "UNCS")
+        MiscParameter = MiscCommand.Parameters.Add("@UNCS", OdbcType.Double, 7, "UNCS")
         MiscParameter.Direction = ParameterDirection.Input
         MiscParameter = MiscCommand.Parameters.Add("@PROVI", OdbcType.Char, 1, "PROVI")
         MiscParameter.Direction = ParameterDirection.Input
@@ -2984,9 +2984,9 @@ ExitPartCreate:
         MiscParameter.Direction = ParameterDirection.Input
         MiscParameter = MiscCommand.Parameters.Add("@TRXCD", OdbcType.Char, 2, "TRXCD")
         MiscParameter.Direction = ParameterDirection.Input
-        MiscParameter = MiscCommand.Parameters.Add("@DOCDT8", OdbcType.Decimal, 8, "DOCDT8")
+        MiscParameter = MiscCommand.Parameters.Add("@DOCDT8", OdbcType.Double, 8, "DOCDT8")
         MiscParameter.Direction = ParameterDirection.Input
-        MiscParameter = MiscCommand.Parameters.Add("@LSMN8", OdbcType.Decimal, 8, "LSMN8")
+        MiscParameter = MiscCommand.Parameters.Add("@LSMN8", OdbcType.Double, 8, "LSMN8")
         MiscParameter.Direction = ParameterDirection.Input
         MiscCommand.Transaction = m_Trans
         Return MiscCommand

@@ -38,8 +38,7 @@ Public Class UploadController
 
     ' CancelUpload - Cancels the upload process
     Public Sub CancelUpload()
-
-
+        m_DBS.CancelUpload()
     End Sub
 
     ' Upload - Uploads the ServiceReport passed as a parameters

@@ -569,9 +569,9 @@ Public Class UploadOptions
             If (nodeValue.Length <> 0) Then Me.m_IsDebug = Convert.ToBoolean(nodeValue)
             'Setting - Sticky path
             nodeValue = document.SelectSingleNode("//STICKYPATH").InnerText.Trim
-            ' Paths, the DSN and the user ID are upper-cased on load. The culture and download
-            ' location below are kept as written.
-            If (nodeValue.Length <> 0) Then Me.m_StickyPath = nodeValue.ToUpper
+            ' The DSN and the user ID are upper-cased on load. Paths, the culture and the download
+            ' location are kept as written (file names are case-sensitive on some systems).
+            If (nodeValue.Length <> 0) Then Me.m_StickyPath = nodeValue
             'Setting - DSN
             nodeValue = document.SelectSingleNode("//DSN").InnerText.Trim
             If (nodeValue.Length <> 0) Then Me.m_DSN = nodeValue.ToUpper
@@ -617,7 +617,7 @@ Public Class UploadOptions
             If (nodeValue.Length <> 0) Then Me.m_MoveServiceReport = Convert.ToBoolean(nodeValue)
             'Setting - Move Report Location
             nodeValue = document.SelectSingleNode("//MOVELOCATION").InnerText.Trim
-            If (nodeValue.Length <> 0) Then Me.m_MoveServiceReportLocation = nodeValue.ToUpper
+            If (nodeValue.Length <> 0) Then Me.m_MoveServiceReportLocation = nodeValue
             'Setting - UserName
             nodeValue = document.SelectSingleNode("//USERID").InnerText.Trim
             If (nodeValue.Length <> 0) Then Me.m_UserName = nodeValue.ToUpper
@@ -626,7 +626,7 @@ Public Class UploadOptions
             If (nodeValue.Length <> 0) Then Me.m_EnableDefaultReportLocation = Convert.ToBoolean(nodeValue)
             'Setting Default Report Location
             nodeValue = document.SelectSingleNode("//DEFAULTREPORTLOCATION").InnerText.Trim
-            If (nodeValue.Length <> 0) Then Me.m_DefaultReportLocation = nodeValue.ToUpper
+            If (nodeValue.Length <> 0) Then Me.m_DefaultReportLocation = nodeValue
             'Setting - Window State
             nodeValue = document.SelectSingleNode("//WINDOWSTATE").InnerText.Trim
             If (nodeValue.Length <> 0) Then Me.m_WindowState = CType(Convert.ToInt16(nodeValue), Windows.Forms.FormWindowState)

@@ -181,7 +181,7 @@ Module modParseText
     Public Function GetCommonApplicationDataPath() As String
         Try
             Dim sCommonApplicationDataPath As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-            sCommonApplicationDataPath = sCommonApplicationDataPath + "\Northwind\SIMS DBS Upload Utility"
+            sCommonApplicationDataPath = sCommonApplicationDataPath + "\Bellatec\SIMS DBS Upload Utility"
             ' The folder is created on first use.
             If Not System.IO.Directory.Exists(sCommonApplicationDataPath) Then
                 System.IO.Directory.CreateDirectory(sCommonApplicationDataPath)

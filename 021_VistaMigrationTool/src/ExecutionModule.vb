@@ -224,8 +224,8 @@ Module ExecutionModule
             ClientSettings.Save(ExecutionModule.ClientSettingsFilePath)
         ElseIf MigrationError Then
             ' file doesn't exist but create a migration error file if there was a migration error. 
-            Dim filePathSegment() As String = Split(ClientSettingsFilePath, "\")
-            ' Strips the last backslash-separated segment and keeps the trailing backslash.
+            Dim filePathSegment() As String = Split(ClientSettingsFilePath, Path.DirectorySeparatorChar)
+            ' Strips the last path segment and keeps the trailing separator.
             ' "C:\X\ClientSettings.xml" gives "C:\X\".
             Dim filePath As String = Left(ClientSettingsFilePath, Len(ClientSettingsFilePath) - Len(filePathSegment(filePathSegment.Length - 1)))
             If Not System.IO.Directory.Exists(filePath) Then
@@ -347,7 +347,7 @@ Module ExecutionModule
                             Dim rpPath = args(count)
                             ' path for reports and the ZIP archive
                             If Not System.IO.Directory.Exists(rpPath) Then
-                                Dim filePathSegment() As String = Split(rpPath, "\")
+                                Dim filePathSegment() As String = Split(rpPath, Path.DirectorySeparatorChar)
                                 Dim filePath As String = Left(rpPath, Len(rpPath) - Len(filePathSegment(filePathSegment.Length - 1)))
                                 If Not System.IO.Directory.Exists(filePath) Then
                                     System.IO.Directory.CreateDirectory(filePath)
@@ -360,6 +360,8 @@ Module ExecutionModule
                         Else
                             doUsage = True
                         End If
+                    Case "-o"
+                        ExecutionModule.OverwriteExistingFiles = True
                     Case Else
                         doUsage = True
                 End Select
@@ -442,6 +444,7 @@ Module ExecutionModule
         Dim regKey As Microsoft.Win32.RegistryKey
         regKey = Microsoft.Win32.Registry.ClassesRoot
         Try
+            hive = hive.TrimStart("\"c)
             Select Case root
                 Case "HKEY_LOCAL_MACHINE"
                     regKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(hive, False)

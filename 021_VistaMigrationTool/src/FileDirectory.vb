@@ -158,6 +158,9 @@ Public Class FileDirectory
                 DestinationFolder = DestinationFolder.Replace("_DEBRAND_APP_DIR_PATH_", ApplicationClientPath)
             End If
         End If
+        ' The rules are written with "\"; on other systems the folders take their own separator.
+        SourceFolder = SourceFolder.Replace("\"c, Path.DirectorySeparatorChar)
+        DestinationFolder = DestinationFolder.Replace("\"c, Path.DirectorySeparatorChar)
 
         If lineArray.Length > 2 Then
             'check for filter

@@ -61,13 +61,13 @@ Public Class FileInfo
     End Property
 
     ''' <summary>
-    ''' Returns the last segment after "\", e.g. "C:\Data\a.xml" gives "a.xml"; a path ending in "\"
-    ''' gives "".
+    ''' Returns the last segment after the path separator, e.g. "C:\Data\a.xml" gives "a.xml"; a
+    ''' path ending in the separator gives "".
     ''' </summary>
     Public ReadOnly Property ShortName() As String
         Get
             If fPath <> "" Then
-                Dim x() As String = Split(fPath, "\")
+                Dim x() As String = Split(fPath, System.IO.Path.DirectorySeparatorChar)
                 Return x(x.Length - 1)
             Else
                 Return ""

@@ -161,6 +161,7 @@ Public Class HTMLReport
     End Sub
 
     Private Function ElapsedTime() As String
+        If currentlyLogging Then endTime = GetCurrentMS()
         Dim intRun As Integer = endTime - startTime
         ' Example: a run of 1500 ms shows as "1.5 s", and 999 shows as "999 ms".
         If intRun > 999 Then

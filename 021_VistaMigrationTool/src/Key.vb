@@ -252,7 +252,7 @@ Public Class Key
             If Me.KeyHive = "SOFTWARE\Bellatec Inc.\Communication Adapter II" Then
                 Me.ShortXMLDirectory = "CommunicationAdapterII"
             Else
-                Me.ShortXMLDirectory = noSpaces(_set(1))
+                Me.ShortXMLDirectory = KeyList.noSpaces(_set(1))
             End If
         End If
         If field_count > 2 Then Me.Name = _set(2)

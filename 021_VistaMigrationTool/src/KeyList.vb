@@ -42,7 +42,7 @@ Public Class KeyList
                 GenerateXML(CommonSettingsFilePath, CommonSettingsTitle, Key.xml_target.Common_Settings, progress)
             Else
                 If OverwriteExistingFiles Then
-                    If File.Exists(CommonSettingsFilePath) Then
+                    If Not File.Exists(CommonSettingsFilePath) Then
                         report.AddToLog("XML file Found Not Overwriting " & htmlLink(CommonSettingsFilePath, CommonSettingsFilePath) & ".")
                     Else
                         report.AddToLog("Overwriting XML file " & htmlLink(CommonSettingsFilePath, CommonSettingsFilePath) & ".")
@@ -69,7 +69,7 @@ Public Class KeyList
                     GenerateXML(ClientSettingsFilePath, ClientSettingsTitle, Key.xml_target.Client_Settings, progress)
                 Else
                     If OverwriteExistingFiles Then
-                        If File.Exists(ClientSettingsFilePath) Then
+                        If Not File.Exists(ClientSettingsFilePath) Then
                             report.AddToLog("XML file Found Not Overwriting " & htmlLink(ClientSettingsFilePath, ClientSettingsFilePath) & ".")
                         Else
                             report.AddToLog("Overwriting XML file " & htmlLink(ClientSettingsFilePath, ClientSettingsFilePath) & ".")
@@ -211,8 +211,8 @@ Public Class KeyList
         settings.IndentChars = (ControlChars.Tab)
         settings.ConformanceLevel = ConformanceLevel.Auto
         'make sure the output directory exists
-        parts = Split(fpath, "\")
-        ' Strips the last "\" segment and keeps the trailing backslash: "C:\Data\App\Common.xml"
+        parts = Split(fpath, Path.DirectorySeparatorChar)
+        ' Strips the last path segment and keeps the trailing separator: "C:\Data\App\Common.xml"
         ' gives "C:\Data\App\".
         fdir = Left(fpath, Len(fpath) - Len(parts(parts.Length - 1)))
         If Not Directory.Exists(fdir) Then Directory.CreateDirectory(fdir)
@@ -428,7 +428,7 @@ Public Class KeyList
             Dim thisKeySection As String = tempKey.KeyHive & "\" & tempSection
             ' Expansion always reads HKEY_LOCAL_MACHINE, whatever KeyRoot holds. A missing section
             ' adds no entries.
-            Dim tempThisSubKey As RegistryKey = Registry.LocalMachine.OpenSubKey(thisKeySection, False)
+            Dim tempThisSubKey As RegistryKey = Registry.LocalMachine.OpenSubKey(thisKeySection.TrimStart("\"c), False)
             If Not tempThisSubKey Is Nothing Then
                 Dim tempStringArray() As String = tempThisSubKey.GetValueNames
                 For j As Integer = 0 To tempStringArray.Length - 1
