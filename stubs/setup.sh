@@ -118,3 +118,41 @@ regval 'SOFTWARE\Offboard Information Products\Common' Language en-US
 regval 'SOFTWARE\Offboard Information Products\Common' ComPortNum 3
 regval 'SOFTWARE\Offboard Information Products\Common' ComAdaptType CA2
 regval 'SOFTWARE\Offboard Information Products\Comet' DataDirectory "/Program Files/Offboard Information Products/Comet/Data"
+
+# 022 SellaDor (log-sending wizard): what the outside Component Logger program leaves: its registry value
+# HKLM SOFTWARE\Offboard Information Products\Component Logger\Path (the log folder) and a few ECM flash
+# logs (*.olf: message type in columns 3-4; type 02 "Label: value" ECM lines after a 20-character prefix,
+# 03 closes an ECM block, 04 is a critical error). Uses regval from stubs/setup.sh.
+cl_logs="/usr/share/Bellatec/Component Logger"
+mkdir -p "$cl_logs"
+regval 'SOFTWARE\Offboard Information Products\Component Logger' Path "$cl_logs"
+olf() { printf '  %s  10:15:%02d.000  %s\r\n' "$@"; }
+{ olf 00 0 'Component Logger log started'
+  olf 02 1 'Engine Control Module'
+  olf 02 1 'ECM UID: 0x00A1'
+  olf 02 1 'Software Group Part Number: 123-4567-00'
+  olf 02 1 'Engine Serial Number: ENG12345'
+  olf 02 1 'Device ID: 0x00'
+  olf 02 1 'ECM Serial Number: 1234ABCD'
+  olf 02 1 'Product ID: C15'
+  olf 03 2 'Flash started'
+  olf 02 3 'Transmission Control Module'
+  olf 02 3 'Personality Module Part Number: 765-4321-01 [corrupt]'
+  olf 02 3 'Device ID: 0x03'
+  olf 02 3 'ECM Serial Number: 9876ZYXW'
+  olf 02 3 'Product ID: CX31'
+  olf 03 4 'Flash complete'
+} > "$cl_logs/CL_FlashOK.olf"
+{ olf 00 0 'Component Logger log started'
+  olf 02 1 'Engine Control Module'
+  olf 02 1 'Software Group Part Number: 222-3333-00'
+  olf 02 1 'Device ID: 0x00'
+  olf 02 1 'ECM Serial Number: 5555EEEE'
+  olf 03 2 'Flash started'
+  olf 04 3 'Flash failed: ECM did not respond'
+} > "$cl_logs/CL_FlashFailed.olf"
+{ olf 00 0 'Component Logger log started'
+  olf 03 1 'Connection complete'
+} > "$cl_logs/CL_Old.olf"
+touch -d '30 days ago' "$cl_logs/CL_Old.olf"
+chmod -R a+rwX "$cl_logs"

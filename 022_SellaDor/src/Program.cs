@@ -85,7 +85,7 @@ namespace SellaDor
             // Skips this process itself. Forward slashes are turned into backslashes so the path
             // matches the form Windows uses for module file names.
             if (!process.Id.Equals(current.Id))
-               if (Assembly.GetExecutingAssembly().Location.Replace("/", @"\") == current.MainModule.FileName)
+               if (Assembly.GetExecutingAssembly().Location.Replace("/", @"\") == process.MainModule.FileName)
                   return process;
          }
          return null;
@@ -123,6 +123,12 @@ namespace SellaDor
                 Thread.CurrentThread.CurrentCulture = ci;
                 Thread.CurrentThread.CurrentUICulture = ci;
             }
+            else if (m_Language == "KRJ" || m_Language == "KRK")
+            {
+                CultureInfo ci = CultureInfo.CreateSpecificCulture("ko-KR");
+                Thread.CurrentThread.CurrentCulture = ci;
+                Thread.CurrentThread.CurrentUICulture = ci;
+            }
             else
             {
                 // Remove the 3rd character, and set the language. For example:
@@ -157,7 +163,9 @@ namespace SellaDor
         public static void HandleRunningInstance(Process instance)
         {
             // SW_SHOWNORMAL restores the window if it is minimized before it is brought to the
-            // front.
+            // front. user32 exists on Windows only.
+            if (Environment.OSVersion.Platform != PlatformID.Win32NT)
+                return;
             ShowWindow(instance.MainWindowHandle, SW_SHOWNORMAL);
             SetForegroundWindow(instance.MainWindowHandle);
         }

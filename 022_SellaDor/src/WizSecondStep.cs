@@ -105,8 +105,8 @@ namespace SellaDor
             // access to HKLM; without it the constructor throws.
             regKey              = regKey.CreateSubKey(OIPLOGFILESREGISTRYPATH);
             // A missing Path value makes GetValue return null and ToString throw. The added
-            // backslash lets file names be appended directly to build full paths.
-            m_BRIDEMEXLogFilesPath   = regKey.GetValue(OIPLOGFILESREGISTRYKEY).ToString() + "\\";
+            // separator lets file names be appended directly to build full paths.
+            m_BRIDEMEXLogFilesPath   = regKey.GetValue(OIPLOGFILESREGISTRYKEY).ToString() + Path.DirectorySeparatorChar;
 
             m_RM = new System.Resources.ResourceManager("SellaDor.Properties.Resources", this.GetType().Assembly);
        
@@ -421,7 +421,7 @@ namespace SellaDor
         }
 
         /// <summary>
-        /// Includes the trailing backslash added in the constructor.
+        /// Includes the trailing separator added in the constructor.
         /// </summary>
         public String BRIDEMEXLogFilePath
         {
