@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Threading;
-using MELVAVELPlugin.Views.Interfaces;
+using ECMPlugin.Views.Interfaces;
 
 namespace Common
 {
@@ -12,7 +12,7 @@ namespace Common
         /// </summary>
         private const int m_QueueHandle = (int)Handles.QueueHandle;
         private const int m_ShutDownHandle = (int)Handles.ShutDownHandle;
-        private Queue<MELVAVELPlugin.Views.Interfaces.IDataLinkMessageV1> m_WriteQueue;
+        private Queue<ECMPlugin.Views.Interfaces.IDataLinkMessageV1> m_WriteQueue;
         /// <summary>
         /// Neither semaphore has a meaningful cap. One queue count is released per message; the
         /// shutdown count is released once per ShutDown call.
@@ -24,7 +24,7 @@ namespace Common
             m_WriteQueue = new Queue<IDataLinkMessageV1>();
         }
 
-        public void Enqueue(MELVAVELPlugin.Views.Interfaces.IDataLinkMessageV1 NewMessage)
+        public void Enqueue(ECMPlugin.Views.Interfaces.IDataLinkMessageV1 NewMessage)
         {
             // The message is queued before Release, so a waiter woken by the semaphore always
             // finds it. Queue itself has no locking.

@@ -1,5 +1,5 @@
 using System;
-using MELVAVELPlugin.Views.Interfaces;
+using ECMPlugin.Views.Interfaces;
 
 namespace DataLink
 {

@@ -10,7 +10,7 @@ namespace ECM
 {
     public class CTormeNex : IDisposable
     {
-        private ECM.Plugins.CPluginManager m_PluginManager;
+        private MELVAVEL.Plugins.CPluginManager m_PluginManager;
         private DataLink.CCommAdapterWrapper m_Comm;
         private ECMPlugin.VersionedData.CPluginDatabaseV1 m_DataManager;
         private ECMPlugin.VersionedData.CSettingsV1 m_Settings;
@@ -25,7 +25,7 @@ namespace ECM
             m_DataManager = DataManager;
             m_Settings = Settings;
             m_Comm = new DataLink.CCommAdapterWrapper();
-            m_PluginManager = new Plugins.CPluginManager(m_DataManager, m_Settings, m_Comm , PFactory);
+            m_PluginManager = new MELVAVEL.Plugins.CPluginManager(m_DataManager, m_Settings, m_Comm , PFactory);
         }
 
         /// <summary>
@@ -154,7 +154,7 @@ namespace ECM
             get { return m_DataManager; }
         }
         
-        public ECM.Plugins.CPluginManager PluginManager
+        public MELVAVEL.Plugins.CPluginManager PluginManager
         {
             get { return m_PluginManager; }
         }

@@ -1,12 +1,12 @@
 using System;
 using System.Collections.Generic;
 using Common.Messaging;
-using MELVAVELPlugin.Views;
-using MELVAVELPlugin.Views.Enums;
-using MELVAVELPlugin.Views.Interfaces;
-using MELVAVELPlugin.Adapters.Loader;
-using MELVAVELPlugin.Adapters;
-using MELVAVELPlugin.VersionedData;
+using ECMPlugin.Views;
+using ECMPlugin.Views.Enums;
+using ECMPlugin.Views.Interfaces;
+using ECMPlugin.Adapters.Loader;
+using ECMPlugin.Adapters;
+using ECMPlugin.VersionedData;
 using Common.Logging;
 
 
@@ -236,7 +236,7 @@ namespace MELVAVEL.Plugins
                 }
                 catch (Exception ex)
                 {
-                    log.LogException(ex);
+                    log.LogException(ex, LogMessageType.UnhandledException);
                 }
             }
         }
@@ -331,7 +331,7 @@ namespace MELVAVEL.Plugins
                         }
                         catch (Exception ex)
                         {
-                            log.LogException(ex);
+                            log.LogException(ex, LogMessageType.UnhandledException);
                         }
                         //if this plugin has set the instructions to stop processing the message, stop processing it here and continue the loop outside the foreach
                         if (MessageInstructions == MessageProcessingInstructions.StopProcessingThisMessage)

@@ -29,6 +29,8 @@ namespace ECMPlugin.Adapters.Loader
 
         //for sending messages from a thread to instantiate a plugin
         object m_locker = new object();
+        // Set by the loading thread once it holds m_locker, so no plugin domain is created before the adapters exist.
+        AutoResetEvent m_LockTaken = new AutoResetEvent(false);
 
         //variables
         public delegate IPluginV1 AdapterCreator(object Plugin);
@@ -78,6 +80,8 @@ namespace ECMPlugin.Adapters.Loader
             /// as the plugin domain lives.
             /// </summary>
             public override object InitializeLifetimeService(){ return null; }
+            // Created in the plugin's domain, before the creator delegate is passed in.
+            public RemotePluginCreator() { AppDomain.CurrentDomain.AssemblyResolve += MyResolveEventHandler; }
             public IPluginV1 Invoke(AdapterCreator RemoteAdapterCreator, String PluginName, String PluginPath)
             {
                 // Runs inside the plugin's domain, so the plugin assembly is loaded there and not
@@ -99,7 +103,9 @@ namespace ECMPlugin.Adapters.Loader
             if (args.Name.Contains(","))
             {
                 FilenameToOpen = args.Name.Substring(0, args.Name.IndexOf(",")) + ".dll";
-                myAssembly = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.SetupInformation.PrivateBinPath, FilenameToOpen));
+                // The emitted PluginCreator.dll lies in the domain's dynamic directory, which Mono does not probe.
+                String DynamicFile = Path.Combine(AppDomain.CurrentDomain.DynamicDirectory ?? String.Empty, FilenameToOpen);
+                myAssembly = Assembly.LoadFrom(File.Exists(DynamicFile) ? DynamicFile : Path.Combine(AppDomain.CurrentDomain.SetupInformation.PrivateBinPath, FilenameToOpen));
             }
             return myAssembly;
         }
@@ -351,6 +357,7 @@ namespace ECMPlugin.Adapters.Loader
             // while the creator assembly and App.config are still being written.
             lock (ThisPluginFactory.m_locker)
             {
+                ThisPluginFactory.m_LockTaken.Set();
                 XmlDocument NewConfigDocument = new XmlDocument();
 
                 //If this was in a constructor, construction would fail since the object has not yet been marshaled.  Reserialize the object by re-executing in another function.
@@ -369,7 +376,8 @@ namespace ECMPlugin.Adapters.Loader
                     // PluginPath + PluginName. A plugin that is already registered is skipped.
                     UniqueID = (ThisPlugin.PluginPath + ThisPlugin.PluginName).GetHashCode();
 
-                    if (!ThisPluginFactory.m_AllPlugins.ContainsKey(UniqueID))
+                    // A plugin whose assembly is not installed is left out like one whose type is not found.
+                    if (!ThisPluginFactory.m_AllPlugins.ContainsKey(UniqueID) && File.Exists(Path.Combine(ThisPluginFactory.m_ExecutionPath, ThisPlugin.PluginPath)))
                     {
                         // PluginPath is taken as relative to ExecutionPath. If it is already
                         // absolute, Path.Combine returns it unchanged.
@@ -404,11 +412,12 @@ namespace ECMPlugin.Adapters.Loader
 
         public void LoadAllPlugins(List<IPluginDataV1> AllPlugins)
         {
-            // Loading happens on a separate thread and this call returns at once. Callers learn
-            // about completion only through m_locker, when they take it in
+            // Loading happens on a separate thread; this call returns once that thread holds m_locker.
+            // Callers learn about completion through m_locker, when they take it in
             // InitializeRemotePlugin(s).
             Thread NewThread = new Thread(new ParameterizedThreadStart(LoadPluginMessageThread));
             NewThread.Start(new KeyValuePair<PluginFactory, List<IPluginDataV1>>(this, AllPlugins));
+            m_LockTaken.WaitOne();
         }
       
         //Called by the plugin factory AppDomain to determine what type of plugin it derives from

@@ -1,0 +1,34 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Reflection;
+using ECM;
+using TrainerWrapper;
+
+/// <summary>
+/// For tests that drive the simulator through CComTrainer (also linked into the plug-in tests): a program folder as the
+/// training program has it, with every assembly of the test's output beside the program and the shipped simulator
+/// database script (plus any extra SQL) under Trainer/Data, and the running ECMs of a trainer.
+/// </summary>
+public static class SimulatorProgram
+{
+    public static string Create(string ExtraSQL)
+    {
+        string Directory = Path.Combine(Path.GetTempPath(), "SimulatorProgram-" + Guid.NewGuid().ToString("N"));
+        string Data = Path.Combine(Directory, "Trainer", "Data");
+
+        System.IO.Directory.CreateDirectory(Data);
+        foreach (string Assembly in System.IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll"))
+        {
+            File.Copy(Assembly, Path.Combine(Directory, Path.GetFileName(Assembly)));
+        }
+        File.WriteAllText(Path.Combine(Data, "ECMSimulatorDB.sql"),
+            File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Trainer", "Data", "ECMSimulatorDB.sql")) + "\n" + ExtraSQL);
+        return Directory;
+    }
+
+    public static List<CTormeNex> ECMs(CComTrainer Trainer)
+    {
+        return (List<CTormeNex>)typeof(CComTrainer).GetField("m_ECMs", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(Trainer);
+    }
+}
