@@ -156,3 +156,10 @@ olf() { printf '  %s  10:15:%02d.000  %s\r\n' "$@"; }
 } > "$cl_logs/CL_Old.olf"
 touch -d '30 days ago' "$cl_logs/CL_Old.olf"
 chmod -R a+rwX "$cl_logs"
+
+# 023 Pocket TA: the handheld's program folder \Program Files\Pocket TA\ (Registry.xml, language files,
+# ProductFamily.xml, Measurement.xml, family templates in TAE\, Help.htm). With MONO_IOMAP=all the
+# program's rooted paths land in "/Program Files/Pocket TA/". Run from the repository root.
+mkdir -p "/Program Files/Pocket TA"
+cp -r 023_TechnicalAnalysis/src/PocketTA/. "/Program Files/Pocket TA/"
+chmod -R a+rwX "/Program Files/Pocket TA"

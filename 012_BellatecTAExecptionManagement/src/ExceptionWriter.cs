@@ -1,4 +1,6 @@
 using System;
+using System.IO;
+using Microsoft.Win32;
 
 namespace Bellatec.TA.ExecptionManagement
 {
@@ -30,17 +32,35 @@ namespace Bellatec.TA.ExecptionManagement
         /// connection.
         /// </summary>
         public const string CONNECTION_STR = "Provider=Microsoft.Jet.OLEDB.4.0;User ID=Admin;Mode=Share Deny None;Data Source=";
+        // The TA program's install key (TechnicalAnalysis.TACommon.strTARegGen).
+        private const string TA_REG_KEY = @"SOFTWARE\Bellatec Inc.\STW\APP_0D\General";
 
         #endregion
 
         #region Methods
 
         /// <summary>
-        /// Calls return without writing anything, so no error is recorded in ErrorLog or a file.
+        /// Appends one line to TALOG_yyyyMMdd.log in the TA log folder (registry value Log_Location
+        /// of the TA key, else &lt;CommonApplicationData&gt;\Bellatec\TA\log). A failing write is ignored.
         /// ModuleID and MessageType take the numeric values of the module and error type enums.
         /// </summary>
         public static void WriteToLog(int ModuleID, int MessageType, string MethodName, string ErrorMessage)
         {
+            try
+            {
+                string logFolder = null;
+                using (RegistryKey key = Registry.LocalMachine.OpenSubKey(TA_REG_KEY))
+                    if (key != null) logFolder = Convert.ToString(key.GetValue("Log_Location"));
+                if (string.IsNullOrEmpty(logFolder))
+                    logFolder = Path.Combine(Path.Combine(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Bellatec"), "TA"), "log");
+                Directory.CreateDirectory(logFolder);
+                string line = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss") + " [" + ModuleID + "/" + MessageType + "] "
+                    + MethodName + WRITETOERRLOG_ERROR_TXT02 + ErrorMessage + Environment.NewLine;
+                File.AppendAllText(Path.Combine(logFolder, "TALOG_" + DateTime.Now.ToString("yyyyMMdd") + ".log"), line);
+            }
+            catch (Exception)
+            {
+            }
         }
 
         #endregion

@@ -617,10 +617,9 @@ namespace TechnicalAnalysis
                 // The test combo starts out bound to dtTestsData. After a save it is bound to
                 // dtTemporaryDaily, so the two tables must list tests in the same order for
                 // index-based lookups to agree.
-                this.cboTestsDescription.DataSource = TALaunch.dtTestsData;
-
 				//display member description for descrption combo box
                 this.cboTestsDescription.DisplayMember = "description";
+                this.cboTestsDescription.DataSource = TALaunch.dtTestsData;
 			}
 			catch(Exception err)
 			{

@@ -3,7 +3,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.Data;
 using Microsoft.WindowsCE.Forms;
-using TCPTALanguage;
 
 namespace TechnicalAnalysis
 {
@@ -695,8 +694,8 @@ namespace TechnicalAnalysis
 		{
 			try
 			{  
-				cboTestsDescription.DataSource = TALaunch.dtTestsData;
 				cboTestsDescription.DisplayMember = "description";
+				cboTestsDescription.DataSource = TALaunch.dtTestsData;
 			}
 			catch(Exception ex)
 			{

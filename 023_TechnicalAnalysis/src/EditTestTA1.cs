@@ -540,8 +540,8 @@ namespace TechnicalAnalysis
         {
             try
             {
-                this.cboTestsDescription.DataSource = TALaunch.dtTestsData;
                 this.cboTestsDescription.DisplayMember = "description";
+                this.cboTestsDescription.DataSource = TALaunch.dtTestsData;
             }
             catch (Exception exp)
             {

@@ -879,7 +879,6 @@ namespace TechnicalAnalysis
 			try
 			{
 				Cursor.Current = Cursors.WaitCursor;
-				System.Diagnostics.Debugger.Launch();
 				// Columns of dtTemporaryTA2 as used here: 0 status, 1 description, 2 type, 3
 				// units, 4 observation, 5 specification, 6 (+)Tol, 7 (-)Tol, 8 comments, 9 repair
 				// recommendation, 10 test id.
@@ -1541,8 +1540,8 @@ namespace TechnicalAnalysis
 		{
 			try
 			{
-				this.cboTestsDescription.DataSource = TALaunch.dtTestsData;
 				this.cboTestsDescription.DisplayMember = "description";
+				this.cboTestsDescription.DataSource = TALaunch.dtTestsData;
 			}
 			catch(Exception ex)
 			{

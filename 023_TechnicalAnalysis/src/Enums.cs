@@ -48,4 +48,40 @@ namespace TechnicalAnalysis
     {
         TACommon = 5001,
     }
+
+    /// <summary>
+    /// Inspection ids (position of the inspection in a template): TA1, TA2, Daily, PM.
+    /// </summary>
+    public enum InspectionType
+    {
+        FirstTime = 0,
+        Active = 1,
+        Advanced = 2,
+        Impactation = 3,
+    }
+
+    public enum InspectionId
+    {
+        StiffnessCheck = 3,
+    }
+
+    public enum Language
+    {
+        Undefined = 0,
+    }
+
+    // Column positions of TALaunch.dtTestsData and dtTemporaryPM.
+    public enum COL_TESTS
+    {
+        Description = 1,
+    }
+
+    public enum DataCol_TempPM
+    {
+        Status = 0,
+        Description = 1,
+        Comments = 2,
+        Repairrecommendation = 3,
+        Id = 4,
+    }
 }

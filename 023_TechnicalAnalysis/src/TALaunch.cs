@@ -1167,6 +1167,7 @@ namespace TechnicalAnalysis
 		/// <summary>
 		/// This is the default entry method for the TALaunch class. 
 		/// </summary>
+		[STAThread]
 		static void Main() 
 		{
 			//Creation of object for TALaunch and run its application
@@ -1952,24 +1953,12 @@ namespace TechnicalAnalysis
 			ipnlLaunch.Enabled=false;
 			blnMenuClicked=true;
 			ProcessInfo oProcInfo = new ProcessInfo();
-			// Launches the help contents as a separate process through the native CreateProcess in
-			// coredll, so the help window runs beside this form rather than as a modal dialog.
+			// Launches the help contents as a separate process through CreateProcess (coredll on the
+			// device), so the help window runs beside this form rather than as a modal dialog.
 			// blnMenuClicked is set first so the serial-number LostFocus check stays quiet while
 			// focus leaves the form.
-			CreateProcess(Literals.Constants.INTERNET_EXPLORER,Literals.Constants.PATH_CONTENTS,IntPtr.Zero,IntPtr.Zero, 0, 0, IntPtr.Zero, IntPtr.Zero, new byte[128], oProcInfo);			
+			WindowsCE.Coredll.CreateProcess(Literals.Constants.INTERNET_EXPLORER,Literals.Constants.PATH_CONTENTS,IntPtr.Zero,IntPtr.Zero, 0, 0, IntPtr.Zero, IntPtr.Zero, new byte[128], oProcInfo);			
 		}
-
-		[DllImport("coredll.Dll")]
-		private static extern int CreateProcess(	string strImageName, 
-			string strCmdLine, 
-			IntPtr pProcessAttributes, 
-			IntPtr pThreadAttributes, 
-			int bInheritsHandle, 
-			int dwCreationFlags, 
-			IntPtr pEnvironment, 
-			IntPtr pCurrentDir, 
-			byte[] bArray,	
-			ProcessInfo oProc);
 
 		/// <summary>
 		/// This method comes into picture when the inspection tree view control comes into focus. 
@@ -3286,11 +3275,11 @@ namespace TechnicalAnalysis
 				{
 					string[] strSplitedPath = new string[10];
 					char[] strSlash =  new char[1];
-					strSlash = @"\".ToCharArray();
+					strSlash = Path.DirectorySeparatorChar.ToString().ToCharArray();
 					strSplitedPath =  strLastSavePathExists.Split(strSlash[0]);
 					// The second-to-last path segment is the name of the folder that holds the
-					// last file. Example: "\My Documents\Jobs\a.ta" gives "Jobs". A path without a
-					// backslash gives index -1 and throws.
+					// last file. Example: "\My Documents\Jobs\a.ta" gives "Jobs". A path without a directory
+					// separator gives index -1 and throws.
 					oFileOpen.InitialDirectory = strSplitedPath[strSplitedPath.Length-2].ToString();
 				}
 				// Before opening another file, unsaved edits may be saved first. Cancel, either in
@@ -3415,7 +3404,7 @@ namespace TechnicalAnalysis
 					string[] strSplitedPath = new string[10];
 
 					char[] strSlash =  new char[1];
-					strSlash = @"\".ToCharArray();
+					strSlash = Path.DirectorySeparatorChar.ToString().ToCharArray();
 					strSplitedPath =  strLastSaveExists.Split(strSlash[0]);
 					SaveFileDialog.InitialDirectory = dsRegistryXML.Tables[0].Rows[0]["lastsavepath"].ToString();
 					if (strLastSavePath == string.Empty)
@@ -3651,7 +3640,7 @@ namespace TechnicalAnalysis
 				string strSavePath; 
 				string[] strSplittedPath = new string[10];
 				char[] strSlash = new char[1];
-				strSlash = @"\".ToCharArray();
+				strSlash = Path.DirectorySeparatorChar.ToString().ToCharArray();
 				if (dsRegistryXML.Tables[0].Rows[0]["lastsavepath"].ToString() == string.Empty)
 				{
 					oFileSave.InitialDirectory = strDefaultFileName;
