@@ -98,9 +98,10 @@ namespace SellaDor.Tests
             using (var w = new Wizard(Support, "help.chm", "KRK").Shown())
             {
                 Assert.Equal("Log File Sending Wizard", w.Do(() => w.Form.Text));
-                // Read in the program's own message loop (an Invoke runs with the caller's culture).
+                // Read on the program's own thread, without the test's culture flowing into the call.
                 string culture = null;
-                w.Do(() => { var t = new System.Windows.Forms.Timer { Interval = 1 }; t.Tick += delegate { t.Stop(); culture = Thread.CurrentThread.CurrentCulture.Name + " " + Thread.CurrentThread.CurrentUICulture.Name; }; t.Start(); });
+                using (ExecutionContext.SuppressFlow())
+                    w.Form.BeginInvoke(new Action(() => culture = Thread.CurrentThread.CurrentCulture.Name + " " + Thread.CurrentThread.CurrentUICulture.Name));
                 Assert.True(SpinWait.SpinUntil(() => culture != null, 30000));
                 Assert.Equal("ko-KR ko-KR", culture);
             }
