@@ -65,7 +65,7 @@ namespace ReadWriteManager
 			}
 			else if ( ATAMessage != null )
 			{
-				if ( ATAMessage.CommandCode == 0xF0 ) //VCI module configuration
+				if ( ATAMessage.CommandCode == ECMPlugin.Views.ATACommandCodes.CommandCodes.SEND_ID ) //VCI module configuration
 				{
 					CanProcessMessage = true;
 				}
@@ -86,7 +86,7 @@ namespace ReadWriteManager
 
 			bool SendATAResponse = false;
 			
-			if ( ATAMessage != null && ATAMessage.CommandCode == 0xF0 ) //VCI module configuration
+			if ( ATAMessage != null && ATAMessage.CommandCode == ECMPlugin.Views.ATACommandCodes.CommandCodes.SEND_ID ) //VCI module configuration
 			{
 				Manager<IPluginHostV1, ReadWritePluginManager>.ManagedObject.Response(MessageToProcess);
 			}

@@ -44,7 +44,7 @@ namespace ReadWriteManager
                 if (lPIDData.DefaultData || lPIDData.PIDData.Count == 0)
                     m_RealTimeClock = DateTime.Now.ToUniversalTime();
                 else                    
-                    m_RealTimeClock = DateTime.FromFileTimeUtc(lPIDData.PIDData.GetDWORD(0));
+                    m_RealTimeClock = DateTime.FromFileTimeUtc((long)lPIDData.PIDData.GetQWORD(0));
                 // Baseline for the first elapsed-time step. It must be set before the timer
                 // starts, or the first tick would add a wrong interval.
                 m_LastClockUpdate = DateTime.Now;
@@ -112,7 +112,7 @@ namespace ReadWriteManager
                     // stays one hour behind when the host reaches 09:00.
                     m_RealTimeClock = m_RealTimeClock.Add(lCurrentClockUpdate - m_LastClockUpdate);
                     m_LastClockUpdate = lCurrentClockUpdate;
-                    lDataStream.AddRange(CConversions.UInt64ToList((ulong)m_RealTimeClock.ToFileTime(), true));
+                    lDataStream.AddRange(CConversions.UInt64ToList((ulong)m_RealTimeClock.ToFileTimeUtc(), true));
                     Manager<IPluginDatabaseInterfaceV1, ReadWritePluginManager>.ManagedObject.SetPIDValue(m_DataLink, PluginDatabaseConstants.Name.CURRENTREALTIMECLOCK, lDataStream, false);
                     break;
             }
@@ -134,7 +134,7 @@ namespace ReadWriteManager
                     Manager<IPluginHostV1, ReadWritePluginManager>.ManagedObject.Response(MessageData.Message);
                     // The response has already been sent, so processing for this message stops
                     // here.
-                    MessageData.Instructions = MessageProcessingInstructions.Abort |  MessageProcessingInstructions.ReadFinished;
+                    MessageData.Instructions = MessageProcessingInstructions.StopProcessingThisMessage;
                 }
             }
             else

@@ -522,7 +522,7 @@ namespace ReadWriteManager
 
                 // 0xEE00 is the J1939 address-claimed PGN. It is answered with the name built from
                 // the device ID.
-                if (J1939Message.PGN == 0xEE00)
+                if (J1939Message.PGN == PGN.J1939_PGN_NAME)
                 {
                     List<byte> JAddress = HelperFunctions.CreateJ1939Address(Manager<ISettingsV1, ReadWritePluginManager>.ManagedObject.DeviceID, ECMAddress);
 

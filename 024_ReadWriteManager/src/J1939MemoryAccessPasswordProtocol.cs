@@ -23,7 +23,9 @@ namespace ReadWriteManager
 		public override bool Start()
 		{
 			// Skips the DM14 handling in the base Start, because this state is created from a DM16
-			// with no stored request.
+			// with no stored request. The password manager is started here, as it loads the passwords
+			// the second one is checked against.
+			m_PasswordManager.Start();
 			return StartBase();
 		}
 

@@ -146,8 +146,11 @@ namespace ReadWriteManager
 						}
 					}
 					// The completed status is sent even when the DM16 held one byte or less and
-					// nothing was written.
-					SendMapResponseMessage(J1939Message, "0019FFFFFFFF0000");
+					// nothing was written. It goes out on a copy, so the written data stays in the
+					// message for the password state.
+					IDataLinkMessageV1 StatusMessage;
+					J1939Message.Copy(out StatusMessage);
+					SendMapResponseMessage(StatusMessage as IJ1939MessageV1, "0019FFFFFFFF0000");
 					return true;
 				}
 			}

@@ -72,6 +72,11 @@ namespace ReadWriteManager
             }            
         }
 
+        public override bool IsDialog()
+        {
+            return true;
+        }
+
         public override void HideDialog()
         {
             if (m_DataGrid != null)

@@ -228,3 +228,52 @@ INSERT INTO ParameterInfo VALUES (0xBE, 61444, 24, 16, 0, 190);
 
 CREATE TABLE BDTDefinitions (BDTID Char(255), Definition LongVarChar);
 CREATE TABLE BDTFiles (ApplicationID integer, ECMTag numeric(15, 0), BlockID integer, Index integer, File LongVarChar);
+
+-- ==== 024 ReadWriteManager: rows its PID read/write jobs read (begin) ====
+-- Customer passwords (ATA 0xFB45/0xFB46, CDL 0xF829/0xF82A, J1939 0xFFFFFFA8/0xFFFFFFA7), one 8-byte pair per ECM.
+INSERT INTO PIDValues VALUES (2, 1002, 0xFB45, '4355535450573031');
+INSERT INTO PIDValues VALUES (2, 1002, 0xFB46, '4355535450573032');
+INSERT INTO PIDValues VALUES (3, 1001, 0xF829, '4355535450573031');
+INSERT INTO PIDValues VALUES (3, 1001, 0xF82A, '4355535450573032');
+INSERT INTO PIDValues VALUES (1, 1003, -88, '4355535450573031');
+INSERT INTO PIDValues VALUES (1, 1003, -89, '4355535450573032');
+-- A customer parameter kept with a tattletale count (ATA 0xFB2C, CDL 0x12), and the ATA total tattletale 0xFB41.
+INSERT INTO PIDAttributes VALUES (2, 0, 0xFB2C, 1, 'N', 'Y', 0, 0, 2, 0, 1, 'Y', 'N', 0, 255, 0, 255, 0, 255, 'N', 'N', 0, 'N');
+INSERT INTO PIDAttributes VALUES (2, 0, 0xFB41, 2, 'N', 'Y', 0, 0, 0, 0, 1, 'N', 'N', 0, 65535, 0, 65535, 0, 65535, 'N', 'N', 0, 'N');
+INSERT INTO PIDAttributes VALUES (3, 0, 0x12, 1, 'N', 'Y', 0, 0, 2, 0, 1, 'Y', 'N', 0, 255, 0, 255, 0, 255, 'N', 'N', 0, 'N');
+INSERT INTO PIDValues VALUES (2, 0, 0xFB41, '0000');
+INSERT INTO PIDDescriptions VALUES (2, 0, 0xFB2C, 'Customer Parameter');
+INSERT INTO PIDDescriptions VALUES (2, 0, 0xFB41, 'Total Tattletale');
+INSERT INTO PIDDescriptions VALUES (3, 0, 0x12, 'Customer Parameter');
+-- CDL override: the desired pressure 0xF540 (Override Y) is linked through its item's custom string to item 100 (0xF541).
+INSERT INTO Items VALUES (3, 1, 102, 1);
+INSERT INTO ItemAttributes VALUES (3, 0, 102, 1, 0xF540, '100', 2);
+-- J1939 parameter groups: engine temperature (PGN 0xFEEE: SPN 110, 174, 175), component identification (PGN 0xFEEB:
+-- make, model, serial number as '*'-ended segments), the proprietary key of PID 0xF0A0 (0x02000000 + PID: SPN 110 and 175)
+-- and of the flash information PID 0xF003 (composite PID 0xFFFFFFFD, more than 1700 bytes: not split).
+INSERT INTO PGNInfo VALUES (0xFEEE, 8);
+INSERT INTO PGNInfo VALUES (0xFEEB, 0);
+INSERT INTO PGNInfo VALUES (0x0200F0A0, 3);
+INSERT INTO PGNInfo VALUES (0x0200F003, 1785);
+INSERT INTO ParameterInfo VALUES (110, 0xFEEE, 0, 8, -1, 110);
+INSERT INTO ParameterInfo VALUES (174, 0xFEEE, 8, 8, -1, 174);
+INSERT INTO ParameterInfo VALUES (175, 0xFEEE, 16, 16, -1, 175);
+INSERT INTO ParameterInfo VALUES (586, 0xFEEB, 0, -1, 0, 586);
+INSERT INTO ParameterInfo VALUES (587, 0xFEEB, 0, -1, 1, 587);
+INSERT INTO ParameterInfo VALUES (588, 0xFEEB, 0, -1, 2, 588);
+INSERT INTO ParameterInfo VALUES (110, 0x0200F0A0, 0, 8, -1, 110);
+INSERT INTO ParameterInfo VALUES (175, 0x0200F0A0, 8, 16, -1, 175);
+INSERT INTO ParameterInfo VALUES (-3, 0x0200F003, 0, -1, -1, 0);
+-- J1939 memory access (DM14) to the CDL area: address n is PGN 0x04000000 + n (security level, passwords, J1939-71 time).
+INSERT INTO ParameterInfo VALUES (-93, 0x04FFFFA3, 0, 8, -1, 0);
+INSERT INTO ParameterInfo VALUES (-90, 0x04FFFFA6, 0, 64, -1, 0);
+INSERT INTO ParameterInfo VALUES (-91, 0x04FFFFA5, 0, 64, -1, 0);
+INSERT INTO ParameterInfo VALUES (-2843, 0x04FFF4E5, 0, 32, -1, 0);
+INSERT INTO PIDValues VALUES (1, 1003, 110, '5A');
+INSERT INTO PIDValues VALUES (1, 1003, 174, '46');
+INSERT INTO PIDValues VALUES (1, 1003, 175, '2326');
+INSERT INTO PIDValues VALUES (1, 1003, 586, '4D414B45');
+INSERT INTO PIDValues VALUES (1, 1003, 587, '4D4F44454C');
+INSERT INTO PIDValues VALUES (1, 1003, 588, '53455249414C');
+INSERT INTO QualifiedData VALUES (1, 1003, 110, 3, '96');
+-- ==== 024 ReadWriteManager (end) ====
