@@ -228,6 +228,26 @@ INSERT INTO ParameterInfo VALUES (0xBE, 61444, 24, 16, 0, 190);
 
 CREATE TABLE BDTDefinitions (BDTID Char(255), Definition LongVarChar);
 CREATE TABLE BDTFiles (ApplicationID integer, ECMTag numeric(15, 0), BlockID integer, Index integer, File LongVarChar);
+-- ==== 002 BDTManager: BDT definitions and the BDT files the simulated ECMs serve (begin) ====
+-- Data transport file (block 0xCF80): block ID, version, record ID, total length, reserved, file count, then one
+-- 13-byte dependency entry (0xCF90, block ID, highest version, reserved) per block ID; the plug-in builds it at start.
+INSERT INTO BDTDefinitions VALUES ('DataTransport', '<BDTFile ID="DataTransport" xmlns:bdt="http://www.bdt.example">
+<bdt:Data Name="BlockID" ByteSize="2">0xCF80</bdt:Data><bdt:Data Name="Version" ByteSize="2"/><bdt:Data Name="RecordID" ByteSize="4"/>
+<bdt:Data Name="Length" ByteSize="2"/><bdt:Data Name="Reserved" ByteSize="2"/><bdt:Data Name="FileCount" ByteSize="1"/>
+<bdt:List Index="2" To="@Length/13" IndexVariable="Entry"><bdt:Data Name="Dependency" ByteSize="2">0xCF90</bdt:Data>
+<bdt:Data Name="DependentBlockID" ByteSize="2"/><bdt:Data Name="DependentVersion" ByteSize="2"/><bdt:Data Name="DependentReserved" ByteSize="7"/></bdt:List>
+</BDTFile>');
+-- Trip data (block 0xC100): block ID, version, record ID, data length, data.
+INSERT INTO BDTDefinitions VALUES ('TripData', '<BDTFile ID="TripData" xmlns:bdt="http://www.bdt.example">
+<bdt:Data Name="BlockID" ByteSize="2">0xC100</bdt:Data><bdt:Data Name="Version" ByteSize="2"/><bdt:Data Name="RecordID" ByteSize="4"/>
+<bdt:Data Name="DataLength" ByteSize="2"/><bdt:Data Name="Data" ByteSize="@DataLength"/>
+</BDTFile>');
+-- Files of application 1: Index is the record ID of the file. The CDL ECM has two trip records (versions 1 and 3).
+INSERT INTO BDTFiles VALUES (1, 1001, 0xC100, 1, 'C100000100000001000411223344');
+INSERT INTO BDTFiles VALUES (1, 1001, 0xC100, 2, 'C10000030000000200025566');
+INSERT INTO BDTFiles VALUES (1, 1002, 0xC100, 1, 'C100000100000001000411223344');
+INSERT INTO BDTFiles VALUES (1, 1003, 0xC100, 1, 'C100000100000001000411223344');
+-- ==== 002 BDTManager (end) ====
 
 -- ==== 024 ReadWriteManager: rows its PID read/write jobs read (begin) ====
 -- Customer passwords (ATA 0xFB45/0xFB46, CDL 0xF829/0xF82A, J1939 0xFFFFFFA8/0xFFFFFFA7), one 8-byte pair per ECM.
@@ -245,7 +265,7 @@ INSERT INTO PIDValues VALUES (2, 0, 0xFB41, '0000');
 INSERT INTO PIDDescriptions VALUES (2, 0, 0xFB2C, 'Customer Parameter');
 INSERT INTO PIDDescriptions VALUES (2, 0, 0xFB41, 'Total Tattletale');
 INSERT INTO PIDDescriptions VALUES (3, 0, 0x12, 'Customer Parameter');
--- CDL override: the desired pressure 0xF540 (Override Y) is linked through its item's custom string to item 100 (0xF541).
+-- CDL override: the desired pressure 0xF540 (Override Y) is linked through the custom string of its item to item 100 (0xF541).
 INSERT INTO Items VALUES (3, 1, 102, 1);
 INSERT INTO ItemAttributes VALUES (3, 0, 102, 1, 0xF540, '100', 2);
 -- J1939 parameter groups: engine temperature (PGN 0xFEEE: SPN 110, 174, 175), component identification (PGN 0xFEEB:
@@ -277,3 +297,4 @@ INSERT INTO PIDValues VALUES (1, 1003, 587, '4D4F44454C');
 INSERT INTO PIDValues VALUES (1, 1003, 588, '53455249414C');
 INSERT INTO QualifiedData VALUES (1, 1003, 110, 3, '96');
 -- ==== 024 ReadWriteManager (end) ====
+

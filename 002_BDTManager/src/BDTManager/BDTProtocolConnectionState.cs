@@ -3,9 +3,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using Common.States;
 using Common;
-using Common.Networking;
 using Common.Static.Managers;
-using Common.Class;
 using ECMPlugin.Views.Enums;
 using ECMPlugin.Views.Interfaces;
 using UnversionedData.BDT;
@@ -81,12 +79,12 @@ namespace BDTManager
             // The request message is reused as the reply by switching its ID to the connection
             // response.
             MessageToProcess.PID = BDTConnectionResponsePid;
-            DataType = ucDataType.GetWORD();
+            DataType = ucDataType.GetWORD(0);
             // The type is checked before the index, so an unknown type never reaches the index
             // lookup.
             if (GetSubFileType(DataType, out ReplyList))
             {
-                DataIndex = ucDataIndex.GetDWORD();
+                DataIndex = ucDataIndex.GetDWORD(0);
                 if (GetDataIndex(DataIndex, ReplyList))
                 {
                     Response = ConnectionResponse.ConnectionAccepted;

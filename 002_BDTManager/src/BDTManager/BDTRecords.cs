@@ -9,7 +9,6 @@ using Common.Static.Managers;
 using UnversionedData.BDT;
 using UnversionedData.Functions;
 using ECMPlugin.Views.Interfaces;
-using Common.Functions;
 
 namespace BDTManager
 {

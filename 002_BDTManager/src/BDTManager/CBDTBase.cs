@@ -130,7 +130,7 @@ namespace BDTManager
 
             int i = 0;
 
-            BuildHeader(BDTFiles, currentMessage);
+            BuildHeader(BDTFiles, contentsList);
 
             for (int x = 0; x < BDTFiles.Count; x++)
             {

@@ -1,9 +1,7 @@
 using System.ComponentModel;
 using Common.States;
 using Common;
-using Common.Networking;
 using Common.Static.Managers;
-using Common.Class;
 using ECMPlugin.Views.Enums;
 using UnversionedData.BDT;
 
@@ -70,18 +68,18 @@ namespace BDTManager
 
         /// <summary>
         /// Must run in the constructor before any message is handled, because the handlers read
-        /// these IDs. Any link other than J1939 gets the second set.
+        /// these IDs. Any link other than CDL gets the second set.
         /// </summary>
         protected void SetupPIDS()
         {
-            if (m_DataLink == DATALINK.J1939)
+            if (m_DataLink == DATALINK.CDL)
             {
                 m_BDTCommandPid = 0x92;
                 m_BDTDataPid = 0x93;
                 m_BDTConnectionResponsePid = 0xF85F;
                 m_BDTConnectionRequestPid = 0xF85E;
                 m_BDTVersionsRequestPid = 0xF86A;
-                // Packet payload size used to split files into messages; J1939 allows 24 bytes,
+                // Packet payload size used to split files into messages; CDL allows 24 bytes,
                 // the other link 10.
                 m_MaxDataLength = 24;
             }

@@ -5,7 +5,6 @@ using System.Linq;
 using Common.States;
 using Common;
 using Common.Static.Managers;
-using Common.Networking;
 using ECMPlugin.Views.Enums;
 using ECMPlugin.Views.Interfaces;
 using UnversionedData.BDT;
@@ -72,7 +71,7 @@ namespace BDTManager
             IByteDataV1 ucSecondsToPause = PIDData["SecondsToPause"];
             // The count is in tenths of a second, e.g. 25 gives a 2500 ms wait before the state
             // times out.
-            long pause = (long)(ucSecondsToPause.GetWORD() * 0.1 * 1000.0);//read the uint16 and convert to MS
+            long pause = (long)(ucSecondsToPause.GetWORD(0) * 0.1 * 1000.0);//read the uint16 and convert to MS
             this.ResetKillTimer(pause);
             return this;
         }
@@ -92,8 +91,8 @@ namespace BDTManager
 
             // The index read here is used as the first packet number. The count is added to it to
             // get an end bound that is exclusive.
-            int MessageIndex = (int)(ucMessageIndex.GetDWORD());
-            int MessageCount = (int)(ucMessageCount.GetDWORD()) + MessageIndex;
+            int MessageIndex = (int)(ucMessageIndex.GetDWORD(0));
+            int MessageCount = (int)(ucMessageCount.GetDWORD(0)) + MessageIndex;
 
             MessageToProcess.PID = BDTDataPid;
             // Requests past the last packet are cut short, so an index or count that is too large

@@ -132,7 +132,7 @@ namespace BDTManager
             // Files whose block ID has no definition, or that fail to parse, are skipped.
             foreach (IBDTFileV1 CurFile in Database.GetBDTFiles())
             {
-                if (this.m_BDTDefinitions.TryGetValue(CurFile.BlockID, out Definition))
+                if (this.m_BDTDefinitions.TryGetValue((uint)CurFile.BlockID, out Definition))
                 {
                     if (Definition.TryParse(CurFile.File, out Parser))
                     {
@@ -206,7 +206,7 @@ namespace BDTManager
 
             try
             {
-                // Exceptions from the states are swallowed, and the result becomes Nothing.
+                // Exceptions from the states are swallowed, and the result becomes None.
                 ReturnValue = this.m_StateManager.SendMessageToAllStates(MessageToProcess);
             }
             catch (Exception Exp)

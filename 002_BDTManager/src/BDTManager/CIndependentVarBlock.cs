@@ -2,16 +2,11 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using UnversionedData;
-using UnversionedData.Validation;
 using Common;
-using Common.Class;
 using Common.DataType;
-using Common.Networking;
 using Common.Static.Managers;
 using ECMPlugin.Views.Enums;
 using ECMPlugin.Views.Interfaces;
-using Controls;
-using UnversionedData.Dialogs;
 using UnversionedData.BDT;
 
 namespace BDTManager
@@ -239,5 +234,26 @@ namespace BDTManager
         {
             get { return m_DataPoints; }
         }
+    }
+
+    /// <summary>
+    /// Values are written as a byte into the block, so they must keep these numbers.
+    /// </summary>
+    public enum DimensionType
+    {
+        FixedWidth = 0,
+        VariableWidth = 1,
+        VariablePoint = 3
+    }
+
+    /// <summary>
+    /// These values are sent as one byte. BothEnabled equals OverflowEnabled plus UnderflowEnabled.
+    /// </summary>
+    public enum OverUnderFlow
+    {
+        BothDisabled = 0,
+        OverflowEnabled = 1,
+        UnderflowEnabled = 4,
+        BothEnabled = 5
     }
 }

@@ -34,7 +34,7 @@ namespace BDTManager
             m_Characteristics = new CByteTextBox(txtCharacteristics, false, 1);
             m_DataLength = new CByteTextBox(txtDataLength, false, 2);
             m_VariableSubstructureLength = new CByteTextBox(txtVariableLength, false, 1);
-            m_VariableSubstructure = new CByteTextBox(txtVariableSubstructure, false);
+            m_VariableSubstructure = new CByteTextBox(txtVariableSubstructure, false, 0);
 
             // Starts from an empty record with ID 0 so every box gets a value. The data type list
             // is built from this record's type.

@@ -1,12 +1,10 @@
 using System;
 using UnversionedData;
-using UnversionedData.UnversionedObjects;
 using ECMPlugin.Views.Interfaces;
 using System.Xml.XPath;
 using Common.Static;
 using Common;
 using Common.DataType;
-using MOST.NetworkInterface;
 using System.Windows.Forms;
 using System.Xml.Serialization;
 using System.Xml;

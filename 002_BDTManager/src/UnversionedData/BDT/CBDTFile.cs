@@ -2422,11 +2422,10 @@ namespace UnversionedData.BDT
 			{
 				// A fail node rejects the record when its IfTrue expression is true, and it passes
 				// otherwise.
-				bool Success = PerformTest();
+				bool Success = !PerformTest();
 
-				if ( Success )
+				if ( !Success )
 				{
-					Success = false;
 					m_BDTFile.ParsingError( string.Format("Failure node caused failure ({0})", m_Message ), CurIndex, 0 );
 				}
 
