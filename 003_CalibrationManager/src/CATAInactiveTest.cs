@@ -30,7 +30,7 @@ namespace CalibrationManager
 
         protected override CActiveCalibration GetStateFromFeatureAttribute(Int32 CalDiagID, IDataLinkMessageV1 Message, IFeatureAttrsV1 Attribute)
         {
-            return new CCDLActiveTest(this.Manager, (UInt16)CalDiagID, Attribute, Message);
+            return new CATAActiveTest(this.Manager, (UInt16)CalDiagID, Attribute, Message);
         }
 
         [PIDDataQuickProgram(new UInt64[] { 0xFE96, 0xFEA8 }, "COPY(ByteCount, 1) COPY(CalibrationIdentifier, 2) 00 COPY(HandshakeNumber, -1) 80 COPY(ControlBits, -1) {0:X4}"

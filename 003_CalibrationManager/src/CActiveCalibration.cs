@@ -19,7 +19,7 @@ namespace CalibrationManager
         protected Boolean m_Executing = false;
         protected Boolean m_Idle = true;
         protected IFeatureAttrsV1 m_Feature;
-        private CalibrationCompletionStatus m_Status = CalibrationCompletionStatus.NotYetExecuted;
+        private CalibrationCompletionStatus m_Status = CalibrationCompletionStatus.NotCompleted;
         protected ITestCommandV1 m_CalibrationCommand;
 
         protected List<TestErrors> m_ErrorList = new List<TestErrors>();
@@ -73,7 +73,7 @@ namespace CalibrationManager
                 IByteDataV1 CalibrationIdentifier = MessageData.PIDData["CalibrationIdentifier"] as IByteDataV1;
                 IByteDataV1 HandshakeNumber = MessageData.PIDData["HandshakeNumber"] as IByteDataV1;
                 IByteDataV1 ControlBits = MessageData.PIDData["ControlBits"] as IByteDataV1;
-                // Status is set to Unsuccessful only while it is still NotYetExecuted; after a
+                // Status is set to Unsuccessful only while it is still NotCompleted; after a
                 // save or revert it keeps the earlier result.
                 SetStatus(CalibrationCompletionStatus.Unsuccessful);
                 // With control bit 0x80 clear the test is ended after the reply; with it set the
@@ -364,13 +364,13 @@ namespace CalibrationManager
         }
 
         /// <summary>
-        /// The status can be set once, from NotYetExecuted; later calls do nothing. Setting it also
+        /// The status can be set once, from NotCompleted; later calls do nothing. Setting it also
         /// ends execution.
         /// </summary>
         protected virtual void SetStatus(CalibrationCompletionStatus Status)
         {
-            if (m_Status == CalibrationCompletionStatus.NotYetExecuted &&
-                Status != CalibrationCompletionStatus.NotYetExecuted)
+            if (m_Status == CalibrationCompletionStatus.NotCompleted &&
+                Status != CalibrationCompletionStatus.NotCompleted)
             {
                 switch (Status)
                 {

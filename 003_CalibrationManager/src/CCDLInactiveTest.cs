@@ -47,16 +47,16 @@ namespace CalibrationManager
         
         
          TestType Type;
-         // 0xF840 asks for an Active test; 0xF847 asks for a OneReadingActive test.
+         // 0xF840 asks for a calibration; 0xF847 asks for a diagnostic test.
          if(MessageData.Message.PID == 0xF840)
          {
             
-            Type = (CTestBase.TestType.Active);
+            Type = (CTestBase.TestType.Calibration);
          }
          else
          {
             
-            Type = (CTestBase.TestType.OneReadingActive);
+            Type = (CTestBase.TestType.Diagnostic);
          }
         
          if(TryGetTest(Type,CalData.GetWORD(0),DATALINK.CDL,MessageData.Message,out  Test))

@@ -23,9 +23,8 @@ namespace CalibrationManager
         {
             CState ReturnValue = this;
             IByteDataV1 EndOfData = MessageData.PIDData["EndOfData"] as IByteDataV1;
-            // Default processing is blocked even for messages that are not read requests, so those
-            // get no reply at all.
-            MessageData.Instructions = MessageProcessingInstructions.PreventDefaultProcessing;
+            // A message that is not a read request is handed on to the next handler (the write).
+            MessageData.Instructions = MessageProcessingInstructions.ReprocessMessage;
             
             if (MessageData.Message.IsReadRequest == true)
             {

@@ -171,14 +171,14 @@ namespace CalibrationManager
         private void UpdateValues()
         {
             // Actual and desired pressure are always set equal here.
-            m_InjectorActuationPressure.UpdateData(m_PressureValue, m_InjectorActuationPressureAttribute);
-            m_DesiredInjectorActuationPressure.UpdateData(m_PressureValue, m_DesiredInjectorActuationPressureAttribute);
-            m_InjectorActuationCurrent.UpdateData(((PRESSURE_TO_CURRENT_COEF_A * Math.Pow(m_PressureValue, 3)) + (PRESSURE_TO_CURRENT_COEF_B * Math.Pow(m_PressureValue, 2)) + (PRESSURE_TO_CURRENT_COEF_C * m_PressureValue) + PRESSURE_TO_CURRENT_CONST), m_InjectorActuationCurrentAttribute);
+            m_InjectorActuationPressure.UpdateData(m_PressureValue, m_InjectorActuationPressureAttribute, UNITS.METRIC);
+            m_DesiredInjectorActuationPressure.UpdateData(m_PressureValue, m_DesiredInjectorActuationPressureAttribute, UNITS.METRIC);
+            m_InjectorActuationCurrent.UpdateData(((PRESSURE_TO_CURRENT_COEF_A * Math.Pow(m_PressureValue, 3)) + (PRESSURE_TO_CURRENT_COEF_B * Math.Pow(m_PressureValue, 2)) + (PRESSURE_TO_CURRENT_COEF_C * m_PressureValue) + PRESSURE_TO_CURRENT_CONST), m_InjectorActuationCurrentAttribute, UNITS.METRIC);
 
             // Values are written back to the database on the link captured in Start.
-            Manager<IPluginDatabaseInterfaceV1, CalibrationPluginManager>.ManagedObject.SetPIDValue(m_DL, m_InjectorActuationPressure.PID, m_InjectorActuationPressure);
-            Manager<IPluginDatabaseInterfaceV1, CalibrationPluginManager>.ManagedObject.SetPIDValue(m_DL, m_DesiredInjectorActuationPressure.PID, m_DesiredInjectorActuationPressure);
-            Manager<IPluginDatabaseInterfaceV1, CalibrationPluginManager>.ManagedObject.SetPIDValue(m_DL, m_InjectorActuationCurrent.PID, m_InjectorActuationCurrent);
+            Manager<IPluginDatabaseInterfaceV1, CalibrationPluginManager>.ManagedObject.SetPIDValue(m_DL, m_InjectorActuationPressure.PID, m_InjectorActuationPressure, false);
+            Manager<IPluginDatabaseInterfaceV1, CalibrationPluginManager>.ManagedObject.SetPIDValue(m_DL, m_DesiredInjectorActuationPressure.PID, m_DesiredInjectorActuationPressure, false);
+            Manager<IPluginDatabaseInterfaceV1, CalibrationPluginManager>.ManagedObject.SetPIDValue(m_DL, m_InjectorActuationCurrent.PID, m_InjectorActuationCurrent, false);
         }
     }
 }

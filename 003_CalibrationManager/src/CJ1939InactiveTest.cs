@@ -46,14 +46,14 @@ namespace CalibrationManager
 
 
          TestType Type;
-         // PID 138 asks for an Active test; 147 asks for a OneReadingActive test.
+         // PID 138 asks for a calibration; 147 asks for a diagnostic test.
          if (MessageData.Message.PID == 138)
          {
-            Type = (CTestBase.TestType.Active);
+            Type = (CTestBase.TestType.Calibration);
          }
          else
          {
-            Type = (CTestBase.TestType.OneReadingActive);
+            Type = (CTestBase.TestType.Diagnostic);
          }
 
          if (TryGetTest(Type, CalData.GetWORD(0), DATALINK.J1939, MessageData.Message, out Test))

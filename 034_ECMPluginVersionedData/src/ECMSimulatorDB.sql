@@ -298,3 +298,12 @@ INSERT INTO PIDValues VALUES (1, 1003, 588, '53455249414C');
 INSERT INTO QualifiedData VALUES (1, 1003, 110, 3, '96');
 -- ==== 024 ReadWriteManager (end) ====
 
+-- ==== 003 CalibrationManager: rows its calibration sessions read (begin) ====
+-- Slider 1 of the ATA calibration (feature group item at step -1) moves item 201, the injection actuation pressure trim 0xFBA0.
+INSERT INTO FeatureGroupItems VALUES (2, 'CAL:Injection Actuation Pressure', 1, -1, 201, 0, 1);
+INSERT INTO Items VALUES (2, 2, 201, 1);
+INSERT INTO ItemAttributes VALUES (2, 0, 201, 1, 0xFBA0, 'Injection Actuation Pressure Trim', 2);
+INSERT INTO PIDAttributes VALUES (2, 0, 0xFBA0, 2, 'Y', 'Y', 0, 0, 1, 0, 1, 'N', 'N', -100, 100, -100, 100, -100, 100, 'N', 'N', 0, 'N');
+INSERT INTO PIDDescriptions VALUES (2, 0, 0xFBA0, 'Injection Actuation Pressure Trim');
+INSERT INTO PIDValues VALUES (2, 1002, 0xFBA0, '0000');
+-- ==== 003 CalibrationManager (end) ====
