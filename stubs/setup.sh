@@ -163,3 +163,25 @@ chmod -R a+rwX "$cl_logs"
 mkdir -p "/Program Files/Pocket TA"
 cp -r 023_TechnicalAnalysis/src/PocketTA/. "/Program Files/Pocket TA/"
 chmod -R a+rwX "/Program Files/Pocket TA"
+
+# 031 Technical Analysis (TA.exe) with 010-012: what its installer leaves. The install key (named as the
+# master installer 020 reads it) with the folders the program, its data layer (TA.db, made from 011's TA.sql
+# on first use) and its log writer (TALOG_*.log) read, and the installed data under
+# <CommonApplicationData>/Bellatec/TA: language file, authored family templates, tree images, help folder.
+# Run from the repository root (as root).
+TA_DIR=/usr/share/Bellatec/TA
+TA_KEY='SOFTWARE\Bellatec Inc.\STW\APP_0D\General'
+mkdir -p "$TA_DIR"/{Help,Images,Language,Authored,Database,Logos,Themes,Reports,log}
+cp -r 031_TechnicalAnalysis/src/Install/. "$TA_DIR/"
+regval "$TA_KEY" Location "$TA_DIR"
+regval "$TA_KEY" Images "$TA_DIR/Images"
+regval "$TA_KEY" LangXMLLocation "$TA_DIR/Language"
+regval "$TA_KEY" Database "$TA_DIR/Database"
+regval "$TA_KEY" Logos "$TA_DIR/Logos"
+regval "$TA_KEY" Themes "$TA_DIR/Themes"
+regval "$TA_KEY" DebrandFile "debrand.ini"
+regval "$TA_KEY" TAReportXMLLoc "$TA_DIR/Reports"
+regval "$TA_KEY" AUTHXMLLocation "$TA_DIR/Authored"
+regval "$TA_KEY" Log_Location "$TA_DIR/log"
+regval "$TA_KEY" Log_MaxLogNum 6 int
+chmod -R a+rwX "$TA_DIR"

@@ -241,7 +241,7 @@ namespace Bellatec.TA.BusinessLayer
 		}
 
 		/// <summary>
-		/// Product name comes from PRODUCT_DESC and the ID from PRODUCT_NO.
+		/// The data layer returns only PRODUCT_DESC, so it serves as both name and ID.
 		/// </summary>
 		public ProductCollection FetchProductList(string manufacturer, string SNPrefix, int SNRange)
 		{
@@ -256,7 +256,7 @@ namespace Bellatec.TA.BusinessLayer
 					Product product = new Product();
 
 					product.ProductName = drProduct["PRODUCT_DESC"].ToString();
-					product.ProductID = drProduct["PRODUCT_NO"].ToString();
+					product.ProductID = drProduct["PRODUCT_DESC"].ToString();
 
 					productCol.Add(product);
 				}
@@ -289,8 +289,8 @@ namespace Bellatec.TA.BusinessLayer
 				{
 					Manufacturer manufacturer = new Manufacturer();
 
-					manufacturer.ManufacturerName = drManufacturer["Name"].ToString();
-					manufacturer.ManufacturerID = drManufacturer["Id"].ToString();
+					manufacturer.ManufacturerName = drManufacturer["MANUFACTURER"].ToString();
+					manufacturer.ManufacturerID = drManufacturer["MANUFACTURER"].ToString();
 
 					manufacturerCol.Add(manufacturer);
 				}

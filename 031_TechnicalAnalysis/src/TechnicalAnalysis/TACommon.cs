@@ -114,7 +114,7 @@ namespace TechnicalAnalysis
 		/// <summary>
 		/// Key under HKEY_LOCAL_MACHINE that ReadRegistryKeys opens read-only.
 		/// </summary>
-		public static string strTARegGen = @"SOFTWARE\ExampleMaker\TA\General";
+		public static string strTARegGen = @"SOFTWARE\Bellatec Inc.\STW\APP_0D\General";
 		public static string strSTWRegGen = @"SOFTWARE\ExampleMaker\STW\General";
 		public static string strXMLExt = ".xml";
 		public static string strTALangPreStr = "TA:";
@@ -220,7 +220,7 @@ namespace TechnicalAnalysis
 		public static string strCompanyLogo = "";
 		public static string strTAEngLangFile = "TA_LANG_en.xml";
 		public static string strHTMLFilter = "HTML Files|*.html";
-		public static string strManufacturer = "ExampleMaker Inc.";
+		public static string strManufacturer = "Bellatec Inc.";
 		public static string strHours = "Hours";
 		public static string strNodeParts = "parts";
 		public static string strNodePart = "part";
@@ -525,7 +525,7 @@ namespace TechnicalAnalysis
 		{
 			string strServiceReportXml;
 			strServiceReportXml = System.Environment.GetEnvironmentVariable("COMMONPROGRAMFILES") 
-								+ "\\ExampleMaker\\STW\\Application XML" 
+								+ "\\Bellatec\\STW\\Application XML" 
 								+ Path.DirectorySeparatorChar + "cat01.xml";
 			if(File.Exists(strServiceReportXml) == true)
 				return true;

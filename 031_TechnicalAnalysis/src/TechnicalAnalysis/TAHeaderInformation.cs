@@ -772,8 +772,8 @@ namespace TechnicalAnalysis
             // leaves the box empty.
             txtTemperature.Text = TAHeader.decTemparature.ToString() == "" ? "" : Convert.ToString(TAHeader.decTemparature);
             cboUnits.Text = TAHeader.strTempOption;
-            dtpDate.Text = System.DateTime.Today.ToString();
-            dtpTime.Text = System.DateTime.Now.ToString();
+            dtpDate.Value = System.DateTime.Today;
+            dtpTime.Value = System.DateTime.Now;
             cboManufacturer.Text = TAHeader.strCboManufacturer;
             txtSpecifyOther.Text = TAHeader.strSpecifyOtherManufacturer.Trim();
             txtSMU.Text = TAHeader.decSMU.ToString() == "" ? "" : Convert.ToString(TAHeader.decSMU);
