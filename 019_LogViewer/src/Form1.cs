@@ -20,12 +20,12 @@ namespace LogViewer
         private void Form1_Load(object sender, EventArgs e)
         {
             string strCommonAppDataPath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
-            string strCatRootPath = strCommonAppDataPath + @"\Contoso\";
+            string strCatRootPath = strCommonAppDataPath + @"\Bellatec\";
 
             string strServiceReportLogsPath = strCatRootPath + @"Service Report\Log";
             string strTALogsPath = strCatRootPath + @"TA\log";
             string strSTWLaunchpadLogsPath = strCatRootPath + @"STW\STWLaunchpadLog";
-            string strDBSUploadLogsPath = strCatRootPath + @"SIMS DBS Upload Utility\logs";
+            string strDBSUploadLogsPath = strCatRootPath + @"SIMS DBS Upload Utility\Logs";
             string strServiceToolboxLogsPath = strCatRootPath + @"CBT\Log";
             string strInstallerLogsPath = strCatRootPath + @"\Installer";
 
@@ -42,8 +42,8 @@ namespace LogViewer
             arrLogSets.Add(new LogSet("CBT DVD/Network", strServiceToolboxLogsPath, "*.*"));
 
             arrLogSets.Add(new LogSet("Master Installer", strInstallerLogsPath, "Installer.log"));
-            arrLogSets.Add(new LogSet("Data Tech Installer", strInstallerLogsPath, "Contoso Data Technician*.log"));
-            arrLogSets.Add(new LogSet("CBT Installer", strInstallerLogsPath, "Component based troubleshooting*.log"));
+            arrLogSets.Add(new LogSet("Data Tech Installer", strInstallerLogsPath, "Cat Data Technician*.log"));
+            arrLogSets.Add(new LogSet("CBT Installer", strInstallerLogsPath, "Component Based Troubleshooting*.log"));
             arrLogSets.Add(new LogSet("Upload Utility Installer", strInstallerLogsPath, "DBS Upload Utility*.log"));
             arrLogSets.Add(new LogSet("SIS DVD Installer", strInstallerLogsPath, "SIS DVD*.log"));
             arrLogSets.Add(new LogSet("STW Launchpad Installer", strInstallerLogsPath, "STW Launchpad*.log"));
@@ -79,7 +79,8 @@ namespace LogViewer
                 {
                     if (Directory.Exists(strLogPath))
                     {
-                        this.fileSystemWatcher1.Path = strLogPath;
+                        // Mono's watcher needs the system's separator, not the "\" the paths are built with.
+                        this.fileSystemWatcher1.Path = strLogPath.Replace('\\', Path.DirectorySeparatorChar);
                         this.fileSystemWatcher1.Filter = strFileFilter;
                         this.fileSystemWatcher1.EnableRaisingEvents = true;
 
