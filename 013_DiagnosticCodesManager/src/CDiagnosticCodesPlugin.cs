@@ -91,6 +91,14 @@ namespace DiagnosticCodesManager
         }
 
 
+        /// <summary>
+        /// The grid window is shown through ShowDialog, so the host gives this plug-in its toolstrip icon.
+        /// </summary>
+        public override bool IsDialog()
+        {
+            return true;
+        }
+
         public override void HideDialog()
         {
             if (m_DiagnosticGrid != null)
@@ -283,7 +291,7 @@ namespace DiagnosticCodesManager
         /// </summary>
         /// <param name="StatusCodesArray">A list of only the status codes you want returned.</param>
         /// <returns></returns>
-        static public List<ECMPlugin.Views.Interfaces.IDiagnosticCodesV1> GetATACDLDiagnostics(ECMPlugin.Views.Enums.CDLATAStatusCodes[] StatusCodesArray)
+        static public List<ECMPlugin.Views.Interfaces.IDiagnosticCodesV1> GetATACDLDiagnostics(params ECMPlugin.Views.Enums.CDLATAStatusCodes[] StatusCodesArray)
         {
             List<ECMPlugin.Views.Interfaces.IDiagnosticCodesV1> DiagCodeList = new List<ECMPlugin.Views.Interfaces.IDiagnosticCodesV1>();
             bool Add = false;

@@ -307,3 +307,20 @@ INSERT INTO PIDAttributes VALUES (2, 0, 0xFBA0, 2, 'Y', 'Y', 0, 0, 1, 0, 1, 'N',
 INSERT INTO PIDDescriptions VALUES (2, 0, 0xFBA0, 'Injection Actuation Pressure Trim');
 INSERT INTO PIDValues VALUES (2, 1002, 0xFBA0, '0000');
 -- ==== 003 CalibrationManager (end) ====
+
+-- ==== 013 DiagnosticCodesManager: more fault codes for its lists, clears and event protocol (begin) ====
+-- CDL ECM 1001: a logged code, an active event and a previously active code (Status 11); ATA ECM 1002: an active code.
+INSERT INTO DiagnosticCodes VALUES (3, 1301, 91, 8, 2, 2, 3, 9, 0, '', '', 4, '<Histogram/>');
+INSERT INTO DiagnosticCodes VALUES (3, 1302, 111, 2, 4, 1, 1, 1, 0, '', '', 0, '<Histogram/>');
+INSERT INTO DiagnosticCodes VALUES (3, 1303, 100, 1, 11, 5, 2, 8, 0, '', '', 0, '<Histogram/>');
+INSERT INTO DiagnosticCodes VALUES (2, 1304, 91, 8, 1, 2, 3, 9, 0, '', '', 0, '<Histogram/>');
+INSERT INTO ApplicationDiagnosticCodes VALUES (1, 1001, 1301);
+INSERT INTO ApplicationDiagnosticCodes VALUES (1, 1001, 1302);
+INSERT INTO ApplicationDiagnosticCodes VALUES (1, 1001, 1303);
+INSERT INTO ApplicationDiagnosticCodes VALUES (1, 1002, 1304);
+INSERT INTO CIDDescriptions VALUES (3, 0, 0, 91, 'Throttle Position Sensor');
+INSERT INTO CIDDescriptions VALUES (3, 0, 0, 100, 'Engine Oil Pressure Sensor');
+INSERT INTO CIDDescriptions VALUES (3, 0, 0, 111, 'Engine Coolant Level');
+INSERT INTO CIDDescriptions VALUES (2, 0, 0, 91, 'Throttle Position Sensor');
+INSERT INTO FMIDescriptions VALUES (0, 0, 8, 'Abnormal Frequency');
+-- ==== 013 DiagnosticCodesManager (end) ====
