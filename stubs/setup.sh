@@ -185,3 +185,36 @@ regval "$TA_KEY" AUTHXMLLocation "$TA_DIR/Authored"
 regval "$TA_KEY" Log_Location "$TA_DIR/log"
 regval "$TA_KEY" Log_MaxLogNum 6 int
 chmod -R a+rwX "$TA_DIR"
+
+# 020 Master Installer: installer media for a run (the DVD layout: product folders beside
+# MasterInstaller.exe, which is started from its own folder). Each product folder holds the
+# InstallShield Setup.exe stand-in (file version 10.1.0.0 = the media version) and a package (.msi),
+# a small text file of tables read by the Windows Installer stand-in (stubs/WindowsInstaller/Msi.cs).
+# Needs the build of 020 (the README builds before this set-up). Run from the repository root.
+MI_OUT="${REPO:-$(pwd)}/020_BellatecMasterInstaller/src/bin/Debug/net48"
+mi_media() { # folder setup-name package-name product-code version upgrade-code
+  mkdir -p "$MI_OUT/$1"
+  cp "$MI_OUT/Setup.exe" "$MI_OUT/$1/$2"
+  printf 'Property\tProductCode\t%s\nProperty\tProductVersion\t%s\nProperty\tProductName\t%s\nProperty\tUpgradeCode\t%s\nProperty\tINSTALLDIR\t/opt/Bellatec/%s\n' \
+    "$4" "$5" "$1" "$6" "$1" > "$MI_OUT/$1/$3"
+}
+mi_media "STW Launchpad" Setup.exe "STW Launchpad.msi" "{E68E4DC3-EDEC-415F-B24A-1C86C3E16B9F}" 10.1.0.0 ""
+mi_media "ET" Setup.exe "Bellatec Electronic Technician 2009A v1.0-C10 (Build 1070).msi" "{5DEE1B81-A9B4-4857-B747-A07B8B23D976}" 10.1.0.0 "{04A89CC6-3AD1-40B3-B764-7B1CF0662ED7}"
+mi_media "SIS" setup.exe "Service Information System.msi" "{FB60CA06-8A5C-4866-96ED-C9E40DB0D733}" 2010.1.0.0 ""
+mi_media "Service Report" Setup.exe "Service Report.msi" "{6643F670-9051-4A6E-B0B6-19D363E6EFBC}" 10.1.0.0 "{E6FDF73E-D3BF-45C3-9294-BCC2BC15E67C}"
+mi_media "TA" setup.exe "Technical Analysis.msi" "{95CF0B25-DF61-4D34-B68E-004FAC24CE0B}" 10.1.0.0 ""
+mi_media "CBT" Setup.exe "Component Based Troubleshooting (CBT).msi" "{F8B92A31-A52D-49C2-B228-A793FF6A8FD8}" 10.1.0.0 ""
+mi_media "Upload Utility" Setup.exe "DBS Upload Utility.msi" "{9E68A6CA-8ECA-415D-A18B-C93298D35030}" 10.1.0.0 "{CBF44D6F-7B6F-4965-B461-FE3F802DF417}"
+mi_media "Data Technician" setup.exe "Data Technician.msi" "{B7326A8A-65FB-4A66-81DF-62B865B30FBA}" 10.1.0.0 ""
+mkdir -p "$MI_OUT/Advertisements" "$MI_OUT/EULA"
+for a in STW ET SIS SR TA CBT UU DT; do
+  printf '{\\rtf1\\ansi %s: product description.\\par}\n' "$a" > "$MI_OUT/Advertisements/${a}_en-US.rtf"
+done
+for e in STW ET SIS TA CBT; do
+  printf '{\\rtf1\\ansi %s licence agreement.\\par}\n' "$e" > "$MI_OUT/EULA/${e}_EULA_en-US.rtf"
+done
+# Service Report, as installed above (SOFTWARE\Bellatec\Service Report\Directory), is recorded as an installed
+# product of the Windows Installer stand-in at the media's version, with its upgrade code registered (uses regval).
+printf '{6643F670-9051-4A6E-B0B6-19D363E6EFBC}\t10.1.0.0\tService Report\t{E6FDF73E-D3BF-45C3-9294-BCC2BC15E67C}\t/opt/Bellatec/Service Report\n' \
+  > "$MI_OUT/InstalledProducts.txt"
+regval 'SOFTWARE\Microsoft\Windows\CurrentVersion\Installer\UpgradeCodes\E37FDF6EFB3D3C542949CB2CCB516EC7' 076F34661509E6A40B6B913D366EFECB ""

@@ -486,6 +486,14 @@ namespace Bellatec.MasterInstaller.BusinessLogic
                 apps.Add(app);
             }
 
+            // Data Technician
+            app = new DataTechInstaller();
+
+            if (app.Init() == 0)
+            {
+                apps.Add(app);
+            }
+
             return apps;
         }
 

@@ -6,13 +6,10 @@ using System.Drawing.Drawing2D;
 using System.Text;
 using System.Windows.Forms;
 
-using Bellatec.ServiceNetwork.BusinessLogic;
 using Bellatec.MasterInstaller.BusinessLogic;
 using Bellatec.MasterInstaller.BusinessLogic.Installers;
-using Bellatec.MasterInstaller.BusinessLogic.InstallerMetaData;
 using Dotnetrix.Controls;
 using Bellatec.MasterInstaller.Properties;
-using Bellatec.AppInterface;
 
 
 namespace Bellatec.MasterInstaller.GUI

@@ -135,11 +135,11 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
                         {
                             // /v passes the rest through to msiexec, so the inner quotes around
                             // the log path are escaped.
-                            startInfo.Arguments = "/s /v\"/qn /L*v \\\"" + InstallLogFile + "\"\"";
+                            startInfo.Arguments = "/s /v\"/qn /L*v \\\"" + InstallLogFile + "\\\"\"";
                         }
                         else
                         {
-                            startInfo.Arguments = "/v\"/L*v \"" + InstallLogFile + "\"\"";
+                            startInfo.Arguments = "/v\"/L*v \\\"" + InstallLogFile + "\\\"\"";
                         }
                         break;
                     default:
@@ -188,7 +188,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
                 myProcess.Exited -= new EventHandler(myProcess_Exited);
                 logger.Add("Install Completed");
                 // 3010 is the Windows Installer code for success with a reboot required.
-                if (myProcess.ExitCode == 0 || myProcess.ExitCode == 3010)
+                if (SetupExitCode == 0 || SetupExitCode == 3010)
                 {
                     InstallingState = STWInstallerState.Completed;
                 }
@@ -202,7 +202,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
                     logger.Add("Deleting the local directory: " + SourcePath);
                     Directory.Delete(SourcePath, true);
                 }
-                return myProcess.ExitCode;
+                return SetupExitCode;
             }
 
         }

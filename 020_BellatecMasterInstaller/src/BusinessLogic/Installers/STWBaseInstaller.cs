@@ -12,7 +12,6 @@ using Microsoft.Win32;
 using Bellatec.MasterInstaller.MSI;
 using Bellatec.MasterInstaller.Logger;
 using Bellatec.MasterInstaller.Properties;
-using Bellatec.MasterDataUtility;
 
 namespace Bellatec.MasterInstaller.BusinessLogic.Installers
 {
@@ -48,7 +47,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
         private STWInstallActions action;
         private Image applicationIcon;
         private Image bannerImage;
-        private string applicationDescription;
+        private string applicationDescription = ""; // Mono's RichTextBox.Rtf does not take null
         private string applicationEULA;
         private String installPath;
         /// <summary>
@@ -70,6 +69,15 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
         #endregion
 
         public abstract bool IsRunning();
+
+        /// <summary>
+        /// The setup's exit code. A Unix exit status keeps only its low 8 bits, so Windows Installer's
+        /// 3010 (success, restart required) arrives as 194 here and is read back as 3010.
+        /// </summary>
+        protected int SetupExitCode
+        {
+            get { return Environment.OSVersion.Platform == PlatformID.Unix && myProcess.ExitCode == (3010 & 0xFF) ? 3010 : myProcess.ExitCode; }
+        }
 
         #region Public Accessors
         public string GUID
@@ -307,7 +315,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
                         MyProcStart.FileName = Path.Combine(SourcePath, InstallerApp);
 
                         MyProcStart.Arguments = String.Format(
-                            "/s /v\"/qn {0} /L*v \\\"{1}\"\"",
+                            "/s /v\"/qn {0} /L*v \\\"{1}\\\"\"",
                             MSICommandInstructions,
                             MSILog);
                     }
@@ -316,7 +324,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
                         MyProcStart.FileName = Path.Combine(SourcePath, InstallerApp);
 
                         MyProcStart.Arguments = String.Format(
-                            "/v\"/L*v \"{0}\"\"",
+                            "/v\"/L*v \\\"{0}\\\"\"",
                             MSILog);
                     }
                     break;
@@ -335,7 +343,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
                         MyProcStart.FileName = Path.Combine(SourcePath, InstallerApp);
                     
                         MyProcStart.Arguments = String.Format(
-                            "/s /v\"/qn {0} /L*v \\\"{1}\"\"",
+                            "/s /v\"/qn {0} /L*v \\\"{1}\\\"\"",
                             MSICommandInstructions,
                             MSILog);
                     }
@@ -344,7 +352,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
                         MyProcStart.FileName = Path.Combine(SourcePath, InstallerApp);
 
                         MyProcStart.Arguments = String.Format(
-                            "/v\"{0} /L*v \\\"{1}\"\"",
+                            "/v\"{0} /L*v \\\"{1}\\\"\"",
                             MSICommandInstructions,
                             MSILog); ;
                     }
@@ -397,7 +405,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
 
             // Exit code 3010 is the Windows Installer code for success with a restart required, so
             // it counts as a completed install rather than a failure.
-            if (myProcess.ExitCode == 0 || myProcess.ExitCode == 3010)
+            if (SetupExitCode == 0 || SetupExitCode == 3010)
             {
                 InstallingState = STWInstallerState.Completed;
             }
@@ -419,7 +427,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
                 { }
             }
 
-            return myProcess.ExitCode;
+            return SetupExitCode;
         }
 
         public virtual ArrayList GetInstallActions()

@@ -3,7 +3,6 @@ using System.Diagnostics;
 using System.IO;
 using System.Windows.Forms;
 using Microsoft.Win32;
-using Bellatec.STWUtilities;
 
 using Bellatec.MasterInstaller.Properties;
 
@@ -18,7 +17,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
 
         private const string GUID_APP = "{6643F670-9051-4A6E-B0B6-19D363E6EFBC}";
         public const string APP_NAME = "STW Service Report";
-        private const string REG_APP_PATH = @"SOFTWARE\Bellatec Inc.\Service Report";
+        private const string REG_APP_PATH = @"SOFTWARE\Bellatec\Service Report";
         private const string REG_EXE_LOCATION = "Directory";
 
         private const string EXE_FILE_LOC = "Executables";
