@@ -186,6 +186,31 @@ regval "$TA_KEY" Log_Location "$TA_DIR/log"
 regval "$TA_KEY" Log_MaxLogNum 6 int
 chmod -R a+rwX "$TA_DIR"
 
+# 025 RptServer / 026 servicereport.dll: what the Service Report install leaves. Run from the repository root
+# (as root), inside stubs/setup.sh (uses its regval).
+# - HKLM SOFTWARE\Bellatec\Service Report\Directory: the install folder, with Rptxml (the XSL files of 026),
+#   Executables (the build output of 025: RptServer.exe, servicereport.dll) and Help.
+# - CommonApplicationData\Bellatec\Service Report: the data tree (labels, language names, code lists, themes;
+#   Database, Images, Temp, SpellCheck and Log start empty; the database is created by the program).
+# - The keys where SIS and the ET/TA/DT tools leave their files for the report (SIS parts, application data).
+REPO="${REPO:-$(pwd)}"
+SR_INSTALL="/opt/Bellatec/Service Report"
+SR_DATA="/usr/share/Bellatec/Service Report"
+mkdir -p "$SR_INSTALL/Help"
+ln -sfn "$REPO/026_BellatecServiceReport/src/Rptxml" "$SR_INSTALL/Rptxml"
+ln -sfn "$REPO/025_BellatecServiceReportServer/src/bin/Debug/net48" "$SR_INSTALL/Executables"
+regval 'SOFTWARE\Bellatec\Service Report' Directory "$SR_INSTALL/"
+for d in Database Images LabelXML LangNameXML LangXML Preferences SpellCheck Temp Themes/Logos Log; do mkdir -p "$SR_DATA/$d"; done
+cp -r "$REPO/026_BellatecServiceReport/src/AppData/." "$SR_DATA/"
+chmod -R a+rwX "$SR_DATA"
+mkdir -p /usr/share/Bellatec/SIS/PartsXML /usr/share/Bellatec/STW/AppXML
+chmod -R a+rwX /usr/share/Bellatec/SIS /usr/share/Bellatec/STW
+regval 'SOFTWARE\Bellatec Inc.\STW\APP_0C\General' InstLocation /usr/share/Bellatec/SIS
+regval 'SOFTWARE\Bellatec Inc.\STW\APP_0C\General' XMLLLocation PartsXML
+regval 'SOFTWARE\Bellatec Inc.\STW\General\AppXML' ETXMLFile /usr/share/Bellatec/STW/AppXML/ETData.xml
+regval 'SOFTWARE\Bellatec Inc.\STW\General\AppXML' TAXMLFile /usr/share/Bellatec/STW/AppXML/TAData.xml
+regval 'SOFTWARE\Bellatec Inc.\STW\General\AppXML' DTXMLFile /usr/share/Bellatec/STW/AppXML/DTData.xml
+
 # 020 Master Installer: installer media for a run (the DVD layout: product folders beside
 # MasterInstaller.exe, which is started from its own folder). Each product folder holds the
 # InstallShield Setup.exe stand-in (file version 10.1.0.0 = the media version) and a package (.msi),
@@ -218,3 +243,11 @@ done
 printf '{6643F670-9051-4A6E-B0B6-19D363E6EFBC}\t10.1.0.0\tService Report\t{E6FDF73E-D3BF-45C3-9294-BCC2BC15E67C}\t/opt/Bellatec/Service Report\n' \
   > "$MI_OUT/InstalledProducts.txt"
 regval 'SOFTWARE\Microsoft\Windows\CurrentVersion\Installer\UpgradeCodes\E37FDF6EFB3D3C542949CB2CCB516EC7' 076F34661509E6A40B6B913D366EFECB ""
+
+# --- 018 GetLogs / 019 LogViewer: what the Upload Utility install leaves, and the suite's log folders ---
+# (uses $here and regval from stubs/setup.sh). GetLogs finds STWTODBS.exe (015's build) through this key, as the
+# master installer 020 reads it; the log folders are the ones the writer parts create on first use.
+regval 'SOFTWARE\Bellatec Inc.\SIMS DBS Upload Utility' Location "$here/015_DBSUpload/src/bin/Debug/net48"
+for d in "CBT/Log" "TA/log" "STW/STWLaunchpadLog" "Service Report/Log" "SIMS DBS Upload Utility/Logs" Installer; do
+  mkdir -p "/usr/share/Bellatec/$d"; chmod a+rwX "/usr/share/Bellatec/$d"
+done

@@ -3,6 +3,9 @@ using System.CodeDom.Compiler;
 using System.ServiceModel;
 using Bellatec.SR.ServiceReportDataStructures;
 
+namespace Bellatec.SR.IntegratorDLL
+{
+
 [ServiceContract(ConfigurationName = "ISRIntegratorApp", CallbackContract = typeof(ISRIntegratorAppCallback), SessionMode = SessionMode.Required)]
 [GeneratedCode("System.ServiceModel", "3.0.0.0")]
 public interface ISRIntegratorApp
@@ -79,4 +82,5 @@ public interface ISRIntegratorServiceCallback
 
     [OperationContract(IsOneWay = true, Action = "http://tempuri.org/ISRIntegratorService/PingServiceReport")]
     void PingServiceReport();
+}
 }

@@ -271,12 +271,12 @@ Public Class frmMain
             If .DSN.Length = 0 Or .DSN = "DSN=(None);" _
                 Or .UserName.Length = 0 _
                 Or .Password.Length = 0 _
-                Or (.SIMSSetting = SRUpload.UploadOptions.DBSSIMSUpload.None _
-                And .NotesSetting = SRUpload.UploadOptions.DBSNotesUpload.None _
-                And .SMUSetting = SRUpload.UploadOptions.DBSSMUUpload.None _
-                And .LaborSetting = SRUpload.UploadOptions.DBSLaborUpload.None _
-                And .MiscellaneousUpload = SRUpload.UploadOptions.DBSMiscUpload.None _
-                And .MileageUpload = SRUpload.UploadOptions.DBSMileageUpload.None) Then
+                Or (.SIMSSetting = SRUpload.UploadOptions.DBSSIMSUpload.DBSNoSIMS _
+                And .NotesSetting = SRUpload.UploadOptions.DBSNotesUpload.DBSNoNotes _
+                And .SMUSetting = SRUpload.UploadOptions.DBSSMUUpload.DBSNoSMU _
+                And .LaborSetting = SRUpload.UploadOptions.DBSLaborUpload.DBSNoLabor _
+                And .MiscellaneousUpload = SRUpload.UploadOptions.DBSMiscUpload.DBSNoMisc _
+                And .MileageUpload = SRUpload.UploadOptions.DBSMileageUpload.DBSNoMileage) Then
 
                 Return ShowSettings()
             End If
@@ -605,6 +605,8 @@ Public Class frmMain
         ' Docking is laid out in reverse collection order. Putting the Fill grid first makes it
         ' take only the space left by the top combo, the folder tree and the splitter.
         Frame2.Controls.AddRange(New Control() {Me.gridSR, Me.Splitter1, Me.dirFolderList, Me.ShComboBox1})
+        ' Mono does not reorder controls that are already children, so the grid is put first here.
+        gridSR.BringToFront()
         ' The path combo drives the folder tree, and the folder tree drives the file list.
         ShComboBox1.FolderView = dirFolderList
         dirFolderList.FileView = gridSR
@@ -937,7 +939,7 @@ SetFolderError:
         ' The report is e-mailed only after a successful download. A failed download in e-mail
         ' mode falls through to the error dialog.
         If bEmailReport And bSucceed Then
-            Dim Email As New Bellatec.Utilities.EmailHelper.Email
+            Dim Email As New Bellatec.ServiceReport.Utility.Email
             Email.Subject = sFileName & ".stw"
             If Email.Attach(sFilePath) = False Then
                 MessageBox.Show(My.Resources.frmMain_RES_MSG_EMAILATTACH, My.Resources.frmMain_RES_ERROR, MessageBoxButtons.OK, MessageBoxIcon.Warning)

@@ -24,7 +24,7 @@ Friend Class frmODBCLogon
     ''' The DSN and description buffers are supplied by the caller. The lengths actually written
     ''' come back in pcbDSN and pcbDescription.
     ''' </summary>
-    Private Declare Function SQLDataSources Lib "ODBC32.DLL" (ByVal henv As Integer, ByVal fDirection As Short, ByVal szDSN As String, ByVal cbDSNMax As Short, _
+    Private Declare Function SQLDataSources Lib "ODBC32.DLL" (ByVal henv As IntPtr, ByVal fDirection As Short, ByVal szDSN As String, ByVal cbDSNMax As Short, _
                                                                                     ByRef pcbDSN As Short, ByVal szDescription As String, ByVal cbDescriptionMax As Short, _
                                                                                     ByRef pcbDescription As Short) As Short
 
@@ -32,7 +32,7 @@ Friend Class frmODBCLogon
     ''' This allocates an ODBC environment handle. A return of -1, the ODBC error code, skips the
     ''' DSN enumeration.
     ''' </summary>
-    Private Declare Function SQLAllocEnv Lib "ODBC32.DLL" (ByRef env As Integer) As Short
+    Private Declare Function SQLAllocEnv Lib "ODBC32.DLL" (ByRef env As IntPtr) As Short
 
     Public Sub New()
         MyBase.New()
@@ -80,8 +80,8 @@ Friend Class frmODBCLogon
         txtUID.Text = g_UploadOptions.UserName
         txtPWD.Text = g_UploadOptions.Password
 
-        If g_UploadOptions.SIMSSetting = UploadOptions.DBSSIMSUpload.SIMSUpload Then chkSIMS.Checked = True
-        If g_UploadOptions.SMUSetting = UploadOptions.DBSSMUUpload.SMUUpload Then chkSMU.Checked = True
+        If g_UploadOptions.SIMSSetting = UploadOptions.DBSSIMSUpload.DBSUploadSIMS Then chkSIMS.Checked = True
+        If g_UploadOptions.SMUSetting = UploadOptions.DBSSMUUpload.DBSUploadSMU Then chkSMU.Checked = True
 
 
         ' The order of these items fixes the stored numbers through the index+1 mapping.
@@ -510,7 +510,7 @@ Friend Class frmODBCLogon
         Dim i1 As Short
         Dim i2 As Short
         Dim i3 As Short
-        Dim env As Integer
+        Dim env As IntPtr
         Dim sDriver, sDesc, sDSN, sTmp As String
         ' Find the ODBC sources.
         sDSN = String.Empty

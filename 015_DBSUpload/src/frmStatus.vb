@@ -85,13 +85,13 @@ Public Class frmStatus
         ' enabled and notes set to anything but dbsNoNotes gives 8 + 3 = 11.
         Dim tmp As Integer = 8
         With m_Controller.Options
-            If .MileageUpload = UploadOptions.DBSMileageUpload.dbsMileageUpload Then tmp += 1
-            If .MiscellaneousUpload = UploadOptions.DBSMiscUpload.dbsMiscUpload Then tmp += 1
-            If .LaborSetting = UploadOptions.DBSLaborUpload.dbsLaborUpload Then tmp += 1
+            If .MileageUpload = UploadOptions.DBSMileageUpload.DBSUploadMileage Then tmp += 1
+            If .MiscellaneousUpload = UploadOptions.DBSMiscUpload.DBSUploadMisc Then tmp += 1
+            If .LaborSetting = UploadOptions.DBSLaborUpload.DBSUploadlabor Then tmp += 1
 
             'SIMS and SMU Upload added - July 5, 2007
-            If .SIMSSetting = UploadOptions.DBSSIMSUpload.dbsSIMSUpload Then tmp += 1
-            If .SMUSetting = UploadOptions.DBSSMUUpload.dbsSMUUpload Then tmp += 1
+            If .SIMSSetting = UploadOptions.DBSSIMSUpload.DBSUploadSIMS Then tmp += 1
+            If .SMUSetting = UploadOptions.DBSSMUUpload.DBSUploadSMU Then tmp += 1
 
             If .NotesSetting <> UploadOptions.DBSNotesUpload.dbsNoNotes Then tmp += 1
         End With
@@ -107,6 +107,14 @@ Public Class frmStatus
 
         ' The upload starts from Load, so the events above are already attached when it runs.
         UploadFile(m_File)
+    End Sub
+
+    ' Runs the upload on a worker thread through the controller's Object overload; the controller's
+    ' events then report progress and close this dialog.
+    Private Sub UploadFile(ByVal sFile As String)
+        Dim worker As New Thread(AddressOf m_Controller.Upload)
+        worker.IsBackground = True
+        worker.Start(sFile)
     End Sub
 
 

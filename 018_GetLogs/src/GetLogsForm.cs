@@ -4,7 +4,7 @@ using System.IO;
 using System.Windows.Forms;
 using System.Security;
 using Microsoft.Win32;
-using ionic.utils.zip;
+using Ionic.Utils.Zip;
 using System.Diagnostics;
 
 namespace GetLogs
@@ -130,8 +130,8 @@ namespace GetLogs
                 string programFiles = AppendBackslash(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles));
                 string systemDir = AppendBackslash(Environment.GetFolderPath(Environment.SpecialFolder.System));
                 // Cuts at the first "system", e.g. "C:\Windows\System32\" becomes "C:\Windows\".
-                // If "system" is absent, IndexOf gives -1, Remove throws, and the catch below
-                // returns false.
+                // If "system" is absent (Mono's System folder is empty), the path is left as it is.
+                if (systemDir.IndexOf("system", StringComparison.InvariantCultureIgnoreCase) >= 0)
                 systemDir = systemDir.Remove(systemDir.IndexOf("system", StringComparison.InvariantCultureIgnoreCase));
                 //Delete any existing file
                 if (File.Exists(zipFileName))
@@ -177,7 +177,7 @@ namespace GetLogs
                 //STW logs
                 if (checkBoxSTW.Checked)
                 {
-                    string sLogDir = commonAppData + "Bellatec\\STW\\log";
+                    string sLogDir = commonAppData + "Bellatec\\STW\\STWLaunchpadLog";
                     if ( Directory.Exists(sLogDir))
                     {
                         AddDirectory(zip, sLogDir);
@@ -199,7 +199,13 @@ namespace GetLogs
                 //CBT (batch tool)
                 if (checkBoxCBT.Checked)
                 {
-                    AddDirectory(zip, commonAppData + "\\Bellatec\\CBT\\log");
+                    AddDirectory(zip, commonAppData + "\\Bellatec\\CBT\\Log");
+                }
+
+                //Installation logs (master installer and the product installers)
+                if (checkBoxInstall.Checked)
+                {
+                    AddDirectory(zip, commonAppData + "Bellatec\\Installer");
                 }
                 
                 zip.Save();
@@ -267,7 +273,7 @@ namespace GetLogs
         private string GetSRLogPath(string sCommonAppDataPath)
         {
             string srLogFile;
-            srLogFile = sCommonAppDataPath + "Bellatec\\Service Report\\log";
+            srLogFile = sCommonAppDataPath + "Bellatec\\Service Report\\Log";
 
             return srLogFile;
         }
@@ -294,7 +300,7 @@ namespace GetLogs
             RegistryKey hkey;
             RegistryKey rk = Registry.LocalMachine;
 
-            hkey = rk.OpenSubKey("SOFTWARE\\Bellatec\\SIMS DBS Upload Utility");
+            hkey = rk.OpenSubKey("SOFTWARE\\Bellatec Inc.\\SIMS DBS Upload Utility");
             if (hkey == null)
             {
                 //key does not exist, software is not installed

@@ -1,8 +1,5 @@
 namespace Bellatec.ServiceReportServer
 {
-    using Bellatec.ServiceReport.ConfigManagement;
-    using Bellatec.ServiceReport.MachineParameters;
-    using Bellatec.ServiceReport.View;
 
     /// <summary>
     /// Collection of constants used in the application.

@@ -11,7 +11,7 @@ namespace Bellatec.ServiceReport
 	/// Summary description for ExceptionWriter.
 	/// </summary>
 	/// 
-	public class ExceptionWriter
+	public partial class ExceptionWriter
 	{
 		/// <summary>
 		/// Fragments that are joined into one header line for each log entry.

@@ -30,20 +30,22 @@ namespace Bellatec.ServiceReportSearch
 		// Search the directory tree
 		private void ScanFolder(string startingPath, bool recursiveFolderSearch)
 		{
+			if (_bgWorker.CancellationPending)
+				return;
 			try
 			{
-				// Plain listing only to trigger UnauthorizedAccessException early, so a locked
-				// folder is skipped as a whole.
+				// Plain listing triggers UnauthorizedAccessException early, so a locked folder is
+				// skipped as a whole; the report files are picked from it by extension, in any case.
 				string[] starting = Directory.GetFiles(startingPath);		// Check for access denied
 
 				if (_searchCriteria.FileTypeSTW)
 				{
-					string[] stw = Directory.GetFiles(startingPath, "*.stw");
+					string[] stw = Array.FindAll(starting, f => f.EndsWith(".stw", StringComparison.OrdinalIgnoreCase));
 					CheckAgainstCriteria(stw);
 				}
 				if (_searchCriteria.FileTypeXML)
 				{
-					string[] xml = Directory.GetFiles(startingPath, "*.xml");
+					string[] xml = Array.FindAll(starting, f => f.EndsWith(".xml", StringComparison.OrdinalIgnoreCase));
 					CheckAgainstCriteria(xml);
 				}
 
@@ -78,8 +80,7 @@ namespace Bellatec.ServiceReportSearch
 					_resultArray.Add(sr);
 				}
 
-				// Cancellation is checked per file, and only this loop breaks; ScanFolder keeps
-				// walking folders and calls this again.
+				// Cancellation is checked per file; ScanFolder stops walking folders too.
 				if (_bgWorker.CancellationPending)
 					break;
 			}

@@ -28,7 +28,7 @@ namespace Bellatec.ServiceReportSearch
 		{
 			// Rebuilds the full path from the parts that Path.GetDirectoryName and GetFileName
 			// split.
-			get { return _filePath + "\\" + _fileName; }
+			get { return System.IO.Path.Combine(_filePath, _fileName); }
 		}
 
 		public override string ToString()

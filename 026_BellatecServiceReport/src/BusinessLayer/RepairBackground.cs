@@ -3,7 +3,6 @@ using System.Reflection;
 using System.Text;
 using System.Data;
 using System.Xml;
-using Bellatec.ServiceReport.Common;
 using Bellatec.ServiceReport.Data;
 using Bellatec.ServiceReport.Utility;
 

@@ -524,6 +524,8 @@ namespace Bellatec.ServiceReport.Forms
 			if (this.Visible)
             {
 				this.Hide();
+				// Mono leaves the other windows disabled when a modal dialog ends by hiding.
+				foreach (Form form in Application.OpenForms) form.Enabled = true;
             }
 		}
 

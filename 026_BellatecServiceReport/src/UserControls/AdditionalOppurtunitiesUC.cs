@@ -173,7 +173,7 @@ namespace Bellatec.ServiceReport.UserControls
 			this.cmbAdditionalRequest = new System.Windows.Forms.ComboBox();
 			this.cmbRequestAdditionalService = new System.Windows.Forms.ComboBox();
 			this.cmbRequestPSSR = new System.Windows.Forms.ComboBox();
-			this.txtComments = new Bellatec.ServiceReport.FrmCustomMultiLineTB();
+			this.txtComments = new Bellatec.ServiceReport.UserControls.FrmCustomMultiLineTB();
 			this.grpContainer.SuspendLayout();
 			// 
 			// grpContainer

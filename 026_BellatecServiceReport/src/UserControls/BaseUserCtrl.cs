@@ -11,7 +11,6 @@ using Bellatec.ServiceReport.Utility;
 using Bellatec.ServiceReport.Forms;
 
 
-using Bellatec.SR.WSDataStructures;
 
 
 namespace Bellatec.ServiceReport.UserControls
@@ -83,7 +82,7 @@ namespace Bellatec.ServiceReport.UserControls
 			this.components = new System.ComponentModel.Container();
 			System.Resources.ResourceManager resources = new System.Resources.ResourceManager(typeof(BaseUserCtrl));
 			this.grpContainer = new System.Windows.Forms.GroupBox();
-			this.lblSectionTitle = new Bellatec.ServiceReport.FrmCustomButton();
+			this.lblSectionTitle = new Bellatec.ServiceReport.UserControls.FrmCustomButton();
 			this.imgList = new System.Windows.Forms.ImageList(this.components);
 			this.helpProvider = new System.Windows.Forms.HelpProvider();
 			this.SuspendLayout();

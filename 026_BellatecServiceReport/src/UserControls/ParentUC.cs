@@ -46,7 +46,7 @@ namespace Bellatec.ServiceReport.UserControls
 
 		// XML transformation routine constants
 		private const string XML_CONVERT_2004A = "Convert2004A.xsl";
-		private const string XML_CONVERT_2006B = "Convert2006b.xsl";
+		private const string XML_CONVERT_2006B = "Convert2006B.xsl";
 
 		// General error message constants
 		private const string ERR_MSG_CREATENEWFILE = "str-10400";
@@ -70,7 +70,7 @@ namespace Bellatec.ServiceReport.UserControls
 		private const string ERR_MSG_EMAILSEND = "str-9209";
 		private const string ERR_MSG_EMAILSAVE = "str-9210";
 		private const string EMAIL_PREFIX = "str-9211";
-		private const string ERR_MSG_EMAILATTACH = "stw-9212";
+		private const string ERR_MSG_EMAILATTACH = "str-9212";
 		private const string ERR_MSG_REPORTSAVE = "str-9252";
 		private const string ERR_MSG_FILELOCKED = "str-9257";
 		private const string ERR_MSG_FILELOCKFAILED = "str-9258";
@@ -235,6 +235,26 @@ namespace Bellatec.ServiceReport.UserControls
 			// assignment always counts as a change.
 			ExecutionMode = 1;
 
+            // The log, the integrator data structure and the subscription are set up before the
+            // first report is created, so that CreateReport logs and makes the first Join.
+            if (!ExceptionWriter.Initialize())
+            {
+                MsgBox.Show(ERR_MSG_LOGGING, MsgBoxButtons.OK);
+            }
+            currentSRdataStructure = new Bellatec.SR.ServiceReportDataStructures.ServiceReport();
+            subscribeService = new SubscribeService();
+            System.Random randno = new Random();
+            // The unique ID is a random non-negative int. It is not checked against other running
+            // instances, so two reports could receive the same ID.
+            currentSRdataStructure.SRUniqueID = randno.Next().ToString();
+
+            // connect to the integrator if it is running
+            subscribeService.ReceiveAttachment += new SubscribeService.ReceiveAttachmentEventHandler(subscribeService_ReceiveAttachment);
+            // The attachment handler is attached before Connect so that no attachment delivered
+            // during connection is missed.
+            subscribeService.Connect();
+            ExceptionWriter.WriteInfoToDBLog(Bellatec.ServiceReport.Exceptions.AppID.ServiceReport, "Connected to the service with the following ID: " + currentSRdataStructure.SRUniqueID);
+
             // Create Report allowing the first set of preferences to be loaded
             CreateReport();
 
@@ -282,34 +302,12 @@ namespace Bellatec.ServiceReport.UserControls
         private void ParentUC_Load(object sender, System.EventArgs e)
         {
             Cursor.Current = Cursors.WaitCursor;
-            if (!ExceptionWriter.Initialize())
-            {
-                MsgBox.Show(ERR_MSG_LOGGING, MsgBoxButtons.OK);
-            }
             ExceptionWriter.WriteInfoToDBLog(Bellatec.ServiceReport.Exceptions.AppID.ServiceReport, "The Service Report C# component is loading.");
             this.ExpandAll();
             mReportHeaderUC.Focus();
 
-            // The integrator data structure and the subscription are created in Load, not in the
-            // constructor. CreateReport, called from the constructor, therefore runs before they
-            // exist, and any failure there is caught and logged. CreateReport is also where the
-            // first Join happens.
-            currentSRdataStructure = new Bellatec.SR.ServiceReportDataStructures.ServiceReport();
-            subscribeService = new SubscribeService();
-            System.Random randno = new Random();
-            // The unique ID is a random non-negative int. It is not checked against other running
-            // instances, so two reports could receive the same ID.
-            currentSRdataStructure.SRUniqueID = randno.Next().ToString();
-
             // respond to properties changed events
             mReportHeaderUC.PropertyChanged += new PropertyChangedEventHandler(this.UpdateHeaderRptService);
-
-            // connect to the integrator if it is running
-            subscribeService.ReceiveAttachment += new SubscribeService.ReceiveAttachmentEventHandler(subscribeService_ReceiveAttachment);
-            // The attachment handler is attached before Connect so that no attachment delivered
-            // during connection is missed.
-            subscribeService.Connect();
-            ExceptionWriter.WriteInfoToDBLog(Bellatec.ServiceReport.Exceptions.AppID.ServiceReport, "Connected to the service with the following ID: " + currentSRdataStructure.SRUniqueID);
 
             // respond to most recent parts for header info
             this.mPartsUC.PartsDataAddedEvent += new PartsUC.PartsDataAddedEventDelegate(ReceivePartsDataAddedEvent);
@@ -1019,6 +1017,7 @@ namespace Bellatec.ServiceReport.UserControls
             sisinfo.ReportSegment = mWorkOrderManager.CurrentWorkOrder.mSegment;
             DataSet tempDS = new DataSet();
             string sisFileName = RegHelper.GetSISFileName();
+            sisinfo.PartsFileName = sisFileName;
             if (System.IO.File.Exists(sisFileName))
             {
                 tempDS.ReadXml(sisFileName);
@@ -1551,10 +1550,16 @@ namespace Bellatec.ServiceReport.UserControls
                     options.FontType = Chive.Apoc.Render.Pdf.FontType.Subset;
                     driver.Options = options;
                     string xslfo = Chive.Apoc.XslTransformer.Transform(pdfTemporaryXmlFileName, xslpath);
-                    // This FileMode.Create stream replaces any existing PDF at that path. If
-                    // GenerateXMLForPrinting returns false, no PDF is written, yet the method
-                    // still returns true.
-                    driver.Render(xslfo, new System.IO.FileStream(strPdfFileName, System.IO.FileMode.Create));
+                    // This FileMode.Create stream replaces any existing PDF at that path, and is
+                    // closed once the PDF is written.
+                    using (System.IO.FileStream pdfStream = new System.IO.FileStream(strPdfFileName, System.IO.FileMode.Create))
+                    {
+                        driver.Render(xslfo, pdfStream);
+                    }
+                }
+                else
+                {
+                    throw new Exception("The XML for the PDF could not be generated");
                 }
             }
             catch (System.Exception e)
@@ -2115,8 +2120,6 @@ namespace Bellatec.ServiceReport.UserControls
                 case "2007B":
                 case "2007A":
                 case "2006B":
-                    // This file name is written with an uppercase B, unlike XML_CONVERT_2006B.
-                    // That only matters on a case-sensitive file system.
                     strConvertTempPath = RegHelper.GetProgramFilesRptXMLFolder() + "Convert2006B.xsl";
                     XMLHelper.ConvertXMLFromString(oldRepDoc.InnerXml, strConvertTempPath, TemporaryFileName);
                     blnResult = true;
@@ -2305,11 +2308,15 @@ namespace Bellatec.ServiceReport.UserControls
 
         void subscribeService_ReceiveAttachment(object sender, ReceiveAttachmentEventArgs re)
         {
+            // The integrator calls back on its own thread: the attachment is added on the UI thread.
+            if (this.InvokeRequired)
+            {
+                this.BeginInvoke(new SubscribeService.ReceiveAttachmentEventHandler(subscribeService_ReceiveAttachment), sender, re);
+                return;
+            }
             ExceptionWriter.WriteInfoToDBLog(Bellatec.ServiceReport.Exceptions.AppID.ServiceReport, "Receiving an attachment to the currently running report");
-            // This raises ReceivedAttachment before adding the file, and it throws
-            // NullReferenceException if no one has subscribed. The outer event source receives
-            // that exception.
-            receivedAttachmentHandler(this,new System.EventArgs());
+            // This raises ReceivedAttachment, when the host subscribed it, before adding the file.
+            if (receivedAttachmentHandler != null) receivedAttachmentHandler(this,new System.EventArgs());
             this.AddAttachmentFile(re.attachmentLocation);
         }
 

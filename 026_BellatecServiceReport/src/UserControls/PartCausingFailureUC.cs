@@ -3,7 +3,6 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 using System.Data;
-using Bellatec.ServiceReport.DataAccess;
 using Bellatec.ServiceReport.BusinessLayer;
 using Bellatec.ServiceReport.Utility;
 using Bellatec.ServiceReport.Forms;
@@ -405,7 +404,7 @@ namespace Bellatec.ServiceReport.UserControls
         {
             get
             {
-                return BusinessLayer.UserInterface.PartCausingFailure;
+                return UserInterface.PartCausingFailure;
             }
         }
 

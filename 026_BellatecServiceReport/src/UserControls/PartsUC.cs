@@ -5,7 +5,6 @@ using System.Data;
 using System.IO;
 using System.Xml;
 using Bellatec.ServiceReport.BusinessLayer;
-using Bellatec.ServiceReport.Controls;
 using Bellatec.ServiceReport.Forms;
 using Bellatec.ServiceReport.Utility;
 

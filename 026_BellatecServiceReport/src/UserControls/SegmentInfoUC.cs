@@ -175,7 +175,7 @@ namespace Bellatec.ServiceReport.UserControls
 		private void InitializeComponent()
 		{
 			this.lblInstruction = new System.Windows.Forms.Label();
-			this.txtInstruction = new Bellatec.ServiceReport.FrmCustomMultiLineTB();
+			this.txtInstruction = new Bellatec.ServiceReport.UserControls.FrmCustomMultiLineTB();
 			this.dtpWOStartDate = new System.Windows.Forms.DateTimePicker();
 			this.lblJobCode = new System.Windows.Forms.Label();
 			this.lblWOStartDate = new System.Windows.Forms.Label();

@@ -167,12 +167,12 @@ namespace Bellatec.ServiceReport.UserControls
         }
 		private void InitializeComponent()
 		{
-            this.btnAddSegment = new Bellatec.ServiceReport.FrmCustomButton();
-            this.btnDelete = new Bellatec.ServiceReport.FrmCustomButton();
-            this.btnRename = new Bellatec.ServiceReport.FrmCustomButton();
+            this.btnAddSegment = new Bellatec.ServiceReport.UserControls.FrmCustomButton();
+            this.btnDelete = new Bellatec.ServiceReport.UserControls.FrmCustomButton();
+            this.btnRename = new Bellatec.ServiceReport.UserControls.FrmCustomButton();
             this.lstSegments = new System.Windows.Forms.ListBox();
             this.pnlButtons = new System.Windows.Forms.Panel();
-            this.btnAddOperation = new Bellatec.ServiceReport.FrmCustomButton();
+            this.btnAddOperation = new Bellatec.ServiceReport.UserControls.FrmCustomButton();
             this.lblSegments = new System.Windows.Forms.Label();
             this.helpProvider = new System.Windows.Forms.HelpProvider();
             this.pnlButtons.SuspendLayout();

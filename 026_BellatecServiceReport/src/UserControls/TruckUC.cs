@@ -4,7 +4,6 @@ using System.Data;
 using System.Windows.Forms;
 using AxWSPELLLib;
 using Bellatec.ServiceReport.BusinessLayer;
-using Bellatec.ServiceReport.ServiceReportDataStructures;
 using Bellatec.ServiceReport.Utility;
 
 #endregion

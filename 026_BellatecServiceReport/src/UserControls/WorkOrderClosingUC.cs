@@ -7,7 +7,6 @@ using System.Reflection;
 using System.Windows.Forms;
 using AxWSPELLLib;
 using Bellatec.ServiceReport.BusinessLayer;
-using Bellatec.ServiceReport.Service.Interface;
 using Bellatec.ServiceReport.Utility;
 
 namespace Bellatec.ServiceReport.UserControls

@@ -10,7 +10,7 @@ using System.Reflection;
 
 namespace Bellatec.ServiceReport.Utility
 {
-	public class Preferences
+	public partial class Preferences
 	{
 		private static Preferences instance = null;
 		private static readonly object lockObject = new object();
@@ -99,14 +99,14 @@ namespace Bellatec.ServiceReport.Utility
 
 
 		/// <summary>
-		/// Picks the option set for the current view. Any view other than Report or CustomerReport
+		/// Picks the option set for the current view. Any view other than ServiceReport or CustomerReport
 		/// throws.
 		/// </summary>
 		public ViewOptions CurrentViewOptions
 		{
 			get
 			{
-				if (m_enmCurrentView == ReportView.Report)
+				if (m_enmCurrentView == ReportView.ServiceReport)
 					return m_objServiceReportOptions;
 				else if (m_enmCurrentView == ReportView.CustomerReport)
 					return m_objCustomerReportOptions;
@@ -314,7 +314,7 @@ namespace Bellatec.ServiceReport.Utility
 		/// Writes every preference to the user preference file, overwriting it. Booleans are saved
 		/// in upper case and read back by ReadPreferenceXML.
 		/// </summary>
-		public void SavePreferencesToFile() 
+		public void SavePreferencesToFile(int ExecutionMode) 
 		{
 			XmlDocument doc = new XmlDocument();
 			XMLHelper.AddDocumentElement2XmlDoc(ref doc, "STWPreference");
@@ -388,8 +388,8 @@ namespace Bellatec.ServiceReport.Utility
 			if(!Directory.Exists(strPath))
 				Directory.CreateDirectory(strPath);
 
-			//normal report mode
-			string strPrefFileName = RegHelper.GetUserPreferenceFileName(1);
+			// the file of the execution mode the report runs in
+			string strPrefFileName = RegHelper.GetUserPreferenceFileName(ExecutionMode);
 			StreamWriter strWri = new StreamWriter(strPrefFileName);
 			strWri.Write(doc.OuterXml);
 			strWri.Flush();

@@ -467,6 +467,7 @@ namespace Bellatec.ServiceReport.Utility
 		{
 			string strFolder = GetCommonAppDataFolder() + AppendBackslash(APP_DATA_DATABASE); 
 			string strFile = strFolder + FILENAME_DB_FILE;
+			if (!File.Exists(strFile) && Directory.Exists(strFolder)) Bellatec.ServiceReport.Data.DataAccess.CreateDatabase(strFile);
 			return CheckFileExists(strFile);
 		}
 		/// <summary>

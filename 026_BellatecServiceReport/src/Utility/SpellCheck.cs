@@ -1,6 +1,5 @@
 using System;
 using System.Windows.Forms;
-using Apoc;
 using AxWSPELLLib;
 
 namespace Bellatec.ServiceReport.Utility

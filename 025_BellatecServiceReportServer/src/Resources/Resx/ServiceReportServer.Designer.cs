@@ -538,7 +538,7 @@ namespace Bellatec.ServiceReportServer.Resources.Resx {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to You did not select a language. English han been selected as the default..
+        ///   Looks up a localized string similar to You did not select a language. English has been selected as the default..
         /// </summary>
         internal static string srsrv_frmMain_promptLanguageChange {
             get {

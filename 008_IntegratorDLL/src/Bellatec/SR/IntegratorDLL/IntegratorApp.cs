@@ -75,9 +75,9 @@ namespace Bellatec.SR.IntegratorDLL
             }
             catch (Exception ex)
             {
-                // Rethrowing here resets the stack trace, and since this runs on the WCF async
-                // callback thread, the exception does not reach the caller of GetServiceReports.
-                throw ex;
+                // This runs on the WCF async callback thread, where a rethrow would end the
+                // process; a failed call is handled as a failed session.
+                HandleEndGetServiceReports(null);
             }
         }
         private void HandleEndGetServiceReports(ServiceReport[] list)
@@ -239,43 +239,29 @@ namespace Bellatec.SR.IntegratorDLL
         }
         public void DisConnect()
         {
-            try
-            {
-                // Close throws if the client is null or faulted; the catch and finally still run
-                // AbortProxy, which handles the null case.
-                srintegratorAppClient.Close(); //do a graceful Disconnect
-            }
-            catch
-            {
-            }
-            finally
-            {
-                AbortProxy();//if the above command did not succeed, abort the proxy
-            }
+            // A duplex session client's Close() blocks for the whole close timeout on Mono, so the
+            // proxy is aborted at once; AbortProxy handles the null case.
+            AbortProxy();
         }
         private void AbortProxy()
         {
             if (srintegratorAppClient != null)
             {
 
-                // Abort leaves the channel closed, so the Close call that follows is expected to
-                // do nothing further.
+                // Abort leaves the channel closed; a Close after it hangs on Mono.
                 srintegratorAppClient.Abort();
-                srintegratorAppClient.Close();
                 srintegratorAppClient = null;
-                // Dispose nulls serviceController, so any later Connect or CreateHost on this
-                // singleton throws NullReferenceException.
+                // Dispose keeps serviceController, so a later Connect on this singleton reopens
+                // the host and a new client.
                 Dispose();
             }
         }
 
         private void Dispose()
         {
-            // Sends 128 to the service before the controller reference is dropped; this is the
-            // counterpart of the 255 sent in CreateHost.
+            // Sends 128 to the service; this is the counterpart of the 255 sent in CreateHost.
             serviceController.ExecuteCommand(128);
             srintegratorAppClient = null;
-            serviceController = null;
             IntegratorProxyEvent = null;
             IntegratorProxyCallBackEvent = null;
         }

@@ -1,55 +1,5 @@
 namespace Bellatec.SR.IntegratorDLL {
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "3.0.0.0")]
-    [System.ServiceModel.ServiceContractAttribute(ConfigurationName="IntegratorDLL.SRIntegratorService", CallbackContract=typeof(Bellatec.SR.IntegratorDLL.ISRIntegratorServiceCallback))]
-    public interface ISRIntegratorService {
-        
-        [System.ServiceModel.OperationContractAttribute(Action="http://tempuri.org/SRIntegratorService/Join", ReplyAction="http://tempuri.org/SRIntegratorService/JoinResponse")]
-        bool Join(Bellatec.SR.ServiceReportDataStructures.ServiceReport serviceReport);
-
-        [System.ServiceModel.OperationContractAttribute(AsyncPattern=true, Action="http://tempuri.org/SRIntegratorService/Join", ReplyAction="http://tempuri.org/SRIntegratorService/JoinResponse")]
-        System.IAsyncResult BeginJoin(Bellatec.SR.ServiceReportDataStructures.ServiceReport serviceReport, System.AsyncCallback callback, object asyncState);
-        
-        bool EndJoin(System.IAsyncResult result);
-
-        [System.ServiceModel.OperationContractAttribute(Action="http://tempuri.org/SRIntegratorService/Update", ReplyAction="http://tempuri.org/SRIntegratorService/UpdateResponse")]
-        bool Update(Bellatec.SR.ServiceReportDataStructures.ServiceReport serviceReport);
-
-        [System.ServiceModel.OperationContractAttribute(AsyncPattern=true, Action="http://tempuri.org/SRIntegratorService/Update", ReplyAction="http://tempuri.org/SRIntegratorService/UpdateResponse")]
-        System.IAsyncResult BeginUpdate(Bellatec.SR.ServiceReportDataStructures.ServiceReport serviceReport, System.AsyncCallback callback, object asyncState);
-        
-        bool EndUpdate(System.IAsyncResult result);
-
-        [System.ServiceModel.OperationContractAttribute(Action="http://tempuri.org/SRIntegratorService/Leave", ReplyAction="*")]
-        void Leave();
-
-        [System.ServiceModel.OperationContractAttribute(Action="http://tempuri.org/SRIntegratorService/ServiceReportResponse", ReplyAction="*")]
-        void ServiceReportResponse();
-        
-        [System.ServiceModel.OperationContractAttribute(Action="http://tempuri.org/SRIntegratorService/AttachmentReceived", ReplyAction="*")]
-        void AttachmentReceived();
-    }
-    
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "3.0.0.0")]
-    public interface ISRIntegratorServiceCallback {
-        
-        [System.ServiceModel.OperationContractAttribute(Action="http://integrator.example/SRIntegratorService/ExtractServiceReport", ReplyAction="http://tempuri.org/SRIntegratorService/ExtractServiceReportResponse")]
-        Bellatec.SR.ServiceReportDataStructures.ServiceReport ExtractServiceReport(string joinID);
-        
-        [System.ServiceModel.OperationContractAttribute(AsyncPattern=true, Action="http://integrator.example/SRIntegratorService/ExtractServiceReport", ReplyAction="http://tempuri.org/SRIntegratorService/ExtractServiceReportResponse")]
-        System.IAsyncResult BeginExtractServiceReport(string joinID, System.AsyncCallback callback, object asyncState);
-        
-        Bellatec.SR.ServiceReportDataStructures.ServiceReport EndExtractServiceReport(System.IAsyncResult result);
-
-        [System.ServiceModel.OperationContractAttribute(Action="http://integrator.example/SRIntegratorService/RequestAttachment", ReplyAction="http://tempuri.org/SRIntegratorService/RequestAttachmentResponse")]
-        Bellatec.SR.ServiceReportDataStructures.Attachment RequestAttachment(string joinID, string attachmentID);
-        
-        [System.ServiceModel.OperationContractAttribute(AsyncPattern=true, Action="http://integrator.example/SRIntegratorService/RequestAttachment", ReplyAction="http://tempuri.org/SRIntegratorService/RequestAttachmentResponse")]
-        System.IAsyncResult BeginRequestAttachment(string joinID, string attachmentID, System.AsyncCallback callback, object asyncState);
-        
-        Bellatec.SR.ServiceReportDataStructures.Attachment EndRequestAttachment(System.IAsyncResult result);
-    }
-    
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "3.0.0.0")]
     public interface ISRIntegratorServiceChannel : Bellatec.SR.IntegratorDLL.ISRIntegratorService, System.ServiceModel.IClientChannel {
     }
     
@@ -118,28 +68,6 @@ namespace Bellatec.SR.IntegratorDLL {
 
 namespace Bellatec.SR.IntegratorDLL {
     
-    
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "3.0.0.0")]
-    [System.ServiceModel.ServiceContractAttribute(ConfigurationName="IntegratorDLL.SRIntegratorApp", CallbackContract=typeof(Bellatec.SR.IntegratorDLL.ISRIntegratorAppCallback))]
-    public interface ISRIntegratorApp {
-        
-        [System.ServiceModel.OperationContractAttribute(Action="http://tempuri.org/SRIntegratorApp/IntegratorAppEnter", ReplyAction="*")]
-        void IntegratorAppEnter(string IntegratorAppID);
-        
-        [System.ServiceModel.OperationContractAttribute(Action="http://tempuri.org/SRIntegratorApp/IntegratorAppExit", ReplyAction="*")]
-        void IntegratorAppExit(string IntegratorAppID);
-
-        [System.ServiceModel.OperationContractAttribute(Action="http://tempuri.org/SRIntegratorApp/GetServiceReports", ReplyAction="http://tempuri.org/SRIntegratorApp/GetServiceReportsResponse")]
-        Bellatec.SR.ServiceReportDataStructures.ServiceReport[] GetServiceReports();
-        
-        [System.ServiceModel.OperationContractAttribute(AsyncPattern=true, Action="http://tempuri.org/SRIntegratorApp/GetServiceReports", ReplyAction="http://tempuri.org/SRIntegratorApp/GetServiceReportsResponse")]
-        System.IAsyncResult BeginGetServiceReports(System.AsyncCallback callback, object asyncState);
-        
-        Bellatec.SR.ServiceReportDataStructures.ServiceReport[] EndGetServiceReports(System.IAsyncResult result);
-
-        [System.ServiceModel.OperationContractAttribute(Action="http://tempuri.org/SRIntegratorApp/SendAttachment", ReplyAction="*")]
-        void SendAttachment(string to, string location);
-    }
     
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "3.0.0.0")]
     public interface ISRIntegratorAppChannel : Bellatec.SR.IntegratorDLL.ISRIntegratorApp, System.ServiceModel.IClientChannel {

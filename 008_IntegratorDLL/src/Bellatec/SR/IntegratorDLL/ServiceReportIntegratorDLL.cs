@@ -66,7 +66,7 @@ namespace Bellatec.SR.IntegratorDLL
             // failing handler cannot keep the acknowledgement from being sent.
             srIntegratorServiceClient.AttachmentReceived();
             ServiceReportCallBackEventArgs e = new ServiceReportCallBackEventArgs();
-            e.SRcallbackType = ServiceReportCallBackType.ReceiveAttachment;
+            e.SRcallbackType = ServiceReportCallBackType.AttachmentReceived;
             e.location = location;
             OnProxyCallBackEvent(e);
         }
@@ -102,7 +102,7 @@ namespace Bellatec.SR.IntegratorDLL
             if (srIntegratorServiceClient != null)
             {
                 // The result arrives in OnEndJoin; a false result disconnects, and an exception is
-                // reported as ConnectionError.
+                // reported as ServiceError.
                 srIntegratorServiceClient.BeginJoin(sr, OnEndJoin, null);
             }
             else
@@ -157,8 +157,8 @@ namespace Bellatec.SR.IntegratorDLL
                 // Unlike the integrator app proxy, this does not call Dispose, so the controller
                 // and subscribers stay valid and Join can reconnect later.
                 serviceController.ExecuteCommand(128);
+                // A Close after Abort hangs on Mono.
                 srIntegratorServiceClient.Abort();
-                srIntegratorServiceClient.Close();
                 srIntegratorServiceClient = null;
             }
         }
@@ -172,7 +172,7 @@ namespace Bellatec.SR.IntegratorDLL
             catch (Exception ex)
             {
                 ServiceReportCallBackEventArgs e = new ServiceReportCallBackEventArgs();
-                e.SRcallbackType = ServiceReportCallBackType.ConnectionError;
+                e.SRcallbackType = ServiceReportCallBackType.ServiceError;
                 e.exception = ex;
                 OnProxyCallBackEvent(e);
             }
@@ -189,7 +189,7 @@ namespace Bellatec.SR.IntegratorDLL
             catch (Exception ex)
             {
                 ServiceReportCallBackEventArgs e = new ServiceReportCallBackEventArgs();
-                e.SRcallbackType = ServiceReportCallBackType.ConnectionError;
+                e.SRcallbackType = ServiceReportCallBackType.ServiceError;
                 e.exception = ex;
                 OnProxyCallBackEvent(e);
             }
@@ -224,8 +224,8 @@ namespace Bellatec.SR.IntegratorDLL
     #region Public Enumerations
     public enum ServiceReportCallBackType
     {
-        ReceiveAttachment,
-        ConnectionError
+        AttachmentReceived,
+        ServiceError
     }
     #endregion
 
