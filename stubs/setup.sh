@@ -251,3 +251,11 @@ regval 'SOFTWARE\Bellatec Inc.\SIMS DBS Upload Utility' Location "$here/015_DBSU
 for d in "CBT/Log" "TA/log" "STW/STWLaunchpadLog" "Service Report/Log" "SIMS DBS Upload Utility/Logs" Installer; do
   mkdir -p "/usr/share/Bellatec/$d"; chmod a+rwX "/usr/share/Bellatec/$d"
 done
+
+# --- 029 SR Integrator service: registered as its installer leaves a Windows service ---
+# (HKLM\SYSTEM\CurrentControlSet\Services\SRIntegratorService, ImagePath = the service program), read by the
+# service control stand-in stubs/ServiceControl when 008 (for 026/027) or `ServiceControl.exe start` starts it.
+# (uses $here and regval from stubs/setup.sh)
+regval 'SYSTEM\CurrentControlSet\Services\SRIntegratorService' ImagePath "$here/029_BellatecSRSRIntegratorService/src/bin/Debug/net48/Bellatec.SR.SRIntegratorService.exe"
+regval 'SYSTEM\CurrentControlSet\Services\SRIntegratorService' DisplayName SRIntegratorService
+regval 'SYSTEM\CurrentControlSet\Services\SRIntegratorService' Start 2 int

@@ -24,18 +24,18 @@ namespace Bellatec.SR.IntegratorApp
         #region Constants
 
         //Properties
-        private const string PRP_SRUNIQUEID = "SRUniqueId";
+        private const string PRP_SRUNIQUEID = "SRUniqueID";
         /// <summary>
         /// These names must equal the ServiceReport property names, because GenerateDataColumns
         /// names the table columns after those properties and every row and grid lookup goes
         /// through these constants.
         /// </summary>
-        private const string PRP_WORKORDER = "WorkOrderNumber";
-        private const string PRP_SERIALNUMBER = "SerialNumber";
-        private const string PRP_SERVICEDATE = "ServiceDate";
+        private const string PRP_WORKORDER = "WorkorderNumber";
+        private const string PRP_SERIALNUMBER = "Serialnumber";
+        private const string PRP_SERVICEDATE = "Servicedate";
         private const string PRP_EMPLOYEEID = "EmployeeId";
-        private const string PRP_CUSTOMERNAME = "CustomerName";
-        private const string PRP_FILENAME = "FileName";
+        private const string PRP_CUSTOMERNAME = "Customername";
+        private const string PRP_FILENAME = "Filename";
         private const string PRP_WOHeaderText = "Work Order";
         private const string PRP_SNHeaderText = "Serial Number";
         private const string PRP_SDHeaderText = "Service Date";
@@ -546,6 +546,9 @@ namespace Bellatec.SR.IntegratorApp
             catch (Exception ex)
             {
                 ExceptionPolicy.HandleException(ex, EXCEPTION_POLICY);
+                // No list will arrive, so the window is handed back here.
+                formStatus.Close();
+                this.Enabled = true;
                 MsgBox.Show(ERR_MSG_GETSERVICEREPORTS, MsgBoxButtons.OK);
                 ControlVisibility();
             }
@@ -718,6 +721,12 @@ namespace Bellatec.SR.IntegratorApp
         {
             try
             {
+                // Notices arrive on a WCF thread; the controls are touched on the UI thread.
+                if (InvokeRequired)
+                {
+                    BeginInvoke(new IntegratorAppProxy.IntegratorAppCallBackEventHandler(IntegratorAppCallBackEvent_Raise), sender, e);
+                    return;
+                }
                 Cursor.Current = Cursors.WaitCursor;
                 this.Refresh();
                 // Any other callback type is ignored.
@@ -845,7 +854,7 @@ namespace Bellatec.SR.IntegratorApp
                     // end of the table. If the id is not in the table, Select returns an empty
                     // array and [0] throws, which the catch logs. An update arriving while the
                     // table is empty is ignored.
-                    dt.Rows.Remove(dt.Select("SRUniqueId='" + serviceReport.SRUniqueID + "'")[0]);
+                    dt.Rows.Remove(dt.Select(PRP_SRUNIQUEID + "='" + serviceReport.SRUniqueID + "'")[0]);
                     dr = dt.NewRow();
                     dr[PRP_SRUNIQUEID] = serviceReport.SRUniqueID.ToString();
                     dr[PRP_WORKORDER] = serviceReport.WorkorderNumber;
@@ -870,7 +879,7 @@ namespace Bellatec.SR.IntegratorApp
             {
                 // Unlike the update handler there is no row-count guard, so a leave for an unknown
                 // id throws at [0] and is only logged.
-                dt.Rows.Remove(dt.Select("SRUniqueId='" + serviceReport.SRUniqueID + "'")[0]);
+                dt.Rows.Remove(dt.Select(PRP_SRUNIQUEID + "='" + serviceReport.SRUniqueID + "'")[0]);
                 this.DataBind(dt);
             }
             catch (Exception ex)
@@ -890,6 +899,8 @@ namespace Bellatec.SR.IntegratorApp
                 if (returnMessage == true)
                 {
                     integratorSubscribe.IntegratorAppExit(IntegratorAppId);
+                    // Mono does not close a disabled window.
+                    this.Enabled = true;
                     this.Close();
                 }
                 else

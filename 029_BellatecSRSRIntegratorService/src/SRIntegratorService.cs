@@ -49,6 +49,7 @@ namespace Bellatec.SR.SRIntegratorService
 
         private static int replyReceived;
         private static bool isReceiveAttCalled;
+        private static SRIntegratorEventHandler attachmentSender;
         #endregion
 
         #region Private Methods
@@ -319,8 +320,8 @@ namespace Bellatec.SR.SRIntegratorService
         }
 
         /// <summary>
-        /// Sets the shared flag that SendAttachment checks after its wait. Every app gets a true
-        /// acknowledgement from here.
+        /// Sets the shared flag that SendAttachment checks after its wait. The app that sent the
+        /// attachment gets a true acknowledgement from here.
         /// </summary>
         public void AttachmentReceived()
         {
@@ -331,7 +332,7 @@ namespace Bellatec.SR.SRIntegratorService
                 SRIntegratorAppEventArgs srintegratorArgs = new SRIntegratorAppEventArgs();
                 srintegratorArgs.srIntegratorType = SRIntegratorAppType.SendAttachmentAck;
                 srintegratorArgs.returnMessage = isReceiveAttCalled;
-                SendMsgtoIntegrator(srintegratorArgs);
+                attachmentSender.BeginInvoke(this, srintegratorArgs, EndAsync, null);
             }
             catch (Exception ex)
             {
@@ -445,6 +446,7 @@ namespace Bellatec.SR.SRIntegratorService
             // Reset before dispatch so a true left from an earlier attachment does not count for
             // this one.
             isReceiveAttCalled = false;
+            attachmentSender = new SRIntegratorEventHandler(MySRIntegratorAppEventHandler);
 
             SRIntegratorServiceEventArgs srserviceArgs = new SRIntegratorServiceEventArgs();
             srserviceArgs.location = location;
@@ -470,14 +472,14 @@ namespace Bellatec.SR.SRIntegratorService
                 // concurrency lets that reply run while this thread sleeps.
                 Thread.Sleep(2500);
 
-                // On timeout every app gets a false acknowledgement. On success the true
+                // On timeout the sending app gets a false acknowledgement. On success the true
                 // acknowledgement comes from AttachmentReceived, not from here.
                 if (!isReceiveAttCalled)
                 {
                     Logger.Write("Attachment was not received in timelimit", SRLoggingCategory.AppIntegrator, 0, 0, System.Diagnostics.TraceEventType.Warning);
 
                     srintegratorArgs.returnMessage = false;
-                    SendMsgtoIntegrator(srintegratorArgs);
+                    attachmentSender.BeginInvoke(this, srintegratorArgs, EndAsync, null);
                     // Servicereport does not exist
                     Leave();
                 }

@@ -132,7 +132,7 @@ namespace Bellatec.SR.SRIntegratorService
         private void InitializeComponent()
         {
             this.CanShutdown = true;
-            this.ServiceName = "SRMainService";
+            this.ServiceName = "SRIntegratorService";
         }
     }
 }

@@ -55,10 +55,13 @@ namespace System.ServiceProcess
                 throw new InvalidOperationException("Cannot control " + ServiceName + " service on computer '.'.");
         }
 
+        /// <summary>Stops the service and returns once its process has let go of it.</summary>
         public void Stop()
         {
             if (Send(ServiceName, "stop") != "ok")
                 throw new InvalidOperationException("Cannot stop " + ServiceName + " service on computer '.'.");
+            for (int i = 0; i < 300 && File.Exists(ControlFile(ServiceName) + ".lock"); i++)
+                Thread.Sleep(100);
         }
 
         internal static string ImagePath(string name)

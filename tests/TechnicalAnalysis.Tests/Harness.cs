@@ -1,5 +1,7 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
@@ -59,6 +61,41 @@ namespace TechnicalAnalysis.Tests
         public void Dispose()
         {
             timer.Dispose();
+        }
+    }
+
+    // The desktop TA runs on, as the README starts it: the stand-in document opener (stubs/ShellOpen) on
+    // the PATH, also as Mono's help viewer.
+    static class Desktop
+    {
+        public static void Use()
+        {
+            string opener = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/ShellOpen"));
+            if (!Environment.GetEnvironmentVariable("PATH").StartsWith(opener))
+                Environment.SetEnvironmentVariable("PATH", opener + ":" + Environment.GetEnvironmentVariable("PATH"));
+            Environment.SetEnvironmentVariable("MONO_HELP_VIEWER", "xdg-open");
+        }
+
+        // Waits for a program the file was opened in (a process holding its path on its command line),
+        // ends it by its id and tells whether there was one.
+        public static bool Opened(string file)
+        {
+            for (DateTime end = DateTime.Now.AddSeconds(30); DateTime.Now < end; System.Threading.Thread.Sleep(50))
+            {
+                foreach (string proc in Directory.GetDirectories("/proc"))
+                {
+                    int pid;
+                    string commandLine;
+                    if (!int.TryParse(Path.GetFileName(proc), out pid)) continue;
+                    try { commandLine = File.ReadAllText(Path.Combine(proc, "cmdline")); }
+                    catch (Exception) { continue; } // ended meanwhile
+                    if (!commandLine.Contains(file)) continue;
+                    try { Process.GetProcessById(pid).Kill(); }
+                    catch (Exception) { } // ended by itself
+                    return true;
+                }
+            }
+            return false;
         }
     }
 }

@@ -12,7 +12,7 @@ using Xunit;
 
 namespace TechnicalAnalysis.Tests
 {
-    // Issue 16 jobs: the reports, search, preferences, help desk and about, add to Service Report.
+    // Issue 16 jobs: the reports, search, preferences, help, release notes, help desk and about, add to Service Report.
     public class TAReportsTests : TAWindow
     {
         // Opens a report as its menu item does and gives the text the viewer exports.
@@ -129,6 +129,30 @@ namespace TechnicalAnalysis.Tests
         }
 
         [Fact]
+        public void HelpContentsShowTheHelpFile()
+        {
+            Desktop.Use();
+            using (Dialogs dialogs = new Dialogs())
+            {
+                Menu("mnuHelpContents").PerformClick();
+                Assert.Empty(dialogs.Messages);
+            }
+            Assert.True(Desktop.Opened(Path.Combine(TACommon.strLocation, "Help", "TAHELP_EN.CHM")));
+        }
+
+        [Fact]
+        public void ReleaseNotesOpen()
+        {
+            Desktop.Use();
+            using (Dialogs dialogs = new Dialogs())
+            {
+                Menu("mnuReleaseNotes").PerformClick();
+                Assert.Empty(dialogs.Messages);
+            }
+            Assert.True(Desktop.Opened(Path.Combine(TACommon.strLocation, "Help", "TA_RELEASE_NOTES_en.TXT")));
+        }
+
+        [Fact]
         public void HelpDeskAndAboutOpen()
         {
             using (frmHelpDesk helpDesk = new frmHelpDesk())
@@ -147,13 +171,22 @@ namespace TechnicalAnalysis.Tests
         public void AddToServiceReportWritesTheFileServiceReportImports()
         {
             Assert.True(TACommon.ServiceReportIsInstalled());
+            Desktop.Use();
             SavedInspection("1LW00123");
             Select("TA1", "Hydraulic System")[0]["comments"] = "Hose chafed";
 
+            // The full inspection through the menu: written to the temp folder, opened in the program
+            // associated with it and left there for it.
+            string[] before = Directory.GetFiles(Path.GetTempPath(), "*.ta-to-servicereport");
+            using (new Dialogs().On("frmSendToServiceReport", f => Ui.Find<Button>(f, "btnOK").PerformClick()))
+            {
+                Menu("mnuAddToServiceReport").PerformClick();
+            }
+            string written = Directory.GetFiles(Path.GetTempPath(), "*.ta-to-servicereport").Except(before).Single();
+            Assert.True(Desktop.Opened(written));
             string full = Path.Combine(folder, "full.ta-to-servicereport");
+            File.Move(written, full);
             string actions = Path.Combine(folder, "actions.ta-to-servicereport");
-            TACommon.strContentToServiceReport = TACommon.strSendFullTAToServRpt;
-            new TAMain().WriteServiceReport(full);
             TACommon.strContentToServiceReport = TACommon.strSendAARSToServRpt;
             new TAMain().WriteServiceReport(actions);
 

@@ -55,6 +55,12 @@ namespace TechnicalAnalysis.Tests
             navigation.PopulateInspectionTreeView();
         }
 
+        // An item of a main menu (Mono's Items.Find does not look into the drop-downs).
+        protected ToolStripItem Menu(string name)
+        {
+            return form.MainMenuStrip.Items.OfType<ToolStripMenuItem>().SelectMany(m => m.DropDownItems.Cast<ToolStripItem>()).Single(i => i.Name == name);
+        }
+
         protected TreeNode Node(string inspection, string system)
         {
             TreeNode type = Control<TreeView>("tvwInspections").Nodes.Cast<TreeNode>().Single(n => n.Text == inspection);

@@ -372,6 +372,17 @@ namespace TechnicalAnalysis
             }
 		}
 		/// <summary>
+		/// Opens a document in the program associated with its extension. Mono's Process.Start of a
+		/// document never runs the desktop's opener, so on Unix xdg-open is started with the file.
+		/// </summary>
+		public static void OpenDocument(string strFile)
+		{
+			if (Environment.OSVersion.Platform == PlatformID.Unix)
+				Process.Start("xdg-open", "\"" + strFile + "\"");
+			else
+				Process.Start(strFile);
+		}
+		/// <summary>
 		/// Same fallback order as DisplayHelp for TA_RELEASE_NOTES_&lt;code&gt;.TXT. The file opens
 		/// in whatever program is associated with .TXT.
 		/// </summary>
@@ -384,7 +395,7 @@ namespace TechnicalAnalysis
 									Path.DirectorySeparatorChar + "TA_RELEASE_NOTES_" + taLang.GetLanguageCode() + ".TXT";
 				if (File.Exists(strReleaseNotesFile) == true) 
 				{
-					Process.Start(strReleaseNotesFile);
+					OpenDocument(strReleaseNotesFile);
 				}
 				else 
 				{
@@ -393,7 +404,7 @@ namespace TechnicalAnalysis
 									Path.DirectorySeparatorChar + "TA_RELEASE_NOTES_" + strEnglish + ".TXT";
 					if (File.Exists(strReleaseNotesFile) == true) 
 					{
-						Process.Start(strReleaseNotesFile);
+						OpenDocument(strReleaseNotesFile);
 					}
 					else 
 					{

@@ -679,14 +679,14 @@ namespace TechnicalAnalysis
                             {
                                 // GetTempPath ends with a separator, so plain concatenation works
                                 // and gives a path like <temp>\xkc2uq3p.1vz.ta-to-servicereport.
-                                // Process.Start opens it through the shell, so a program must be
+                                // OpenDocument opens it through the shell, so a program must be
                                 // registered for that extension.
                                 strPathServiceReportTA = Path.GetTempPath() + Path.GetRandomFileName() + ".ta-to-servicereport";
 
                                 TAMain oTAMain = new TAMain();
 
                                 oTAMain.WriteServiceReport(strPathServiceReportTA);
-                                System.Diagnostics.Process.Start(strPathServiceReportTA);
+                                TACommon.OpenDocument(strPathServiceReportTA);
                             }
                             catch (Exception ex)
                             {
