@@ -7,6 +7,7 @@ using ECMPlugin.Views.Enums;
 using ECMPlugin.Views.Interfaces;
 using TrainerWrapper;
 using Xunit;
+using static Frames;
 
 // 003's jobs as the simulator runs them: CComTrainer starts the trainer application of the shipped simulator database, whose
 // Plugins table loads CalibrationManager.dll for each ECM (CDL 1001 at instance 0, ATA 1002 at 1, J1939 1003 at 2), and request
@@ -15,7 +16,6 @@ using Xunit;
 // Calibration request data: byte count (not on J1939), identifier (2), handshake, control bits, command (2).
 public class CalibrationManagerTests : IDisposable
 {
-    private const int TimeOut = 20000;
     private const T_DATALINK CDL = T_DATALINK.T_DATALINK_CDL, ATA = T_DATALINK.T_DATALINK_TA, J1939 = T_DATALINK.T_DATALINK_J1939;
     private static readonly string Program = SimulatorProgram.Create("");
     private readonly CComTrainer Trainer = new CComTrainer();
@@ -41,21 +41,9 @@ public class CalibrationManagerTests : IDisposable
         return Frame.Split(' ').Select(B => Convert.ToByte(B, 16)).ToArray();
     }
 
-    private static string Next(T_DATALINK DataLink, int Wait = TimeOut)
-    {
-        byte[] Frame = CommunicationAdapterLoopback.Read(DataLink, Wait);
-        return Frame == null ? null : BitConverter.ToString(Frame).Replace('-', ' ');
-    }
-
-    private static string Ask(T_DATALINK DataLink, string Frame)
-    {
-        Assert.True(CommunicationAdapterLoopback.Write(DataLink, Bytes(Frame), TimeOut));
-        return Next(DataLink);
-    }
-
     private static void NoAnswer(T_DATALINK DataLink, string Frame)
     {
-        Assert.True(CommunicationAdapterLoopback.Write(DataLink, Bytes(Frame), TimeOut));
+        Send(DataLink, Frame);
         Assert.Null(Next(DataLink, 500));
     }
 

@@ -7,6 +7,7 @@ using ECMPlugin.Views.Enums;
 using ECMPlugin.Views.Interfaces;
 using TrainerWrapper;
 using Xunit;
+using static Frames;
 
 // 017's jobs as the simulator runs them: CComTrainer starts the trainer application of the shipped simulator database, whose
 // Plugins table loads FlashManager.dll for each ECM (CDL 1001 at instance 0, ATA 1002 at 1, J1939 1003 at 2), and request frames
@@ -16,7 +17,6 @@ using Xunit;
 // 0x81 write), PID; the flash status (PID 0x88) is command << 4 | mode.
 public class FlashManagerTests : IDisposable
 {
-    private const int TimeOut = 20000;
     private const T_DATALINK CDL = T_DATALINK.T_DATALINK_CDL, ATA = T_DATALINK.T_DATALINK_TA, J1939 = T_DATALINK.T_DATALINK_J1939;
     private const string SerialNumber = "43 44 4C 30 30 30 31 30 30 31"; // "CDL0001001", PID 63505 of the CDL ECM
     private static readonly string Program = SimulatorProgram.Create("");
@@ -36,23 +36,6 @@ public class FlashManagerTests : IDisposable
     {
         Trainer.StopCurrentApplication();
         Trainer.CloseTrainer();
-    }
-
-    private static void Send(T_DATALINK DataLink, string Frame)
-    {
-        Assert.True(CommunicationAdapterLoopback.Write(DataLink, Frame.Split(' ').Select(B => Convert.ToByte(B, 16)).ToArray(), TimeOut));
-    }
-
-    private static string Next(T_DATALINK DataLink, int Wait = TimeOut)
-    {
-        byte[] Frame = CommunicationAdapterLoopback.Read(DataLink, Wait);
-        return Frame == null ? null : BitConverter.ToString(Frame).Replace('-', ' ');
-    }
-
-    private static string Ask(T_DATALINK DataLink, string Frame)
-    {
-        Send(DataLink, Frame);
-        return Next(DataLink);
     }
 
     private ECM.CTormeNex ECMAt(int Instance)

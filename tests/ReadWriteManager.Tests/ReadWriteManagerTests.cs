@@ -13,6 +13,7 @@ using ECMPlugin.Views.Enums;
 using ECMPlugin.Views.Interfaces;
 using TrainerWrapper;
 using Xunit;
+using static Frames;
 
 // 024's jobs as the simulator runs them: CComTrainer starts the trainer application of the shipped simulator database,
 // whose Plugins table loads ReadWriteManager.dll for each ECM (CDL 1001 at instance 0, ATA 1002 at 1, J1939 1003 at 2),
@@ -20,27 +21,12 @@ using Xunit;
 // J1939 PGN (3 bytes), priority, tool 0xF9, ECM address 2, data. One simulator database per process: one test class.
 public class ReadWriteManagerTests : IDisposable
 {
-    private const int TimeOut = 20000;
     private const T_DATALINK CDL = T_DATALINK.T_DATALINK_CDL, ATA = T_DATALINK.T_DATALINK_TA, J1939 = T_DATALINK.T_DATALINK_J1939;
     private static readonly Guid ReadWrite = new Guid("2B6E8F96-B111-4E57-89BF-934EF26BF6E7");
-    private static readonly string ProgramDirectory = CreateProgramDirectory();
+    private static readonly string ProgramDirectory = SimulatorProgram.Create("");
     private readonly CComTrainer Trainer = new CComTrainer();
     private WindowDriver Driver;
     private Thread UI;
-
-    private static string CreateProgramDirectory()
-    {
-        string Directory = Path.Combine(Path.GetTempPath(), "ReadWriteManagerTests-" + Guid.NewGuid().ToString("N"));
-        string Data = Path.Combine("Trainer", "Data", "ECMSimulatorDB.sql");
-
-        System.IO.Directory.CreateDirectory(Path.Combine(Directory, "Trainer", "Data"));
-        foreach (string Assembly in System.IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll"))
-        {
-            File.Copy(Assembly, Path.Combine(Directory, Path.GetFileName(Assembly)));
-        }
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Data), Path.Combine(Directory, Data));
-        return Directory;
-    }
 
     public ReadWriteManagerTests()
     {
@@ -72,23 +58,6 @@ public class ReadWriteManagerTests : IDisposable
     private CSettingsV1 Settings(int Instance)
     {
         return new CSettingsV1((CSettingsDataManagerV1)typeof(CComTrainer).GetField("m_SettingsManager", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(Trainer), Instance);
-    }
-
-    private static void Send(T_DATALINK DataLink, string Frame)
-    {
-        Assert.True(CommunicationAdapterLoopback.Write(DataLink, Frame.Split(' ').Select(B => Convert.ToByte(B, 16)).ToArray(), TimeOut));
-    }
-
-    private static string Next(T_DATALINK DataLink, int Wait = TimeOut)
-    {
-        byte[] Frame = CommunicationAdapterLoopback.Read(DataLink, Wait);
-        return Frame == null ? null : BitConverter.ToString(Frame).Replace('-', ' ');
-    }
-
-    private static string Ask(T_DATALINK DataLink, string Frame)
-    {
-        Send(DataLink, Frame);
-        return Next(DataLink);
     }
 
     private static string Hex(string Text)

@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
+using COMMUNICATIONADAPTERSERVERLib;
 using System.Reflection;
 using ECM;
 using TrainerWrapper;
@@ -30,5 +32,32 @@ public static class SimulatorProgram
     public static List<CTormeNex> ECMs(CComTrainer Trainer)
     {
         return (List<CTormeNex>)typeof(CComTrainer).GetField("m_ECMs", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(Trainer);
+    }
+}
+
+/// <summary>
+/// For the plug-in tests: request and answer frames as hex text ("80 24 60 F8 11") through the outside end of the
+/// stand-in adapter.
+/// </summary>
+public static class Frames
+{
+    public const int TimeOut = 20000;
+
+    public static void Send(T_DATALINK DataLink, string Frame)
+    {
+        Xunit.Assert.True(CommunicationAdapterLoopback.Write(DataLink, Frame.Split(' ').Select(B => Convert.ToByte(B, 16)).ToArray(), TimeOut));
+    }
+
+    /// <summary>The next frame sent on the link, or null when none comes within Wait ms.</summary>
+    public static string Next(T_DATALINK DataLink, int Wait = TimeOut)
+    {
+        byte[] Frame = CommunicationAdapterLoopback.Read(DataLink, Wait);
+        return Frame == null ? null : BitConverter.ToString(Frame).Replace('-', ' ');
+    }
+
+    public static string Ask(T_DATALINK DataLink, string Frame)
+    {
+        Send(DataLink, Frame);
+        return Next(DataLink);
     }
 }
