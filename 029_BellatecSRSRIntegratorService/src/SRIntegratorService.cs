@@ -24,6 +24,9 @@ namespace Bellatec.SR.SRIntegratorService
     public class SRIntegratorService : ISRIntegratorService, ISRIntegratorApp
     {
         private ISRIntegratorServiceCallback SRIntegratorServicecallback;
+        // Callbacks go out one at a time: Mono's WCF client proxies share a cache that concurrent
+        // first calls corrupt ("key already exists"), and the notice is then lost.
+        private static readonly object CallbackLock = new object();
         private ISRIntegratorAppCallback SRIntegratorAppcallback;
         private SRMainServiceEventHandler mySRMainServiceEventHandler;
         public delegate void SRMainServiceEventHandler(object sender, SRIntegratorServiceEventArgs e);
@@ -348,6 +351,7 @@ namespace Bellatec.SR.SRIntegratorService
         {
             try
             {
+                lock (CallbackLock)
                 switch (e.srType)
                 {
                     case SRIntegratorServiceType.ReceiveAttachment:
@@ -590,6 +594,7 @@ namespace Bellatec.SR.SRIntegratorService
         {
             try
             {
+                lock (CallbackLock)
                 switch (e.srIntegratorType)
                 {
                     case SRIntegratorAppType.ServiceReportJoined:
