@@ -83,7 +83,7 @@ namespace WindowsInstaller
             return rows.Count > 0 && rows[0].Length > 1 ? rows[0][1] : null;
         }
 
-        static string Packed(string guid)
+        public static string Packed(string guid)
         {
             string g = guid.Trim('{', '}').Replace("-", "");
             if (g.Length != 32) return "";

@@ -74,7 +74,7 @@ namespace MasterInstaller.Tests
         {
             File.AppendAllText(Store, string.Join("\t", code, version, "", upgrade, "") + "\n");
             if (upgrade.Length > 0)
-                Key(UpgradeCodes + Packed(upgrade), Packed(code), "");
+                Key(UpgradeCodes + WindowsInstaller.Msi.Packed(upgrade), WindowsInstaller.Msi.Packed(code), "");
         }
 
         public void Key(string path, string name, string value)
@@ -90,15 +90,6 @@ namespace MasterInstaller.Tests
         public string[] InstalledProduct(string code)
         {
             return File.Exists(Store) ? File.ReadAllLines(Store).Select(l => l.Split('\t')).FirstOrDefault(p => p[0] == code) : null;
-        }
-
-        public static string Packed(string guid)
-        {
-            string g = guid.Trim('{', '}').Replace("-", "");
-            Func<int, int, string> rev = (s, n) => new string(g.Substring(s, n).Reverse().ToArray());
-            string packed = rev(0, 8) + rev(8, 4) + rev(12, 4);
-            for (int i = 16; i < 32; i += 2) packed += g[i + 1].ToString() + g[i];
-            return packed;
         }
 
         public void Dispose()

@@ -23,9 +23,9 @@ namespace MasterInstaller.Tests
 
         public void Dispose() { media.Dispose(); }
 
-        void LaunchpadMedia(params string[] rows)
+        string LaunchpadMedia(params string[] rows)
         {
-            media.Product("STW Launchpad", "Setup.exe", "STW Launchpad.msi", Launchpad, "10.1.0.0", "", rows);
+            return media.Product("STW Launchpad", "Setup.exe", "STW Launchpad.msi", Launchpad, "10.1.0.0", "", rows);
         }
 
         void EtMedia()
@@ -290,7 +290,7 @@ namespace MasterInstaller.Tests
         [Fact]
         public void Abort_StopsTheInstallThread()
         {
-            string path = media.Product("STW Launchpad", "Setup.exe", "STW Launchpad.msi", Launchpad, "10.1.0.0", "");
+            string path = LaunchpadMedia();
             InstallTool tool = media.Tool();
             Media.App(tool, "STW Launchpad").Action = STWInstallActions.NewInstall;
             // A setup that runs until it is stopped.

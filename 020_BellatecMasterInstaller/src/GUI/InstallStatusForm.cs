@@ -47,7 +47,11 @@ namespace Bellatec.MasterInstaller.GUI
             AppInstaller.InstallerCompleted += OnInstallerCompleted;
             foreach (ISTWAppInstaller app in AppInstaller.Applications)
                 if (app.Action != STWInstallActions.Ignore)
-                    listStatus.Items.Add(app.Name).SubItems.Add("");
+                {
+                    ListViewItem item = listStatus.Items.Add(app.Name);
+                    item.SubItems.Add("");
+                    item.Tag = app;
+                }
             progress.Maximum = Math.Max(1, listStatus.Items.Count);
             AppInstaller.InstallApplications();
             if (listStatus.Items.Count == 0)
@@ -70,12 +74,11 @@ namespace Bellatec.MasterInstaller.GUI
                 labelMessage.Text = e.Message;
                 int done = 0;
                 foreach (ListViewItem item in listStatus.Items)
-                    foreach (ISTWAppInstaller app in AppInstaller.Applications)
-                        if (app.Name == item.Text)
-                        {
-                            item.SubItems[1].Text = app.InstallingState.ToString();
-                            if (app.InstallingState != STWInstallerState.Installing) done++;
-                        }
+                {
+                    ISTWAppInstaller app = (ISTWAppInstaller)item.Tag;
+                    item.SubItems[1].Text = app.InstallingState.ToString();
+                    if (app.InstallingState != STWInstallerState.Installing) done++;
+                }
                 progress.Value = Math.Min(done, progress.Maximum);
             });
         }
