@@ -62,12 +62,12 @@ namespace Bellatec.ServiceReportServer
             tabs.SetBounds(8, 8, 604, 404);
             tabs.TabPages.Add(PreferencesPage());
             tabs.TabPages.Add(DisplayPage());
-            TabPage codes = Page(R.srsrv_frmPreferences_tabPageLaborChargeCodes);
+            TabPage codes = new TabPage(R.srsrv_frmPreferences_tabPageLaborChargeCodes);
             AddLabel(codes, R.srsrv_frmPreferences_labelLaborChargeCodesHeader, 8, 8, 580, 32);
             codes.Controls.Add(CodeGrid(laborCodes, 8, 44, 280));
             codes.Controls.Add(CodeGrid(chargeCodes, 300, 44, 280));
             tabs.TabPages.Add(codes);
-            TabPage jobs = Page(R.srsrv_frmPreferences_tabPageJobComponentCodes);
+            TabPage jobs = new TabPage(R.srsrv_frmPreferences_tabPageJobComponentCodes);
             AddLabel(jobs, R.srsrv_frmPreferences_labelJobComponentCodesHeader, 8, 8, 580, 32);
             jobs.Controls.Add(CodeGrid(jobCodes, 8, 44, 280));
             jobs.Controls.Add(CodeGrid(componentCodes, 300, 44, 280));
@@ -83,12 +83,6 @@ namespace Bellatec.ServiceReportServer
             this.Controls.AddRange(new Control[] { tabs, buttonOK, buttonCancel });
             this.AcceptButton = buttonOK;
             this.CancelButton = buttonCancel;
-        }
-
-        private static TabPage Page(string text)
-        {
-            TabPage page = new TabPage(text);
-            return page;
         }
 
         private static void AddLabel(Control parent, string text, int x, int y, int width, int height)
@@ -108,7 +102,7 @@ namespace Bellatec.ServiceReportServer
 
         private TabPage PreferencesPage()
         {
-            TabPage page = Page(R.srsrv_frmPreferences_tabPagePreferences);
+            TabPage page = new TabPage(R.srsrv_frmPreferences_tabPagePreferences);
             textEmployeeId.Text = preferences.DefaultEmployeeID;
             textDealerCode.Text = preferences.DefaultDealerCode;
             textSegmentNumber.Text = preferences.DefaultSegmentNumber;
@@ -164,7 +158,7 @@ namespace Bellatec.ServiceReportServer
 
         private TabPage DisplayPage()
         {
-            TabPage page = Page(R.srsrv_frmPreferences_tabPageDisplayPrintOptions);
+            TabPage page = new TabPage(R.srsrv_frmPreferences_tabPageDisplayPrintOptions);
             gridSections.SetBounds(8, 8, 580, 360);
             gridSections.AllowUserToAddRows = false;
             gridSections.Columns.Add(new DataGridViewTextBoxColumn { HeaderText = R.srsrv_frmPreferences_ColumnSection, ReadOnly = true, Width = 250 });

@@ -22,7 +22,7 @@ namespace ServiceReportSearch.Tests
             return root;
         }
 
-        static SearchCriteria Criteria(string path)
+        internal static SearchCriteria Criteria(string path)
         {
             return new SearchCriteria
             {

@@ -184,12 +184,7 @@ namespace ServiceReportSearch.Tests
             worker.DoWork += new ProcessSearch().bgWorker_DoWork;
             worker.ProgressChanged += (s, e) => { if (e.ProgressPercentage == 0) results = (ArrayList)e.UserState; };
             worker.RunWorkerCompleted += (s, e) => { cancelled = e.Cancelled; done.Set(); };
-            worker.RunWorkerAsync(new SearchCriteria
-            {
-                Path = root, StartDate = DateTime.MinValue, EndDate = DateTime.MaxValue,
-                DealerCode = "", WorkOrder = "", EmployeeId = "", SerialNumber = "", Model = "", Customer = "", EquipmentLocation = "",
-                FileTypeSTW = true, FileTypeXML = false
-            });
+            worker.RunWorkerAsync(ProcessSearchTests.Criteria(root));
             Assert.True(done.WaitOne(30000));
             Assert.True(SpinWait.SpinUntil(() => results != null, 30000));
             Assert.True(cancelled);

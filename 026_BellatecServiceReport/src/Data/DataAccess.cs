@@ -163,11 +163,6 @@ namespace Bellatec.ServiceReport.Data
 	/// </summary>
 	public class OleDbHelper
 	{
-		public static int ExecuteNonQuery(string connectionString, CommandType commandType, string commandText)
-		{
-			return ExecuteNonQuery(connectionString, commandType, commandText, new OleDbParameter[0]);
-		}
-
 		public static int ExecuteNonQuery(string connectionString, CommandType commandType, string commandText, params OleDbParameter[] commandParameters)
 		{
 			using (SqliteConnection con = new SqliteConnection(DataAccess.ConnectionString(connectionString)))

@@ -59,15 +59,10 @@ namespace Bellatec.ServiceReport.Forms
 			cboBase.DataSource = manager.AvailableLanguageList;
 			cboBase.DisplayMember = "Name";
 			cboBase.ValueMember = "Value";
-			SelectLanguages();
+			cboNew_SelectedIndexChanged(cboNew, EventArgs.Empty);
+			cboBase_SelectedIndexChanged(cboBase, EventArgs.Empty);
 			cboNew.SelectedIndexChanged += new EventHandler(cboNew_SelectedIndexChanged);
 			cboBase.SelectedIndexChanged += new EventHandler(cboBase_SelectedIndexChanged);
-		}
-
-		private void SelectLanguages()
-		{
-			if (cboNew.SelectedValue is Language) manager.NewLanguage = (Language)cboNew.SelectedValue;
-			if (cboBase.SelectedValue is Language) manager.BaseLanguage = (Language)cboBase.SelectedValue;
 		}
 
 		private void cboNew_SelectedIndexChanged(object sender, EventArgs e)
