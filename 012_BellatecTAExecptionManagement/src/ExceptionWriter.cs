@@ -52,7 +52,7 @@ namespace Bellatec.TA.ExecptionManagement
                 using (RegistryKey key = Registry.LocalMachine.OpenSubKey(TA_REG_KEY))
                     if (key != null) logFolder = Convert.ToString(key.GetValue("Log_Location"));
                 if (string.IsNullOrEmpty(logFolder))
-                    logFolder = Path.Combine(Path.Combine(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Bellatec"), "TA"), "log");
+                    logFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Bellatec", "TA", "log");
                 Directory.CreateDirectory(logFolder);
                 string line = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss") + " [" + ModuleID + "/" + MessageType + "] "
                     + MethodName + WRITETOERRLOG_ERROR_TXT02 + ErrorMessage + Environment.NewLine;

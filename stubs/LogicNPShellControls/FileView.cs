@@ -138,6 +138,12 @@ namespace LogicNP.FileViewControl
             return -1;
         }
 
+        private string ShownName(string builtIn)
+        {
+            string shown;
+            return renamed.TryGetValue(builtIn, out shown) ? shown : builtIn;
+        }
+
         /// <summary>Lists the folder again: built-in columns (each may be cancelled), custom columns, matching files.</summary>
         public void RefreshView()
         {
@@ -148,7 +154,7 @@ namespace LogicNP.FileViewControl
                 var e = new ColumnAddEventArgs(b);
                 if (BeforeColumnAdd != null) BeforeColumnAdd(this, e);
                 if (e.Cancel) continue;
-                string text = renamed.ContainsKey(b) ? renamed[b] : b;
+                string text = ShownName(b);
                 wanted.Add(new KeyValuePair<string, int>(text, widths.ContainsKey(text) ? widths[text] : 100));
             }
             foreach (var c in custom) wanted.Add(new KeyValuePair<string, int>(c.Key, widths.ContainsKey(c.Key) ? widths[c.Key] : c.Value));
@@ -168,8 +174,8 @@ namespace LogicNP.FileViewControl
                     var row = new ListViewItem(info.Name) { Tag = info.FullName };
                     for (int i = 1; i < Columns.Count; i++) row.SubItems.Add("");
                     var item = new ListItem(this, row);
-                    item.SetColumnText(renamed.ContainsKey("Size") ? renamed["Size"] : "Size", -1, (info.Length + 1023) / 1024 + " KB");
-                    item.SetColumnText(renamed.ContainsKey("Modified") ? renamed["Modified"] : "Modified", -1, info.LastWriteTime.ToString("g"));
+                    item.SetColumnText(ShownName("Size"), -1, (info.Length + 1023) / 1024 + " KB");
+                    item.SetColumnText(ShownName("Modified"), -1, info.LastWriteTime.ToString("g"));
                     Items.Add(row);
                     if (AfterItemAdd != null) AfterItemAdd(this, new FileViewEventArgs(item));
                 }

@@ -127,10 +127,10 @@ namespace TechnicalAnalysis.Literals
         public const int EM_Error_3006_SystemTest_TestEdit_Load = (int)ErrorTypes.DataOperation;
 
         // Inspection ids: position of the <inspections> element in a template (InspectionType).
-        public const int INSPECTION_IDTA1 = 0;
-        public const int INSPECTION_IDTA2 = 1;
-        public const int INSPECTION_IDDAILY = 2;
-        public const int INSPECTION_IDPM = 3;
+        public const int INSPECTION_IDTA1 = (int)InspectionType.FirstTime;
+        public const int INSPECTION_IDTA2 = (int)InspectionType.Active;
+        public const int INSPECTION_IDDAILY = (int)InspectionType.Advanced;
+        public const int INSPECTION_IDPM = (int)InspectionType.Impactation;
 
         public const string FONTNAME = "Tahoma";
         public const float FONTSIZE = 8.25F;

@@ -385,16 +385,23 @@ namespace TechnicalAnalysis
 		private void ShowTechTip()
 		{
 			rtbTechTip.Clear();
-			if (dtTests == null || dtTests.DefaultView.Count == 0 || TACommon.dsTA.Tables[TACommonDBString.strFldTechTip] == null)
+			if (dtTests == null || dtTests.DefaultView.Count == 0)
 				return;
-			int intRow = Math.Min(Math.Max(dgrTests.CurrentRowIndex, 0), dtTests.DefaultView.Count - 1);
 			DataTable dtTechTip = TACommon.dsTA.Tables[TACommonDBString.strFldTechTip];
-			DataRow[] drTip = dtTechTip.Select(TACommonDBString.strTestTD2 + dtTests.DefaultView[intRow][TACommonDBString.strColID]);
+			if (dtTechTip == null)
+				return;
+			DataRow[] drTip = dtTechTip.Select(TACommonDBString.strTestTD2 + CurrentTest()[TACommonDBString.strColID]);
 			if (drTip.Length == 0)
 				return;
 			rtbTechTip.Text = TACommon.strTATechTipsNL + TipText(drTip[0], TACommonXMLString.strXMLParaTag)
 				+ TACommon.strSISSearchCritNL + TipText(drTip[0], TACommonXMLString.strXMLSISSCTag)
 				+ TACommon.strSISSearchManLN + TipText(drTip[0], TACommonXMLString.strXMLSISSMTag);
+		}
+
+		/// <summary>Row of the grid's current cell (the first or last when outside).</summary>
+		private DataRowView CurrentTest()
+		{
+			return dtTests.DefaultView[Math.Min(Math.Max(dgrTests.CurrentRowIndex, 0), dtTests.DefaultView.Count - 1)];
 		}
 
 		private static string TipText(DataRow drTip, string strColumn)
@@ -420,7 +427,7 @@ namespace TechnicalAnalysis
 			BeforeSave();
 			if (!dtTests.Columns.Contains(TACommonDBString.strColUnits))
 				return true;
-			DataRowView drvRow = dtTests.DefaultView[Math.Min(Math.Max(dgrTests.CurrentRowIndex, 0), dtTests.DefaultView.Count - 1)];
+			DataRowView drvRow = CurrentTest();
 			string strObservation = drvRow[TACommonDBString.strColObservation].ToString();
 			if (strObservation != "" && Convert.ToDecimal(strObservation) != 0 && drvRow[TACommonDBString.strColUnits].ToString().Trim() == "")
 			{
