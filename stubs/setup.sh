@@ -193,15 +193,14 @@ chmod -R a+rwX "$TA_DIR"
 # - CommonApplicationData\Bellatec\Service Report: the data tree (labels, language names, code lists, themes;
 #   Database, Images, Temp, SpellCheck and Log start empty; the database is created by the program).
 # - The keys where SIS and the ET/TA/DT tools leave their files for the report (SIS parts, application data).
-REPO="${REPO:-$(pwd)}"
 SR_INSTALL="/opt/Bellatec/Service Report"
 SR_DATA="/usr/share/Bellatec/Service Report"
 mkdir -p "$SR_INSTALL/Help"
-ln -sfn "$REPO/026_BellatecServiceReport/src/Rptxml" "$SR_INSTALL/Rptxml"
-ln -sfn "$REPO/025_BellatecServiceReportServer/src/bin/Debug/net48" "$SR_INSTALL/Executables"
+ln -sfn "$here/026_BellatecServiceReport/src/Rptxml" "$SR_INSTALL/Rptxml"
+ln -sfn "$here/025_BellatecServiceReportServer/src/bin/Debug/net48" "$SR_INSTALL/Executables"
 regval 'SOFTWARE\Bellatec\Service Report' Directory "$SR_INSTALL/"
 for d in Database Images LabelXML LangNameXML LangXML Preferences SpellCheck Temp Themes/Logos Log; do mkdir -p "$SR_DATA/$d"; done
-cp -r "$REPO/026_BellatecServiceReport/src/AppData/." "$SR_DATA/"
+cp -r "$here/026_BellatecServiceReport/src/AppData/." "$SR_DATA/"
 chmod -R a+rwX "$SR_DATA"
 mkdir -p /usr/share/Bellatec/SIS/PartsXML /usr/share/Bellatec/STW/AppXML
 chmod -R a+rwX /usr/share/Bellatec/SIS /usr/share/Bellatec/STW
@@ -216,7 +215,7 @@ regval 'SOFTWARE\Bellatec Inc.\STW\General\AppXML' DTXMLFile /usr/share/Bellatec
 # InstallShield Setup.exe stand-in (file version 10.1.0.0 = the media version) and a package (.msi),
 # a small text file of tables read by the Windows Installer stand-in (stubs/WindowsInstaller/Msi.cs).
 # Needs the build of 020 (the README builds before this set-up). Run from the repository root.
-MI_OUT="${REPO:-$(pwd)}/020_BellatecMasterInstaller/src/bin/Debug/net48"
+MI_OUT="$here/020_BellatecMasterInstaller/src/bin/Debug/net48"
 mi_media() { # folder setup-name package-name product-code version upgrade-code
   mkdir -p "$MI_OUT/$1"
   cp "$MI_OUT/Setup.exe" "$MI_OUT/$1/$2"
