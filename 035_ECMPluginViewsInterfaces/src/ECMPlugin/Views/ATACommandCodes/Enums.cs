@@ -358,9 +358,7 @@ namespace ECMPlugin.Views.Enums
     PreventDefaultProcessing,
     SendResponse,
     DoNotSendResponse,
-    Ignore,
-    Abort = 0x10,
-    ReadFinished = 0x20
+    Ignore
   }//End Enum
 
   /// <summary>
