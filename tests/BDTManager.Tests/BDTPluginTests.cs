@@ -9,6 +9,7 @@ using ECMPlugin.Views.Enums;
 using ECMPlugin.Views.Interfaces;
 using TrainerWrapper;
 using Xunit;
+using static Frames;
 
 // 002's jobs as the training program runs them: CComTrainer starts application 1 of the shipped simulator database
 // (CDL ECM 1001, ATA ECM 1002, J1939 ECM 1003, each with the BDT plug-in of its Plugins table), and a tool's request
@@ -16,7 +17,6 @@ using Xunit;
 // test that starts the trainer is in this class.
 public class BDTPluginTests : IDisposable
 {
-    private const int TimeOut = 10000;
     private static readonly string ProgramDirectory = SimulatorProgram.Create("");
     private readonly CComTrainer Trainer = new CComTrainer();
     private const T_DATALINK CDL = T_DATALINK.T_DATALINK_CDL, ATA = T_DATALINK.T_DATALINK_TA, J1939 = T_DATALINK.T_DATALINK_J1939;
@@ -35,38 +35,12 @@ public class BDTPluginTests : IDisposable
         Trainer.StopCurrentApplication();
         Trainer.CloseTrainer();
         // Frames a test did not read (e.g. a request to send of a transfer it left open) are not for the next test.
-        foreach (T_DATALINK DataLink in new[] { CDL, ATA, J1939 })
-        {
-            while (CommunicationAdapterLoopback.Read(DataLink, 0) != null)
-            {
-            }
-        }
-    }
-
-    private static byte[] Bytes(string Hex)
-    {
-        return Hex.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).Select(B => Convert.ToByte(B, 16)).ToArray();
+        Frames.Drain();
     }
 
     private static string Hex(byte[] Frame)
     {
-        return Frame == null ? "no answer" : BitConverter.ToString(Frame).Replace("-", " ");
-    }
-
-    private static void Send(T_DATALINK DataLink, string Request)
-    {
-        Assert.True(CommunicationAdapterLoopback.Write(DataLink, Bytes(Request), TimeOut));
-    }
-
-    private static string Next(T_DATALINK DataLink)
-    {
-        return Hex(CommunicationAdapterLoopback.Read(DataLink, TimeOut));
-    }
-
-    private static string Ask(T_DATALINK DataLink, string Request)
-    {
-        Send(DataLink, Request);
-        return Next(DataLink);
+        return BitConverter.ToString(Frame).Replace("-", " ");
     }
 
     [Fact]
@@ -206,8 +180,7 @@ public class BDTPluginTests : IDisposable
     {
         CTormeNex ECM = SimulatorProgram.ECMs(Trainer)[0];
         IPluginV1 Plugin = ECM.PluginManager[BDTPlugin];
-        AppDomain Domain = ((Dictionary<Guid, KeyValuePair<AppDomain, IPluginV1>>)typeof(MELVAVEL.Plugins.CPluginManager)
-            .GetField("m_LoadedPlugins", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(ECM.PluginManager))[BDTPlugin].Key;
+        AppDomain Domain = SimulatorProgram.PluginDomain(ECM, BDTPlugin);
 
         Assert.True(Plugin.IsDialog());
         Plugin.ShowDialog(null);

@@ -18,27 +18,12 @@ public class CalibrationManagerTests : IDisposable
 {
     private const T_DATALINK CDL = T_DATALINK.T_DATALINK_CDL, ATA = T_DATALINK.T_DATALINK_TA, J1939 = T_DATALINK.T_DATALINK_J1939;
     private static readonly string Program = SimulatorProgram.Create("");
-    private readonly CComTrainer Trainer = new CComTrainer();
-
-    public CalibrationManagerTests()
-    {
-        Trainer.Initialize(1, (int)LANGUAGE.English, Program, Path.Combine(Program, "User-" + Guid.NewGuid().ToString("N")));
-        Trainer.StartApplication(1);
-        foreach (T_DATALINK DataLink in new[] { CDL, ATA, J1939 })
-        {
-            while (CommunicationAdapterLoopback.Read(DataLink, 0) != null) { }
-        }
-    }
+    private readonly CComTrainer Trainer = SimulatorProgram.Start(Program);
 
     public void Dispose()
     {
         Trainer.StopCurrentApplication();
         Trainer.CloseTrainer();
-    }
-
-    private static byte[] Bytes(string Frame)
-    {
-        return Frame.Split(' ').Select(B => Convert.ToByte(B, 16)).ToArray();
     }
 
     private static void NoAnswer(T_DATALINK DataLink, string Frame)
@@ -49,10 +34,7 @@ public class CalibrationManagerTests : IDisposable
 
     private string Value(int Instance, ulong PID)
     {
-        IPIDBaseV1 Value;
-        ECM.CTormeNex ECM = SimulatorProgram.ECMs(Trainer)[Instance];
-        ECM.DataManager.GetPIDValue(ECM.DataLink, PID, out Value);
-        return BitConverter.ToString(Value.GetAllData().ToArray()).Replace('-', ' ');
+        return SimulatorProgram.Value(Trainer, Instance, PID);
     }
 
     [Fact]

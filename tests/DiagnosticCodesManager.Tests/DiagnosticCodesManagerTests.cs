@@ -15,7 +15,6 @@ using Xunit.Abstractions;
 // MID 172 (ATA) and 0xF9 (J1939); the codes are those of the shipped database script. One database per process: one class.
 public class DiagnosticCodesManagerTests : IDisposable
 {
-    private const int TimeOut = 20000;
     private const T_DATALINK CDL = T_DATALINK.T_DATALINK_CDL, ATA = T_DATALINK.T_DATALINK_TA, J1939 = T_DATALINK.T_DATALINK_J1939;
     private static readonly Guid PluginID = new Guid("A007B722-FFF8-4817-B128-4A21AC1CAF3D");
     private static readonly string Program = SimulatorProgram.Create("");
@@ -55,7 +54,7 @@ public class DiagnosticCodesManagerTests : IDisposable
     private void Send(T_DATALINK D, string Request)
     {
         Out.WriteLine(D + ": " + Request);
-        Assert.True(CommunicationAdapterLoopback.Write(D, Request.Split(' ').Select(B => Convert.ToByte(B, 16)).ToArray(), TimeOut));
+        Frames.Send(D, Request);
     }
 
     /// <summary>Sends a request and returns the ECM's answer to the tool.</summary>
@@ -172,9 +171,7 @@ public class DiagnosticCodesManagerTests : IDisposable
     private GridDriver OpenWindow(out IPluginV1 Plugin)
     {
         var Plugins = SimulatorProgram.ECMs(Trainer)[0].PluginManager;
-        var Loaded = (Dictionary<Guid, KeyValuePair<AppDomain, IPluginV1>>)Plugins.GetType()
-            .GetField("m_LoadedPlugins", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(Plugins);
-        var Driver = (GridDriver)Loaded[PluginID].Key.CreateInstanceAndUnwrap(typeof(GridDriver).Assembly.FullName, typeof(GridDriver).FullName);
+        var Driver = (GridDriver)SimulatorProgram.PluginDomain(SimulatorProgram.ECMs(Trainer)[0], PluginID).CreateInstanceAndUnwrap(typeof(GridDriver).Assembly.FullName, typeof(GridDriver).FullName);
         IPluginV1 Shown = Plugin = Plugins[PluginID];
         Assert.True(Plugin.IsDialog());
         Thread UI = new Thread(() => { Shown.ShowDialog(null); Driver.RunMessageLoop(); });

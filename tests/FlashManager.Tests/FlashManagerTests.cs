@@ -20,17 +20,7 @@ public class FlashManagerTests : IDisposable
     private const T_DATALINK CDL = T_DATALINK.T_DATALINK_CDL, ATA = T_DATALINK.T_DATALINK_TA, J1939 = T_DATALINK.T_DATALINK_J1939;
     private const string SerialNumber = "43 44 4C 30 30 30 31 30 30 31"; // "CDL0001001", PID 63505 of the CDL ECM
     private static readonly string Program = SimulatorProgram.Create("");
-    private readonly CComTrainer Trainer = new CComTrainer();
-
-    public FlashManagerTests()
-    {
-        Trainer.Initialize(1, (int)LANGUAGE.English, Program, Path.Combine(Program, "User-" + Guid.NewGuid().ToString("N")));
-        Trainer.StartApplication(1);
-        foreach (T_DATALINK DataLink in new[] { CDL, ATA, J1939 })
-        {
-            while (CommunicationAdapterLoopback.Read(DataLink, 0) != null) { }
-        }
-    }
+    private readonly CComTrainer Trainer = SimulatorProgram.Start(Program);
 
     public void Dispose()
     {
@@ -45,9 +35,7 @@ public class FlashManagerTests : IDisposable
 
     private string Value(int Instance, ulong PID)
     {
-        IPIDBaseV1 Value;
-        ECMAt(Instance).DataManager.GetPIDValue(ECMAt(Instance).DataLink, PID, out Value);
-        return BitConverter.ToString(Value.GetAllData().ToArray()).Replace('-', ' ');
+        return SimulatorProgram.Value(Trainer, Instance, PID);
     }
 
     private static void EnterCDLFlashMode()

@@ -24,19 +24,9 @@ public class ReadWriteManagerTests : IDisposable
     private const T_DATALINK CDL = T_DATALINK.T_DATALINK_CDL, ATA = T_DATALINK.T_DATALINK_TA, J1939 = T_DATALINK.T_DATALINK_J1939;
     private static readonly Guid ReadWrite = new Guid("2B6E8F96-B111-4E57-89BF-934EF26BF6E7");
     private static readonly string ProgramDirectory = SimulatorProgram.Create("");
-    private readonly CComTrainer Trainer = new CComTrainer();
+    private readonly CComTrainer Trainer = SimulatorProgram.Start(ProgramDirectory);
     private WindowDriver Driver;
     private Thread UI;
-
-    public ReadWriteManagerTests()
-    {
-        Trainer.Initialize(1, (int)LANGUAGE.English, ProgramDirectory, Path.Combine(ProgramDirectory, "User-" + Guid.NewGuid().ToString("N")));
-        Trainer.StartApplication(1);
-        foreach (T_DATALINK DataLink in new[] { CDL, ATA, J1939 })
-        {
-            while (CommunicationAdapterLoopback.Read(DataLink, 0) != null) { }
-        }
-    }
 
     public void Dispose()
     {
@@ -51,7 +41,7 @@ public class ReadWriteManagerTests : IDisposable
 
     private List<CTormeNex> ECMs
     {
-        get { return (List<CTormeNex>)typeof(CComTrainer).GetField("m_ECMs", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(Trainer); }
+        get { return SimulatorProgram.ECMs(Trainer); }
     }
 
     /// <summary>The settings of an ECM instance, as the host keeps them.</summary>
@@ -69,8 +59,7 @@ public class ReadWriteManagerTests : IDisposable
     private void OpenWindow()
     {
         MELVAVEL.Plugins.CPluginManager Plugins = ECMs[0].PluginManager;
-        object Loaded = ((IDictionary)typeof(MELVAVEL.Plugins.CPluginManager).GetField("m_LoadedPlugins", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(Plugins))[ReadWrite];
-        AppDomain Domain = (AppDomain)Loaded.GetType().GetProperty("Key").GetValue(Loaded);
+        AppDomain Domain = SimulatorProgram.PluginDomain(ECMs[0], ReadWrite);
         IPluginV1 Plugin = Plugins[ReadWrite];
 
         Assert.True(Plugin.IsDialog());

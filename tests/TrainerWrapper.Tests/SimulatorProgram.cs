@@ -5,6 +5,8 @@ using System.Linq;
 using COMMUNICATIONADAPTERSERVERLib;
 using System.Reflection;
 using ECM;
+using ECMPlugin.Views.Enums;
+using ECMPlugin.Views.Interfaces;
 using TrainerWrapper;
 
 /// <summary>
@@ -29,9 +31,35 @@ public static class SimulatorProgram
         return Directory;
     }
 
+    /// <summary>A trainer running application 1 of the program, with the frames of its start read off every link.</summary>
+    public static CComTrainer Start(string ProgramDirectory)
+    {
+        CComTrainer Trainer = new CComTrainer();
+        Trainer.Initialize(1, (int)LANGUAGE.English, ProgramDirectory, Path.Combine(ProgramDirectory, "User-" + Guid.NewGuid().ToString("N")));
+        Trainer.StartApplication(1);
+        Frames.Drain();
+        return Trainer;
+    }
+
     public static List<CTormeNex> ECMs(CComTrainer Trainer)
     {
         return (List<CTormeNex>)typeof(CComTrainer).GetField("m_ECMs", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(Trainer);
+    }
+
+    /// <summary>A PID's value in the data store of the ECM at Instance, as hex.</summary>
+    public static string Value(CComTrainer Trainer, int Instance, ulong PID)
+    {
+        CTormeNex ECM = ECMs(Trainer)[Instance];
+        IPIDBaseV1 Value;
+        ECM.DataManager.GetPIDValue(ECM.DataLink, PID, out Value);
+        return BitConverter.ToString(Value.GetAllData().ToArray()).Replace('-', ' ');
+    }
+
+    /// <summary>The AppDomain the ECM's plug-in manager loaded a plug-in into.</summary>
+    public static AppDomain PluginDomain(CTormeNex ECM, Guid PluginID)
+    {
+        return ((Dictionary<Guid, KeyValuePair<AppDomain, IPluginV1>>)typeof(MELVAVEL.Plugins.CPluginManager)
+            .GetField("m_LoadedPlugins", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(ECM.PluginManager))[PluginID].Key;
     }
 }
 
@@ -43,9 +71,14 @@ public static class Frames
 {
     public const int TimeOut = 20000;
 
+    public static byte[] Bytes(string Frame)
+    {
+        return Frame.Split(' ').Select(B => Convert.ToByte(B, 16)).ToArray();
+    }
+
     public static void Send(T_DATALINK DataLink, string Frame)
     {
-        Xunit.Assert.True(CommunicationAdapterLoopback.Write(DataLink, Frame.Split(' ').Select(B => Convert.ToByte(B, 16)).ToArray(), TimeOut));
+        Xunit.Assert.True(CommunicationAdapterLoopback.Write(DataLink, Bytes(Frame), TimeOut));
     }
 
     /// <summary>The next frame sent on the link, or null when none comes within Wait ms.</summary>
@@ -53,6 +86,15 @@ public static class Frames
     {
         byte[] Frame = CommunicationAdapterLoopback.Read(DataLink, Wait);
         return Frame == null ? null : BitConverter.ToString(Frame).Replace('-', ' ');
+    }
+
+    /// <summary>Reads off every link the frames waiting on it.</summary>
+    public static void Drain()
+    {
+        foreach (T_DATALINK DataLink in new[] { T_DATALINK.T_DATALINK_CDL, T_DATALINK.T_DATALINK_TA, T_DATALINK.T_DATALINK_J1939 })
+        {
+            while (CommunicationAdapterLoopback.Read(DataLink, 0) != null) { }
+        }
     }
 
     public static string Ask(T_DATALINK DataLink, string Frame)
