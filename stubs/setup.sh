@@ -97,11 +97,13 @@ grep -q 'licensing.example' /etc/hosts || echo '127.0.0.1 licensing.example lice
 # its registry settings (a few of the 132 entries the tool reads, under the debrand key
 # HKLM\SOFTWARE\Bellatec Inc.\STW\Bellatec Electronic Technician and
 # HKLM\SOFTWARE\Offboard Information Products\Common|Comet) and its data files (stubs/OldServiceTool:
-# the program folder under "/Program Files" and the Comet data folder). PUBLIC (Vista+) /
-# ALLUSERSPROFILE (XP) name the shared data folder; the README sets them when starting the tool.
-# Uses regval from stubs/setup.sh. Run from the repository root.
+# the program folder under "/Program Files" and the Comet data folder), and the suite's shared data folder
+# <CommonApplicationData>/Offboard Information Products, where the tool moves the Comet user database.
+# PUBLIC (Vista+) / ALLUSERSPROFILE (XP) name the shared data folder; the README sets them when starting
+# the tool. Uses regval from stubs/setup.sh. Run from the repository root.
 cp -r stubs/OldServiceTool/"Program Files"/. "/Program Files/"
-chmod -R a+rwX "/Program Files/Bellatec" "/Program Files/Offboard Information Products"
+mkdir -p "/usr/share/Offboard Information Products"
+chmod -R a+rwX "/Program Files/Bellatec" "/Program Files/Offboard Information Products" "/usr/share/Offboard Information Products"
 mkdir -p /home/Public && chmod a+rwx /home/Public
 et='SOFTWARE\Bellatec Inc.\STW\Bellatec Electronic Technician'
 regval "$et" Path "/Program Files/Bellatec/Electronic Technician/ET.exe"

@@ -22,6 +22,7 @@ namespace Bellatec.CBT.Example
 
             Job("Purge old logs", () => { CBTCommon.PurgeOlderLogFiles(); return "done"; });
             Job("Load settings", () => { settings.LoadCommonSettings(); return CBTCommon.GetCurrentExecutionMode(); });
+            Job("SIS web address", () => CBTCommon.GetSISWebURL());
             Job("Unpack CBT data", () => { new CBTDataExeManager().ExpandCBTDataExe(false); return CBTCommon.GetSISDVDAppFilesUNCPath() + @"\cbt\cbtdata"; });
 
             CBTModeManager manager = CBTModeFactory.GetModeManager();

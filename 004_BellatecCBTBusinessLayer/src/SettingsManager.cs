@@ -57,6 +57,7 @@ namespace Bellatec.CBT.BusinessLayer
             }
 
             CBTProperties.CBTWebURL = dictSettings[CBTSettings.CBTWebPath];            
+            CBTProperties.SISWebURL = dictSettings[CBTSettings.SISWebPath];
             CBTProperties.CBTNetworkDataUNCPath = dictSettings[CBTSettings.CBTNetworkDataUNCPath];
 
             // The disc path is resolved in order: settings value, then registry value, then

@@ -49,8 +49,9 @@ namespace Bellatec.CBT.Common
         /// </summary>
         public static string SISWebURL
         {
-            // The getter trims but the setter stores the raw value, so a value of only spaces
-            // reads back as empty and makes GetSISWebURL throw.
+            // Set at start-up from the SISWebPath setting of STWSettings.xml. The getter trims but
+            // the setter stores the raw value, so a value of only spaces reads back as empty and
+            // makes GetSISWebURL throw.
             get { return strSISWebURL.Trim(); }
             set { CBTProperties.strSISWebURL = value; }
         }

@@ -3650,15 +3650,15 @@ namespace TechnicalAnalysis
 					oFileSave.InitialDirectory = dsRegistryXML.Tables[0].Rows[0]["lastsavepath"].ToString() ;
 				}
 				// When this session has not saved yet, the dialog starts under My Documents in the
-				// folder of the last file, but only when a work order is set. Both branches always
-				// show the dialog.
+				// folder of the last file (in My Documents itself when no file is remembered), but
+				// only when a work order is set. Both branches always show the dialog.
 				if (strLastSavePath == string.Empty)
 				{
 					strSavePath = dsRegistryXML.Tables[0].Rows[0]["lastsavepath"].ToString(); 
 					strSplittedPath =  strSavePath.Split(strSlash[0]);
 					if (strDefaultFileName != string.Empty)
 					{
-						oFileSave.InitialDirectory = "\\My Documents\\" + strSplittedPath[strSplittedPath.Length-2].ToString() ;
+						oFileSave.InitialDirectory = "\\My Documents\\" + strSplittedPath[Math.Max(strSplittedPath.Length-2, 0)].ToString() ;
 					}
 					if (oFileSave.ShowDialog()!=DialogResult.Cancel)
 					{

@@ -6,5 +6,16 @@ namespace Ionic.Utils.Zip
     {
         /// <summary>A zip archive to be saved under that name (read first if it exists).</summary>
         public ZipFile(string zipFileName) : base(zipFileName) { }
+
+        /// <summary>
+        /// Adds a folder's files and subfolders under the folder's own path in the archive, as AddFile
+        /// keeps a file's path (DotNetZip 1.16 would put them at the archive's root); a doubled
+        /// separator in the name counts once.
+        /// </summary>
+        public new Ionic.Zip.ZipEntry AddDirectory(string directoryName)
+        {
+            string path = System.IO.Path.GetFullPath(directoryName.Replace('\\', System.IO.Path.DirectorySeparatorChar));
+            return base.AddDirectory(path, path);
+        }
     }
 }

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Text.RegularExpressions;
 using Bellatec.CBT.BusinessLayer;
 using Bellatec.CBT.Common;
 using Bellatec.CBT.DataLayer;
@@ -66,6 +67,23 @@ namespace CBT.Tests
             {
                 File.WriteAllText(STWSettingsFile, stw);
                 File.WriteAllText(CBTSettingsFile, cbt);
+            }
+        }
+
+        [Fact]
+        public void LoadSettings_SISWebAddressIsTheOneSTWSettingsHolds()
+        {
+            string stw = File.ReadAllText(STWSettingsFile);
+            try
+            {
+                string url = "https://sis-" + Guid.NewGuid().ToString("N") + ".example";
+                File.WriteAllText(STWSettingsFile, Regex.Replace(stw, "key=\"SISWebPath\" value=\"[^\"]*\"", "key=\"SISWebPath\" value=\"" + url + "\""));
+                new SettingsManager().LoadCommonSettings();
+                Assert.Equal(url, CBTCommon.GetSISWebURL());
+            }
+            finally
+            {
+                File.WriteAllText(STWSettingsFile, stw);
             }
         }
 

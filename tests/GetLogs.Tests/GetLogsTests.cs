@@ -109,6 +109,43 @@ namespace GetLogs.Tests
         }
 
         [Fact]
+        public void EachLogStaysUnderItsFolder_SoTwoLogsOfOneNameBothGoIn()
+        {
+            string name = "same-" + Guid.NewGuid().ToString("N") + ".log";
+            string[] folders = { "TA/log", "CBT/Log" };
+            foreach (string folder in folders)
+            {
+                Directory.CreateDirectory(Path.Combine(Data, folder));
+                File.WriteAllText(Path.Combine(Data, folder, name), folder);
+            }
+            string zip = Path.Combine(Path.GetTempPath(), "STWLogs-" + Guid.NewGuid().ToString("N") + ".zip");
+            try
+            {
+                using (var form = new GetLogsForm())
+                {
+                    form.Show();
+                    Click(form, "buttonSelectNone");
+                    ((CheckBox)form.Controls.Find("checkBoxTA", true).Single()).Checked = true;
+                    ((CheckBox)form.Controls.Find("checkBoxCBT", true).Single()).Checked = true;
+                    Assert.Empty(Run(form, () => Call(form, "ZipLogs", zip)));
+                }
+                using (var file = Ionic.Zip.ZipFile.Read(zip))
+                    foreach (string folder in folders)
+                    {
+                        var entry = file[Path.Combine(Data, folder, name).TrimStart('/')];
+                        var text = new MemoryStream();
+                        entry.Extract(text);
+                        Assert.Equal(folder, System.Text.Encoding.UTF8.GetString(text.ToArray()));
+                    }
+            }
+            finally
+            {
+                foreach (string folder in folders) File.Delete(Path.Combine(Data, folder, name));
+                File.Delete(zip);
+            }
+        }
+
+        [Fact]
         public void EmailLogs_WritesTheMessageWithTheZipAttached()
         {
             var logs = WriteLogs();

@@ -287,6 +287,26 @@ public class PocketTATests : IDisposable
         Assert.Equal("Mine Co", Xml(file).SelectSingleNode("/analysis/header/customer").InnerText);
     }
 
+    [Fact]
+    public void SaveAsWithAWorkOrderOnAFreshStartSavesWhereChosen()
+    {
+        // Registry.xml as shipped (and as Exit leaves it): no remembered file.
+        var registry = new DataSet();
+        registry.ReadXml(Registry);
+        registry.Tables[0].Rows[0]["lastsavepath"] = "";
+        registry.WriteXml(Registry);
+        string file = Path.Combine(dir, "wo77.ta");
+        using (var app = PocketTaApp.Start())
+        {
+            EnterSerial(app, "1LW123");
+            app.Do(() => app.Ctl<TextBox>("txtWorkOrder").Text = "WO77");
+            app.FileToChoose = file;
+            app.Wait(app.Post(() => PocketTaApp.Click(app.Ctl<MenuItem>("mnuSaveAs"))));
+        }
+        Assert.Equal("WO77", Xml(file).SelectSingleNode("/analysis/header/workorder").InnerText);
+        Assert.Equal(file, RegistryLastSavePath());
+    }
+
     static string RegistryLastSavePath()
     {
         var registry = new DataSet();

@@ -14,7 +14,7 @@ namespace TechnicalAnalysis.Tests
     public class TAJobsTests : TAWindow
     {
         [Fact]
-        public void StartsFromItsEntryPoint()
+        public void StartsFromItsEntryPoint_ASecondStartEndsAndLeavesTheFirstRunning()
         {
             string log = LogFile();
             int before = File.Exists(log) ? File.ReadAllLines(log).Length : 0;
@@ -28,6 +28,13 @@ namespace TechnicalAnalysis.Tests
                     for (DateTime end = DateTime.Now.AddSeconds(90); !launched() && !ta.HasExited && DateTime.Now < end; )
                         Thread.Sleep(200);
                     Assert.True(launched());
+                    Assert.False(ta.HasExited);
+                    using (Process second = Process.Start(start))
+                    {
+                        bool ended = second.WaitForExit(60000);
+                        if (!ended) second.Kill();
+                        Assert.True(ended);
+                    }
                     Assert.False(ta.HasExited);
                 }
                 finally

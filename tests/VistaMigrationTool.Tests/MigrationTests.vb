@@ -98,6 +98,8 @@ Public Class MigrationTests
         Dim source As String = Path.Combine(CometFolder, "CometUserDB.ocd")
         File.WriteAllText(source, "comet user db")
         Dim target As String = Path.Combine(SharedData, "Offboard Information Products", "CometUserDB.ocd")
+        ' The shared data folder, as the suite's install leaves it.
+        Directory.CreateDirectory(Path.GetDirectoryName(target))
         File.Delete(target)
 
         RunToEnd("-common", Out, "-rp", Out)

@@ -1,5 +1,6 @@
 using System;
 using System.Diagnostics;
+using System.IO;
 using System.Runtime.InteropServices;
 using System.Threading;
 
@@ -7,21 +8,35 @@ namespace SpecialServices
 {
 	/// <summary>
 	/// Lets one copy of the program run: the first instance owns a named mutex made from the key;
-	/// a later one finds it taken and brings the running copy's window forward.
+	/// a later one finds it taken and brings the running copy's window forward. Mono keeps a named
+	/// mutex inside one process, so the first instance also locks a file of that name, which the
+	/// other processes see and which is let go when the process ends.
 	/// </summary>
 	public class SingleProgramInstance : IDisposable
 	{
 		private readonly Mutex mutex;
 		private readonly bool owned;
+		private readonly FileStream lockFile;
+		private readonly bool locked = true;
 
 		public SingleProgramInstance(string identifier)
 		{
-			mutex = new Mutex(true, Process.GetCurrentProcess().ProcessName + identifier, out owned);
+			string name = Process.GetCurrentProcess().ProcessName + identifier;
+			mutex = new Mutex(true, name, out owned);
+			lockFile = new FileStream(Path.Combine(Path.GetTempPath(), name + "." + Environment.UserName), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite);
+			try
+			{
+				lockFile.Lock(0, 1);
+			}
+			catch (IOException)
+			{
+				locked = false;
+			}
 		}
 
 		public bool IsSingleInstance
 		{
-			get { return owned; }
+			get { return owned && locked; }
 		}
 
 		public void RaiseOtherProcess()
@@ -52,6 +67,7 @@ namespace SpecialServices
 		{
 			if (owned) mutex.ReleaseMutex();
 			mutex.Close();
+			lockFile.Close();
 		}
 	}
 }
