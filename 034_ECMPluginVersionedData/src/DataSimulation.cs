@@ -194,10 +194,18 @@ namespace ECMPlugin.VersionedData
             m_CurrentReadIndex = 0;
             m_NextTime = 0;
             m_IsTimed = true;
+            // A write puts a new PID object into the store; following it keeps the simulation on what is read.
+            Database.RegisterForPIDChange(PIDTag, PIDReplaced);
         }
 
         public virtual void Dispose()
         {
+            m_Database.UnRegisterAllPIDChangeEvents(PIDReplaced);
+        }
+
+        private void PIDReplaced(Object sender, CPIDChangeEventArgsV1 e)
+        {
+            m_PID = e.PID;
         }
 
         /// <summary>
@@ -1003,6 +1011,7 @@ namespace ECMPlugin.VersionedData
             // Removes every handler for PIDChanged from the database, not only the one for this
             // tag.
             m_Database.UnRegisterAllPIDChangeEvents(PIDChanged);
+            base.Dispose();
         }
 
         public override UInt64 CurrentPeriod

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Threading;
 using COMMUNICATIONADAPTERSERVERLib;
 using ECM;
 using ECMPlugin.Views.Enums;
@@ -207,5 +208,18 @@ public class BDTPluginTests : IDisposable
 
         Plugin.HideDialog();
         Assert.Equal("False", InPlugin(Domain, BDTWindow.Visible, "Visible"));
+    }
+
+    [Fact]
+    public void TheExampleHostRunsTheWindowsMessageLoopUntilTheUserClosesIt()
+    {
+        CTormeNex ECM = SimulatorProgram.ECMs(Trainer)[0];
+        Thread UI = new Thread(() => PluginWindow.Open(ECM, BDTPlugin)) { IsBackground = true };
+
+        UI.SetApartmentState(ApartmentState.STA);
+        UI.Start();
+        Assert.False(UI.Join(1000));
+        SimulatorProgram.PluginDomain(ECM, BDTPlugin).DoCallBack(BDTWindow.Close);
+        Assert.True(UI.Join(TimeOut));
     }
 }

@@ -58,6 +58,13 @@ public static class BDTWindow
             .Invoke(Records, new object[] { Grid, new DataGridViewCellEventArgs(Grid.Columns[Column].Index, Row) });
     }
 
+    /// <summary>Closes the window as its close box does, on the thread that runs its message loop.</summary>
+    public static void Close()
+    {
+        Form Window = Records;
+        Window.Invoke(new Action(Window.Close));
+    }
+
     public static void ShownRows()
     {
         Result("Rows", Rows());

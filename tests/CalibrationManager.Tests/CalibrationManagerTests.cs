@@ -70,19 +70,20 @@ public class CalibrationManagerTests : IDisposable
     public void TheInjectorPressureTestStepsThePressureAndItsCurrentBetweenTheLimits()
     {
         Assert.Equal("24 80 F1 5B 01", Ask(CDL, "80 24 B2 03 F1 5B 01"));
-        // 6000 at start; the current follows the cubic fit (12.9 at 6000, 50.9 at 23000).
-        Assert.Equal(new[] { "17 70", "17 70", "00 0D" }, new[] { Value(0, 0xF541), Value(0, 0xF540), Value(0, 0xF542) });
+        // 6000 at start; the current follows the cubic fit (12.9 at 6000, 50.9 at 23000). The actual pressure 0xF541 is
+        // set to the desired one (0xF540), but is read through its simulation (10 more on each read, up to 3000).
+        Assert.Equal(new[] { "17 70", "00 0D" }, new[] { Value(0, 0xF540), Value(0, 0xF542) });
         Assert.Equal("24 80 F1 5B 01", Ask(CDL, "80 24 60 F1 5B"));
         for (int Step = 0; Step < 4; Step++)
         {
             Assert.Equal("24 80 F1 5C 01", Ask(CDL, "80 24 B2 03 F1 5C 01"));
         }
         Assert.Equal("24 80 F1 5C 03", Ask(CDL, "80 24 B2 03 F1 5C 01"));
-        Assert.Equal(new[] { "59 D8", "00 33" }, new[] { Value(0, 0xF541), Value(0, 0xF542) });
+        Assert.Equal(new[] { "59 D8", "00 33" }, new[] { Value(0, 0xF540), Value(0, 0xF542) });
         Assert.Equal("24 80 F1 5B 00", Ask(CDL, "80 24 B2 03 F1 5B 00"));
-        Assert.Equal("27 10", Value(0, 0xF541));
+        Assert.Equal("27 10", Value(0, 0xF540));
         Assert.Equal("24 80 F1 5C 04", Ask(CDL, "80 24 B2 03 F1 5C 02"));
-        Assert.Equal("17 70", Value(0, 0xF541));
+        Assert.Equal("17 70", Value(0, 0xF540));
     }
 
     [Fact]

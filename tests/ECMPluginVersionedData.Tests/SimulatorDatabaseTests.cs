@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Runtime.Serialization.Formatters.Binary;
 using System.Text;
+using System.Threading;
 using ECMPlugin.VersionedData;
 using ECMPlugin.VersionedData.Messages;
 using ECMPlugin.Views.Enums;
@@ -240,17 +241,40 @@ public class SimulatorDatabaseTests
     }
 
     [Fact]
-    public void SimulatesTheInjectionPressureRisingOnEachRead()
+    public void SimulatesTheInjectionPressureRisingOnEachReadAlsoAfterAWrite()
     {
         WithDatabase(Database =>
         {
             CPluginDatabaseV1 CDL = Database.CreatePluginDatabase(0, DATALINK.CDL, Application, CDLECM, 1);
-            IPIDBaseV1 Value;
+            IPIDBaseV1 Value, Written = CPIDBaseV1.GetPID(0xF541);
 
             CDL.GetPIDValue(DATALINK.CDL, 0xF541, out Value);
             Assert.Equal(110, Value.PIDData.GetWORD(0));
+            // A plug-in writes a PID object of its own, which takes the place of the stored one.
+            Written.UpdateData("00C8", false);
+            CDL.SetPIDValue(DATALINK.CDL, 0xF541, Written, false);
             CDL.GetPIDValue(DATALINK.CDL, 0xF541, out Value);
-            Assert.Equal(120, Value.PIDData.GetWORD(0));
+            Assert.Equal(210, Value.PIDData.GetWORD(0));
+        });
+    }
+
+    [Fact]
+    public void SimulatesTheJ1939EngineSpeedRisingEachSecond()
+    {
+        WithDatabase(Database =>
+        {
+            CPluginDatabaseV1 J1939 = Database.CreatePluginDatabase(0, DATALINK.J1939, Application, J1939ECM, 3);
+            IPIDBaseV1 Value;
+
+            // 600 rpm at 0.125 rpm a bit, least significant byte first, then 8 rpm more after its first period.
+            J1939.GetPIDValue(DATALINK.J1939, 0xBE, out Value);
+            Assert.Equal(4800, Value.PIDData.GetWORD(0, true));
+            for (int i = 0; i < 50 && Value.PIDData.GetWORD(0, true) == 4800; i++)
+            {
+                Thread.Sleep(100);
+                J1939.GetPIDValue(DATALINK.J1939, 0xBE, out Value);
+            }
+            Assert.Equal(4864, Value.PIDData.GetWORD(0, true));
         });
     }
 

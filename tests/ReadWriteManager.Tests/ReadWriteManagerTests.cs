@@ -30,7 +30,7 @@ public class ReadWriteManagerTests : IDisposable
 
     public void Dispose()
     {
-        if (Driver != null)
+        if (UI != null && UI.IsAlive)
         {
             Driver.ExitMessageLoop();
             UI.Join(TimeOut);
@@ -55,16 +55,14 @@ public class ReadWriteManagerTests : IDisposable
         return BitConverter.ToString(Encoding.ASCII.GetBytes(Text)).Replace('-', ' ');
     }
 
-    /// <summary>Opens the CDL ECM's Data window as a host does: ShowDialog on its UI thread, which then runs the message loop.</summary>
+    /// <summary>Opens the CDL ECM's Data window as the example host does, on a UI thread that then runs its message loop.</summary>
     private void OpenWindow()
     {
-        MELVAVEL.Plugins.CPluginManager Plugins = ECMs[0].PluginManager;
         AppDomain Domain = SimulatorProgram.PluginDomain(ECMs[0], ReadWrite);
-        IPluginV1 Plugin = Plugins[ReadWrite];
 
-        Assert.True(Plugin.IsDialog());
+        Assert.True(ECMs[0].PluginManager[ReadWrite].IsDialog());
         Driver = (WindowDriver)Domain.CreateInstanceAndUnwrap(typeof(WindowDriver).Assembly.FullName, typeof(WindowDriver).FullName);
-        UI = new Thread(() => { Plugin.ShowDialog(null); Driver.RunMessageLoop(); });
+        UI = new Thread(() => PluginWindow.Open(ECMs[0], ReadWrite));
         UI.SetApartmentState(ApartmentState.STA);
         UI.Start();
         Driver.Rows();
@@ -91,6 +89,16 @@ public class ReadWriteManagerTests : IDisposable
         Assert.Equal("24 80 F0 12 03", Ask(CDL, "80 24 60 F0 12"));
         Driver.Select("cmbSecMode", "Level2_Only");
         Assert.Equal(SECURITYMODE.Level2_Only, Settings(0).SecurityMode);
+    }
+
+    [Fact]
+    public void TheExampleHostKeepsTheWindowOpenUntilTheUserClosesIt()
+    {
+        OpenWindow();
+        Assert.False(UI.Join(500));
+
+        Driver.Close();
+        Assert.True(UI.Join(TimeOut));
     }
 
     [Fact]
@@ -190,10 +198,11 @@ public class ReadWriteManagerTests : IDisposable
         IPIDBaseV1 Desired, Linked;
 
         Assert.Equal("24 80 F0 11 AA", Ask(CDL, "80 24 B2 00 F0 11 AA"));
-        Assert.Equal("24 80 F5 40 8B B8", Ask(CDL, "80 24 B2 00 F5 40 8B B8"));
-        Assert.Equal("24 80 F5 40 8B B8", Ask(CDL, "80 24 60 F5 40"));
-        // The item of 0xF540 names item 100, whose PID 0xF541 takes the value without the override bit.
-        Assert.Equal("24 80 F5 41 0B B8", Ask(CDL, "80 24 60 F5 41"));
+        Assert.Equal("24 80 F5 40 87 D0", Ask(CDL, "80 24 B2 00 F5 40 87 D0"));
+        Assert.Equal("24 80 F5 40 87 D0", Ask(CDL, "80 24 60 F5 40"));
+        // The item of 0xF540 names item 100, whose PID 0xF541 takes the value without the override bit (2000),
+        // read as the shipped simulation of 0xF541 has it: 10 more on each read.
+        Assert.Equal("24 80 F5 41 07 DA", Ask(CDL, "80 24 60 F5 41"));
         ECMs[0].DataManager.GetPIDValue(DATALINK.CDL, 0xF540, out Desired);
         ECMs[0].DataManager.GetPIDValue(DATALINK.CDL, 0xF541, out Linked);
         Assert.True(Desired.Overridden && Linked.Overridden);
@@ -202,6 +211,7 @@ public class ReadWriteManagerTests : IDisposable
         ECMs[0].DataManager.GetPIDValue(DATALINK.CDL, 0xF540, out Desired);
         ECMs[0].DataManager.GetPIDValue(DATALINK.CDL, 0xF541, out Linked);
         Assert.False(Desired.Overridden || Linked.Overridden);
+        // Released, 0xF540 has its value from before the session again.
         Assert.Equal("24 80 F5 40 0B B8", Ask(CDL, "80 24 60 F5 40"));
     }
 

@@ -4,16 +4,17 @@ using System.Threading;
 using System.Windows.Forms;
 
 /// <summary>
-/// Made in the plug-in's AppDomain: runs that domain's message loop on the thread that opened the plug-in's window
-/// (the host's UI thread), and works the windows' controls from the test thread through Invoke.
+/// Made in the plug-in's AppDomain: works the windows' controls from the test thread through Invoke, on the thread that
+/// opened the plug-in's window and runs the domain's message loop (the host's UI thread).
 /// </summary>
 public class WindowDriver : MarshalByRefObject
 {
     public override object InitializeLifetimeService() { return null; }
 
-    public void RunMessageLoop() { Application.Run(); }
-
     public void ExitMessageLoop() { Do("frmReadGrid", F => { Application.ExitThread(); return null; }); }
+
+    /// <summary>Closes the window as its close box does.</summary>
+    public void Close() { Do("frmReadGrid", F => { F.Close(); return null; }); }
 
     /// <summary>The open window of that class, waiting up to 10 s for it.</summary>
     private static Form Find(string Name)
