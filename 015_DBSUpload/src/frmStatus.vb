@@ -8,6 +8,7 @@ Imports System.Threading
 Public Class frmStatus
 
     Delegate Sub SetTextCallback(ByVal [text] As String)
+    Delegate Sub EndUploadCallback(ByVal result As DialogResult)
 
     Private m_Controller As UploadController
     Private m_File As String
@@ -75,7 +76,7 @@ Public Class frmStatus
     Private Sub frmStatus_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' Controller must be assigned before the form loads. The handlers are attached here,
-        ' before the upload starts below.
+        ' before the upload starts in Shown.
         AddHandler m_Controller.UploadEvent, New UploadController.UploadEventEventHandler(AddressOf HandleUploadEvent)
         AddHandler m_Controller.UploadCancelled, New UploadController.UploadCancelledEventHandler(AddressOf HandleUploadCancelled)
         AddHandler m_Controller.UploadCompleted, New UploadController.UploadCompletedEventHandler(AddressOf HandleUploadCompleted)
@@ -104,8 +105,11 @@ Public Class frmStatus
         LabelFailed.Text = UploadFailures.ToString & " " & My.Resources.Resources.frmResults_RES_FAILED
         LabelRemaining.Text = UploadCount.ToString & " Remaining"
         LabelSuccess.Text = UploadSuccess.ToString & " " & My.Resources.Resources.frmResults_RES_SUCCESSFUL
+    End Sub
 
-        ' The upload starts from Load, so the events above are already attached when it runs.
+    Private Sub frmStatus_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
+        ' The upload starts once the window is complete (Load runs while it is still being made,
+        ' when Invoke cannot yet reach its thread), with the events above already attached.
         UploadFile(m_File)
     End Sub
 
@@ -132,18 +136,35 @@ Public Class frmStatus
     End Sub
 
     Private Sub HandleUploadCancelled(ByVal sender As Object, ByVal e As UploadEventArgs)
-        Me.DialogResult = Windows.Forms.DialogResult.Cancel
-        Me.Close()
+        EndUpload(Windows.Forms.DialogResult.Cancel)
     End Sub
 
     Private Sub HandleUploadCompleted(ByVal sender As Object, ByVal e As UploadEventArgs)
-        Me.DialogResult = Windows.Forms.DialogResult.OK
-        Me.Close()
+        EndUpload(Windows.Forms.DialogResult.OK)
     End Sub
 
     Private Sub HandleUploadAborted(ByVal sender As Object, ByVal e As UploadEventArgs)
-        Me.DialogResult = Windows.Forms.DialogResult.Abort
-        Me.Close()
+        EndUpload(Windows.Forms.DialogResult.Abort)
+    End Sub
+
+    ' The controller raises its events on the upload's thread; the dialog is closed on its own
+    ' thread, as the text and the bar are written.
+    Private Sub EndUpload(ByVal result As DialogResult)
+        If Me.InvokeRequired Then
+            Me.Invoke(New EndUploadCallback(AddressOf EndUpload), New Object() {result})
+        Else
+            Me.DialogResult = result
+            Me.Close()
+        End If
+    End Sub
+
+    Private Sub frmStatus_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+        ' One controller serves the whole batch and each report gets a new status dialog, so the
+        ' handlers attached in Load are detached here; a closed dialog takes no later report's events.
+        RemoveHandler m_Controller.UploadEvent, AddressOf HandleUploadEvent
+        RemoveHandler m_Controller.UploadCancelled, AddressOf HandleUploadCancelled
+        RemoveHandler m_Controller.UploadCompleted, AddressOf HandleUploadCompleted
+        RemoveHandler m_Controller.UploadAborted, AddressOf HandleUploadAborted
     End Sub
 
     Private Sub WriteLine(ByVal line As String)

@@ -158,7 +158,7 @@ Module modMain
 
         ' Process.Start throws Win32Exception when the executable cannot be started. Other
         ' exception types are not caught here.
-        Process.Start(StrUtilLoc & "\RptServer.exe", arguments)
+        Process.Start(System.IO.Path.Combine(StrUtilLoc, "RptServer.exe"), arguments)
         Return True
       End If
     Catch ex As Win32Exception

@@ -55,6 +55,9 @@ namespace LogicNP.FileViewControl
         private readonly Dictionary<string, string> renamed = new Dictionary<string, string>();
         private string folder;
         private int selectedCursor;
+        private bool autoUpdate;
+        private FileSystemWatcher watcher;
+        private int refreshQueued;
 
         public FileView() { View = View.Details; FullRowSelect = true; HideSelection = false; }
         public FileView(IContainer container) : this() { if (container != null) container.Add(this); }
@@ -63,7 +66,12 @@ namespace LogicNP.FileViewControl
         public event EventHandler<ColumnAddEventArgs> BeforeColumnAdd;
         public event EventHandler AfterFill;
 
-        public bool AutoUpdate { get; set; }
+        /// <summary>While set, the list follows its folder: files added, removed, renamed or rewritten there are listed again.</summary>
+        public bool AutoUpdate
+        {
+            get { return autoUpdate; }
+            set { autoUpdate = value; Watch(); }
+        }
         public bool AllowFileExecution { get; set; }
         public bool ShowFolders { get; set; }
         public bool ShowInfoTips { get; set; }
@@ -79,7 +87,35 @@ namespace LogicNP.FileViewControl
         public string Folder
         {
             get { return folder; }
-            set { folder = value; RefreshView(); }
+            set { folder = value; Watch(); RefreshView(); }
+        }
+
+        private void Watch()
+        {
+            if (watcher != null) watcher.Dispose();
+            watcher = null;
+            if (!autoUpdate || string.IsNullOrEmpty(folder) || !Directory.Exists(folder)) return;
+            watcher = new FileSystemWatcher(folder);
+            FileSystemEventHandler changed = (s, e) => QueueRefresh();
+            watcher.Created += changed;
+            watcher.Deleted += changed;
+            watcher.Changed += changed;
+            watcher.Renamed += (s, e) => QueueRefresh();
+            watcher.EnableRaisingEvents = true;
+        }
+
+        /// <summary>Called on the watcher's thread: one refresh at a time is queued to the window's thread.</summary>
+        private void QueueRefresh()
+        {
+            if (System.Threading.Interlocked.Exchange(ref refreshQueued, 1) == 1) return;
+            try { BeginInvoke(new MethodInvoker(() => { refreshQueued = 0; if (!IsDisposed) RefreshView(); })); }
+            catch (InvalidOperationException) { refreshQueued = 0; }
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing && watcher != null) watcher.Dispose();
+            base.Dispose(disposing);
         }
 
         public ListItem FirstSelectedItem
@@ -163,6 +199,7 @@ namespace LogicNP.FileViewControl
                 Columns.Clear();
                 foreach (var w in wanted) Columns.Add(w.Key, w.Value);
             }
+            var selected = new HashSet<string>(SelectedItems.Cast<ListViewItem>().Select(i => (string)i.Tag));
             BeginUpdate();
             Items.Clear();
             if (!string.IsNullOrEmpty(folder) && Directory.Exists(folder))
@@ -177,6 +214,7 @@ namespace LogicNP.FileViewControl
                     item.SetColumnText(ShownName("Size"), -1, (info.Length + 1023) / 1024 + " KB");
                     item.SetColumnText(ShownName("Modified"), -1, info.LastWriteTime.ToString("g"));
                     Items.Add(row);
+                    row.Selected = selected.Contains(info.FullName);
                     if (AfterItemAdd != null) AfterItemAdd(this, new FileViewEventArgs(item));
                 }
             }

@@ -4,7 +4,8 @@ Imports System.Threading
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' What the tests of 015 share: reports made for them, a look into the DBS stand-in (DSN "DBS" of the
-' setup step), the shared Config.xml kept as it was, and a driver that answers the modal dialogs.
+' setup step), the shared Config.xml set aside (each test starts without one) and put back, and a driver
+' that answers the modal dialogs.
 Public MustInherit Class UtilityTest
     Implements IDisposable
 
@@ -15,6 +16,7 @@ Public MustInherit Class UtilityTest
 
     Protected Sub New()
         savedConfig = If(File.Exists(config), File.ReadAllText(config), Nothing)
+        File.Delete(config)
         Directory.CreateDirectory(Folder)
     End Sub
 
@@ -56,13 +58,16 @@ Public MustInherit Class UtilityTest
         Loop
     End Sub
 
-    ' Calls answer for every form that opens while action runs (the modal dialogs of the program).
+    ' Calls answer each time a form opens while action runs (the modal dialogs of the program, some reused).
     Protected Shared Sub WithDialogs(ByVal answer As Action(Of Form), ByVal action As Action)
         Dim seen As New HashSet(Of Form)
         Dim timer As New System.Windows.Forms.Timer With {.Interval = 20}
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                       If f.Visible AndAlso f.Modal AndAlso seen.Add(f) Then answer(f)
+                                       If f.Visible AndAlso f.Modal AndAlso seen.Add(f) Then
+                                           AddHandler f.VisibleChanged, Sub() If Not f.Visible Then seen.Remove(f)
+                                           answer(f)
+                                       End If
                                    Next
                                End Sub
         timer.Start()

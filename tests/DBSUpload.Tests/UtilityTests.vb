@@ -15,17 +15,21 @@ Public Class UtilityTests
         Dim wo As Integer = f.gridSR.Columns.Cast(Of ColumnHeader)().First(Function(c) c.Text = "Work Order").Index
         Assert.Equal({"W200001", "W200002"}, f.gridSR.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(wo).Text).ToArray())
         Assert.Equal(Folder, f.ShComboBox1.Text)
+
+        MakeReport("W200003")
+        Pump(Function() f.gridSR.Items.Count = 3)
+        Assert.Equal("W200003", f.gridSR.Items(2).SubItems(wo).Text)
     End Sub
 
     <Fact>
-    Public Sub Upload_shows_progress_asks_about_the_failed_report_and_moves_the_uploaded_one()
-        ClearUploads("W200001") : ClearUploads("W200002")
-        Dim good = MakeReport("W200001"), bad = MakeReport("W200002", "1")
+    Public Sub Upload_shows_progress_asks_about_the_failed_report_and_moves_the_uploaded_ones()
+        ClearUploads("W200001") : ClearUploads("W200002") : ClearUploads("W200003")
+        Dim good = MakeReport("W200001"), bad = MakeReport("W200002", "1"), good2 = MakeReport("W200003")
         Dim done As String = Directory.CreateDirectory(Path.Combine(Folder, "done")).FullName
         Dim f = ShowMain()
         DBSUpload.g_UploadOptions.MoveServiceReport = True
         DBSUpload.g_UploadOptions.MoveServiceReportLocation = done
-        Pump(Function() f.gridSR.Items.Count = 2)
+        Pump(Function() f.gridSR.Items.Count = 3)
         For Each i As ListViewItem In f.gridSR.Items : i.Selected = True : Next
         Dim progress As String = "", results As String = ""
 
@@ -39,10 +43,15 @@ Public Class UtilityTests
         Assert.Contains("W200001: Successfully uploaded to DBS.", results)
         Assert.Contains("Report moved", results)
         Assert.Contains("W200002: The user ignored the upload.", results)
+        Assert.Contains("W200003: Successfully uploaded to DBS.", results)
         Assert.True(File.Exists(Path.Combine(done, Path.GetFileName(good))))
         Assert.False(File.Exists(good))
         Assert.True(File.Exists(bad))
-        Assert.Equal(1, Scalar("SELECT COUNT(*) FROM WOPLAPR0 WHERE LABWO = ?", "W200001"))
+        Assert.False(File.Exists(good2))
+        For Each wo As String In {"W200001", "W200003"}
+            Assert.Equal(1, Scalar("SELECT COUNT(*) FROM WOPLAPR0 WHERE LABWO = ?", wo))
+            Assert.Equal(1, Scalar("SELECT COUNT(*) FROM WOPSIMS0 WHERE WONO = ?", wo))
+        Next
         Assert.Equal(0, Scalar("SELECT COUNT(*) FROM WOPLAPR0 WHERE LABWO = ?", "W200002"))
     End Sub
 
@@ -70,6 +79,7 @@ Public Class UtilityTests
         d.Show()
         Pump(Function() d.cboDSNList.Items.Count > 1)
         Assert.Contains("DBS", d.cboDSNList.Items.Cast(Of String)())
+        Assert.Equal("&DSN: ", d.lblDsn.Text)
 
         d.cboDSNList.SelectedItem = "DBS"
         d.txtUID.Text = "tech" : d.txtPWD.Text = "secret"
