@@ -191,13 +191,14 @@ chmod -R a+rwX "$TA_DIR"
 # 025 RptServer / 026 servicereport.dll: what the Service Report install leaves. Run from the repository root
 # (as root), inside stubs/setup.sh (uses its regval).
 # - HKLM SOFTWARE\Bellatec\Service Report\Directory: the install folder, with Rptxml (the XSL files of 026),
-#   Executables (the build output of 025: RptServer.exe, servicereport.dll) and Help.
+#   Executables (the build output of 025: RptServer.exe, servicereport.dll) and Help (the help file of 026).
 # - CommonApplicationData\Bellatec\Service Report: the data tree (labels, language names, code lists, themes;
 #   Database, Images, Temp, SpellCheck and Log start empty; the database is created by the program).
 # - The keys where SIS and the ET/TA/DT tools leave their files for the report (SIS parts, application data).
 SR_INSTALL="/opt/Bellatec/Service Report"
 SR_DATA="/usr/share/Bellatec/Service Report"
 mkdir -p "$SR_INSTALL/Help"
+cp "$here/026_BellatecServiceReport/src/Help/ServiceReportHelp_0009.chm" "$SR_INSTALL/Help/"
 ln -sfn "$here/026_BellatecServiceReport/src/Rptxml" "$SR_INSTALL/Rptxml"
 ln -sfn "$here/025_BellatecServiceReportServer/src/bin/Debug/net48" "$SR_INSTALL/Executables"
 regval 'SOFTWARE\Bellatec\Service Report' Directory "$SR_INSTALL/"

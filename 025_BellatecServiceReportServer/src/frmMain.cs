@@ -264,7 +264,9 @@ namespace Bellatec.ServiceReportServer
 
         private void SearchReports(object sender, EventArgs e)
         {
-            Process.Start(RegHelper.GetProgramFilesExecutablesFolder() + "ServiceReportSearch.exe");
+            // Beside RptServer.exe in the Executables folder; the path is built with the system's
+            // separator, as Mono takes the started program's folder from it.
+            Process.Start(Path.Combine(Application.StartupPath, "ServiceReportSearch.exe"));
         }
 
         private void ShowHelpContents(object sender, EventArgs e)
@@ -290,6 +292,16 @@ namespace Bellatec.ServiceReportServer
             MessageBox.Show(R.srsrv_frmAbout_labelVersion + " " + Helper.GenerateDisplayVersion() + Environment.NewLine
                 + R.srsrv_frmAbout_labelBuild + " " + Helper.GenerateDisplayBuildNumber() + Environment.NewLine
                 + R.srsrv_frmAbout_labelCopyright, R.srsrv_frmAbout_WindowTitle);
+        }
+
+        /// <summary>
+        /// Mono validates every control of the window when it closes, which writes each section's
+        /// unchanged values back and marks the report changed. As on Windows, only the edit pending
+        /// in the focused control is taken, by the report itself when asked whether it changed.
+        /// </summary>
+        public override bool ValidateChildren()
+        {
+            return true;
         }
 
         private void frmMain_FormClosing(object sender, FormClosingEventArgs e)

@@ -288,7 +288,7 @@ namespace Bellatec.SR.IntegratorApp
             }
 
             // Append the path (relative to Service Report) of where the exe can be found
-            serviceReportPath += @"Executables\RptServer.exe";
+            serviceReportPath = System.IO.Path.Combine(serviceReportPath, "Executables", "RptServer.exe");
 
             return serviceReportPath;
         }

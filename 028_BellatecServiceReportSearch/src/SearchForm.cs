@@ -244,14 +244,14 @@ namespace Bellatec.ServiceReportSearch
 				return;
 			}
 			SearchResult sr = (SearchResult)lvResults.SelectedItems[0].Tag;
-			ProcessStartInfo startInfo = new ProcessStartInfo(ServiceReportDirectory() + @"Executables\RptServer.exe", "\"" + sr.FilePathName + "\"");
+			ProcessStartInfo startInfo = new ProcessStartInfo(Path.Combine(ServiceReportDirectory(), "Executables", "RptServer.exe"), "\"" + sr.FilePathName + "\"");
 			startInfo.UseShellExecute = false;
 			Process.Start(startInfo);
 		}
 
 		void btnHelp_Click(object sender, EventArgs e)
 		{
-			Help.ShowHelp(this, ServiceReportDirectory() + @"Help\ServiceReportHelp_0009.chm");
+			Help.ShowHelp(this, Path.Combine(ServiceReportDirectory(), "Help", "ServiceReportHelp_0009.chm"));
 		}
 	}
 }

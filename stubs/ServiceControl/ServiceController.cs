@@ -80,12 +80,18 @@ namespace System.ServiceProcess
             return Path.Combine(Path.GetTempPath(), name + ".scm");
         }
 
-        /// <summary>One request line to the service's process; null when it does not answer.</summary>
+        /// <summary>
+        /// One request line to the service's process; null when it does not answer, or has ended (its
+        /// port may since serve another program).
+        /// </summary>
         internal static string Send(string name, string request)
         {
             try
             {
-                int port = int.Parse(File.ReadAllText(ControlFile(name)).Split(' ')[0]);
+                string[] entry = File.ReadAllText(ControlFile(name)).Split(' ');
+                if (Process.GetProcessById(int.Parse(entry[1])).HasExited)
+                    return null;
+                int port = int.Parse(entry[0]);
                 using (var client = new TcpClient("127.0.0.1", port) { ReceiveTimeout = 60000 })
                 using (var stream = client.GetStream())
                 {

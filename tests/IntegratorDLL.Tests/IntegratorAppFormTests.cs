@@ -90,35 +90,14 @@ namespace IntegratorDLL.Tests
         }
 
         /// <summary>
-        /// The command line of the RptServer.exe (HKLM Service Report Directory) that the window started
-        /// with this attachment; that process is ended here, by its id.
+        /// Chooses the option (and the saved file) and OK: the RptServer.exe (HKLM Service Report Directory)
+        /// that the window starts with this attachment has started and opened its report once it tells the
+        /// service the notice expected. Returns its command line; the process is ended here, by its id.
         /// </summary>
-        private string RptServerStarted()
+        private string ChooseAndStartRptServer(string option, string savedFile, string notice)
         {
+            int noticesBefore = FreshService.Notices.Count, pid = 0;
             string commandLine = null;
-            Wait.For(() =>
-            {
-                foreach (string dir in Directory.GetDirectories("/proc"))
-                {
-                    int pid;
-                    string line = "";
-                    if (!int.TryParse(Path.GetFileName(dir), out pid))
-                        continue;
-                    try { line = File.ReadAllText(dir + "/cmdline").Replace('\0', ' '); } catch (Exception) { }
-                    if (line.Contains("RptServer.exe") && line.Contains("/a:" + attachment))
-                    {
-                        commandLine = line;
-                        try { Process.GetProcessById(pid).Kill(); } catch (Exception) { }
-                        return true;
-                    }
-                }
-                return false;
-            });
-            return commandLine;
-        }
-
-        private string ChooseAndStartRptServer(string option, string savedFile)
-        {
             ShowForm();
             try
             {
@@ -134,10 +113,21 @@ namespace IntegratorDLL.Tests
                     }
                     Control<Button>("btn_Ok").PerformClick();
                 });
-                return RptServerStarted();
+                Assert.True(Wait.For(() => Directory.GetDirectories("/proc").Any(dir =>
+                {
+                    string line = "";
+                    try { line = File.ReadAllText(dir + "/cmdline").Replace('\0', ' '); } catch (Exception) { }
+                    if (!line.Contains("RptServer.exe") || !line.Contains("/a:" + attachment) || !int.TryParse(Path.GetFileName(dir), out pid))
+                        return false;
+                    commandLine = line;
+                    return true;
+                })));
+                Assert.True(Wait.For(() => FreshService.Notices.Skip(noticesBefore).Contains(notice), 60), "RptServer did not tell the service: " + notice);
+                return commandLine;
             }
             finally
             {
+                try { Process.GetProcessById(pid).Kill(); } catch (Exception) { }
                 CloseForm();
             }
         }
@@ -145,15 +135,23 @@ namespace IntegratorDLL.Tests
         [Fact]
         public void ANewReportIsStartedWithTheAttachment()
         {
-            Assert.NotNull(ChooseAndStartRptServer("rdb_NewReport", null));
+            Assert.NotNull(ChooseAndStartRptServer("rdb_NewReport", null, "joined"));
         }
 
         [Fact]
         public void ASavedReportThatIsNotOpenIsStartedWithTheAttachment()
         {
             string saved = "/tmp/" + Wait.Id("saved") + ".stw";
-            string commandLine = ChooseAndStartRptServer("rdb_Existingreport", saved);
-            Assert.Contains(saved, commandLine);
+            // A report as RptServer saves it.
+            File.WriteAllText(saved, "<STWSERVICEREPORT version=\"2008A\" language=\"0009\" modified=\"\" DBSUPLOADED=\"False\" SessionID=\"0\"><REPHEADER><DEALERCODE></DEALERCODE><WORKORDER>WO-ARGS</WORKORDER><SERVICEDATE>2026-12-15</SERVICEDATE><INDATE></INDATE><OUTDATE></OUTDATE><PROMISEDATE></PROMISEDATE><EMPLOYEEID></EMPLOYEEID><CUSTOMER></CUSTOMER><CUSTEQUIPNUM></CUSTEQUIPNUM><MANUFACTURER>Bellatec Inc.</MANUFACTURER><MODEL>C15</MODEL><SERIALNUMBER>ABC123</SERIALNUMBER><SMU>0</SMU><SMUUNIT></SMUUNIT><EQUIPMENTLOCATION></EQUIPMENTLOCATION><INSTRUCTIONS></INSTRUCTIONS><DELIVERYDATE></DELIVERYDATE><VIN></VIN><CABTYPE></CABTYPE><VEHICLECONFIG></VEHICLECONFIG><TRUCKMAKE></TRUCKMAKE><TRUCKMODEL></TRUCKMODEL></REPHEADER><SEGMENTS><SEGMENT SEGMENTNO=\"01\" SEGMENTDESC=\"\"><OPERATIONS></OPERATIONS><PARTFAILED /><LABORDETAILS /><MISCCOST /><MILEAGE /><REPAIRBKG><CUSTOMERCOMPLAINT></CUSTOMERCOMPLAINT><FAILURECAUSE></FAILURECAUSE><DAMAGE></DAMAGE><COMMENTS></COMMENTS></REPAIRBKG><SEGMENTINFO><JOBCODE></JOBCODE><JOBDESC></JOBDESC><COMPONENTCODE></COMPONENTCODE><COMPONENTDESC></COMPONENTDESC><WOSTARTDATE>2026-12-15</WOSTARTDATE><WOENDDATE>2026-12-15</WOENDDATE><INSTRUCTION></INSTRUCTION></SEGMENTINFO><PARTORDERRECS /></SEGMENT></SEGMENTS><WORKORDERCLOSING><JOBCOMPLETED></JOBCOMPLETED><PARTS></PARTS><REMAN></REMAN><WARRANTY></WARRANTY><TOOLS></TOOLS><SIMS></SIMS><ADDITIONALSERVICE></ADDITIONALSERVICE><QUOTEAS></QUOTEAS><PSSR></PSSR><COMMENTS></COMMENTS></WORKORDERCLOSING><SERVICETOOLINFO /><ATTACHMENTS /></STWSERVICEREPORT>");
+            try
+            {
+                Assert.Contains(saved, ChooseAndStartRptServer("rdb_Existingreport", saved, "updated " + saved));
+            }
+            finally
+            {
+                File.Delete(saved);
+            }
         }
 
         [Fact]

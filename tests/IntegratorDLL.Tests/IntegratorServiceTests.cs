@@ -100,7 +100,7 @@ namespace IntegratorDLL.Tests
 
                 // A notice sent after the ack reaches the other app, which got no ack.
                 report.Update(Wait.Report("ack-1", "WO-3"));
-                Assert.True(Wait.For(() => otherAppNotices.Contains("updated")));
+                Assert.True(Wait.For(() => otherAppNotices.Any(n => n.StartsWith("updated"))));
                 Assert.DoesNotContain("ack", otherAppNotices);
             }
             finally

@@ -46,7 +46,7 @@ namespace IntegratorDLL.Tests
             // safe for concurrent first use (several apps or reports at once): one app and one report take
             // the first notice and ping of each kind here.
             service.ExecuteCommand(255);
-            var seen = new ConcurrentQueue<string>();
+            var seen = Notices = new ConcurrentQueue<string>();
             // Kept open for the service's life: a session ending here could cost the next connection.
             app = new SRIntegratorAppClient(new InstanceContext(new AppCallback(seen)));
             app.IntegratorAppEnter(Guid.NewGuid().ToString());
@@ -59,6 +59,9 @@ namespace IntegratorDLL.Tests
         }
 
         private static SRIntegratorAppClient app;
+
+        /// <summary>What the service has told an app since this service started: "joined", "left", "updated &lt;file&gt;".</summary>
+        public static ConcurrentQueue<string> Notices;
     }
 
     sealed class AppCallback : ISRIntegratorAppCallback
@@ -67,7 +70,7 @@ namespace IntegratorDLL.Tests
         public AppCallback(ConcurrentQueue<string> seen) { this.seen = seen; }
         public void ServiceReportJoined(ServiceReport serviceReport) { seen.Enqueue("joined"); }
         public void ServiceReportLeft(ServiceReport serviceReport) { seen.Enqueue("left"); }
-        public void ServiceReportUpdated(ServiceReport serviceReport) { seen.Enqueue("updated"); }
+        public void ServiceReportUpdated(ServiceReport serviceReport) { seen.Enqueue("updated " + serviceReport.Filename); }
         public void SendAttachmentAck(bool returnMessage) { seen.Enqueue("ack"); }
     }
 

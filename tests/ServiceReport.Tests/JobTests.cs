@@ -1,11 +1,16 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.ServiceModel;
 using System.Text;
+using System.Threading;
 using System.Windows.Forms;
 using System.Xml;
+using SR = Bellatec.SR.ServiceReportDataStructures.ServiceReport;
+using Bellatec.SR.IntegratorDLL;
 using Bellatec.ServiceReport.Utility;
 using Bellatec.ServiceReportServer;
+using Mono.Data.Sqlite;
 using Xunit;
 using static ServiceReport.Tests.EditorTests;
 using static ServiceReport.Tests.RptServerFixture;
@@ -49,6 +54,7 @@ namespace ServiceReport.Tests
         {
             Assert.Equal("WO-ARGS", fx.StartWorkOrder);
             Assert.Equal(1, fx.StartAttachments);
+            Assert.Equal("notes.txt", fx.StartAttachmentName);
             string file, attachment;
             Program.ParseArguments(new[] { " /tmp/r.stw ", "/a:/tmp/x y.pdf " }, out file, out attachment);
             Assert.Equal("/tmp/r.stw", file);
@@ -71,18 +77,124 @@ namespace ServiceReport.Tests
             answered.Wait();
         }
 
-        [Fact]
-        public void Save_WritesTheReportToItsFileAndLeavesItClean()
+        /// <summary>A work order of this run (the report database keeps the reports of earlier runs).</summary>
+        private static string WorkOrder(string name)
         {
-            string file = Path.Combine(fx.Dir, "saved.stw");
+            return name + "-" + Guid.NewGuid().ToString("N").Substring(0, 8);
+        }
+
+        /// <summary>A number read from the report database.</summary>
+        private static long Db(string sql, string workOrder)
+        {
+            using (var con = new SqliteConnection("Data Source=" + RegHelper.GetDBLocation().Replace('\\', '/')))
+            {
+                con.Open();
+                var cmd = new SqliteCommand(sql, con);
+                cmd.Parameters.AddWithValue("@wo", workOrder);
+                return Convert.ToInt64(cmd.ExecuteScalar());
+            }
+        }
+
+        private const string LastReport = "(SELECT MAX(ID) FROM WorkOrder WHERE WorkOrder = @wo)";
+
+        [Fact]
+        public void Save_WritesTheReportToItsFileAndTheDatabaseAndLeavesItClean()
+        {
+            string file = Path.Combine(fx.Dir, "saved.stw"), wo = WorkOrder("WO-SAVE");
             fx.Ui(() =>
             {
-                NewReport("WO-SAVE");
+                NewReport(wo);
                 fx.Editor.CurrentSaveFileName = file;
                 Assert.True(fx.Main.SaveReport(false));
+                // What closing the window runs first (Mono validates all its controls): the saved report stays clean.
+                fx.Main.ValidateChildren();
                 Assert.False(fx.Editor.IsDirty());
             });
-            Assert.Contains("<WORKORDER>WO-SAVE</WORKORDER>", File.ReadAllText(file));
+            Assert.Contains("<WORKORDER>" + wo + "</WORKORDER>", File.ReadAllText(file));
+            Assert.Equal(1, Db("SELECT COUNT(*) FROM WorkOrder WHERE WorkOrder = @wo", wo));
+        }
+
+        /// <summary>Labour and a parts order (a SIS parts file) in the selected segment.</summary>
+        private void AddLaborAndParts(string segment)
+        {
+            string sis = Path.Combine(fx.Dir, "parts" + segment + ".sis-to-servicereport");
+            File.WriteAllText(sis, "<PARTSFILE><HEADER><SESSIONID>0</SESSIONID><WORKORDER></WORKORDER></HEADER><PARTSLIST><OrderID>ORD-" + segment + "</OrderID>"
+                + "<WorkOrder></WorkOrder><Segment>" + segment + "</Segment><operation></operation><Notes></Notes><Model></Model><PARTDETAILS><PARTNAME>Filter</PARTNAME>"
+                + "<PARTNUMBER>1R-07" + segment + "</PARTNUMBER><PARTQTY>2</PARTQTY><PARTSMCS></PARTSMCS><PARTNOTE></PARTNOTE><PARTGROUPNAME></PARTGROUPNAME>"
+                + "<PARTGROUPNUMBER></PARTGROUPNUMBER></PARTDETAILS></PARTSLIST></PARTSFILE>");
+            fx.Ui(() =>
+            {
+                Section<Button>(fx.Editor, "mLaborUC", "btnNew").PerformClick();
+                Assert.True(fx.Editor.AddAttachmentFile(sis));
+                Assert.Equal("1R-07" + segment, Section<DataGridView>(fx.Editor, "mPartsUC", "dgvParts").Rows[0].Cells[0].Value);
+            });
+        }
+
+        [Fact]
+        public void TwoSegmentsWithTheirRows_AndTextStillInItsBox_AreSavedAndComeBackOnOpening()
+        {
+            string file = Path.Combine(fx.Dir, "two.stw"), wo = WorkOrder("WO-TWO");
+            fx.Ui(() => NewReport(wo));
+            AddLaborAndParts("01");
+            AddSegment("02");
+            fx.Ui(() => Segments().SelectedIndex = 1);
+            AddLaborAndParts("02");
+            fx.Ui(() =>
+            {
+                // Typed and not left: Save is chosen from the menu with the text still in its box.
+                TextBox box = Field("mReportHeaderUC", "txtCustomerEqptNumber");
+                Assert.True(box.Focus());
+                box.Text = "CEQ-77";
+                fx.Editor.CurrentSaveFileName = file;
+                Assert.True(fx.Main.SaveReport(false));
+                Assert.True(fx.Editor.CreateReport());
+                Assert.True(fx.Editor.OpenReport(file));
+                Assert.Equal(2, Segments().Items.Count);
+                // The sections show the rows of the selected segment (01) only.
+                Assert.Equal(1, Section<DataGridView>(fx.Editor, "mLaborUC", "dgvLabor").Rows.Count);
+            });
+            XmlDocument reopened = SavedReport("two-again.stw");
+            Assert.Equal("CEQ-77", reopened.SelectSingleNode("//REPHEADER/CUSTEQUIPNUM").InnerText);
+            foreach (string segment in new[] { "01", "02" })
+            {
+                XmlNode saved = reopened.SelectSingleNode("//SEGMENT[@SEGMENTNO='" + segment + "']");
+                Assert.Single(saved.SelectNodes("LABORDETAILS/LABORDETAILSREC"));
+                Assert.Equal("ORD-" + segment, saved.SelectSingleNode("PARTORDERRECS/PARTORDERREC/ORDERID").InnerText);
+                Assert.Equal("1R-07" + segment, saved.SelectSingleNode("PARTORDERRECS/PARTORDERREC/PART/PARTNUMBER").InnerText);
+            }
+            Assert.Equal(2, Db("SELECT COUNT(DISTINCT SegmentNo) FROM Labor WHERE WOID = " + LastReport, wo));
+            Assert.Equal(2, Db("SELECT COUNT(DISTINCT SegmentNo) FROM PartsOrdered WHERE WOID = " + LastReport, wo));
+            Assert.Equal(1, Db("SELECT COUNT(*) FROM WorkOrder WHERE EquipmentNo = 'CEQ-77' AND ID = " + LastReport, wo));
+        }
+
+        private sealed class App : ISRIntegratorAppCallback
+        {
+            public void ServiceReportJoined(SR serviceReport) { }
+            public void ServiceReportLeft(SR serviceReport) { }
+            public void ServiceReportUpdated(SR serviceReport) { }
+            public void SendAttachmentAck(bool returnMessage) { }
+        }
+
+        [Fact]
+        public void IntegratorAttachment_IsAddedToTheOpenReport()
+        {
+            string file = Path.Combine(fx.Dir, "pushed.txt"), id = Guid.NewGuid().ToString();
+            File.WriteAllText(file, "pushed by the integrator");
+            fx.Ui(() => NewReport(WorkOrder("WO-PUSH")));
+            // What the SR Integrator app (027) sends through the service to the report chosen in its list.
+            var app = new SRIntegratorAppClient(new InstanceContext(new App()), new NetTcpBinding(SecurityMode.None),
+                new EndpointAddress("net.tcp://localhost:8732/SRIntegratorService/IntegratorApp"));
+            app.IntegratorAppEnter(id);
+            try
+            {
+                app.SendAttachment(fx.Ui(() => fx.Editor.GetServiceReportID()), file);
+                DataGridView grid = fx.Ui(() => Find<DataGridView>(fx.Editor, "dgvAttachments"));
+                Assert.True(SpinWait.SpinUntil(() => fx.Ui(() => grid.Rows.Cast<DataGridViewRow>().Any(r => "pushed.txt".Equals(r.Cells["Filename"].Value))), 30000));
+            }
+            finally
+            {
+                app.IntegratorAppExit(id);
+            }
         }
 
         [Fact]
@@ -324,16 +436,26 @@ namespace ServiceReport.Tests
             });
         }
 
+        private ListBox Segments()
+        {
+            return Section<ListBox>(fx.Editor, "mSegmentManagerUC", "lstSegments");
+        }
+
+        private void AddSegment(string name)
+        {
+            var add = fx.Answer("InputBox", f => { Find<TextBox>(f, "txtInput").Text = name; Find<Button>(f, b => b.Text == "OK").PerformClick(); });
+            fx.Ui(() => Section<Button>(fx.Editor, "mSegmentManagerUC", "btnAddSegment").PerformClick());
+            add.Wait();
+        }
+
         [Fact]
         public void Segments_AreAddedRenamedAndDeleted()
         {
             fx.Ui(() => NewReport("WO-SEG"));
-            ListBox segments = fx.Ui(() => Section<ListBox>(fx.Editor, "mSegmentManagerUC", "lstSegments"));
+            ListBox segments = fx.Ui(() => Segments());
             Func<string[]> names = () => fx.Ui(() => segments.Items.Cast<object>().Select(i => segments.GetItemText(i)).ToArray());
 
-            var add = fx.Answer("InputBox", f => { Find<TextBox>(f, "txtInput").Text = "07"; Find<Button>(f, b => b.Text == "OK").PerformClick(); });
-            fx.Ui(() => Section<Button>(fx.Editor, "mSegmentManagerUC", "btnAddSegment").PerformClick());
-            add.Wait();
+            AddSegment("07");
             Assert.Contains(names(), n => n.StartsWith("07"));
 
             int at07 = Array.FindIndex(names(), n => n.StartsWith("07"));

@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.ServiceProcess;
 using System.Threading;
 using System.Threading.Tasks;
 using System.Windows.Forms;
@@ -20,7 +21,9 @@ namespace ServiceReport.Tests
 
     /// <summary>
     /// RptServer's main window, started as the SR Integrator starts it (a report file and /a:"attachment"),
-    /// on its own UI thread with a message loop. Tests run its jobs on that thread and answer its dialogs.
+    /// with the SR Integrator service running (started here as the README starts it, and stopped at the end
+    /// if it was not running before), on its own UI thread with a message loop. Tests run its jobs on that
+    /// thread and answer its dialogs.
     /// </summary>
     public class RptServerFixture : IDisposable
     {
@@ -29,8 +32,9 @@ namespace ServiceReport.Tests
         internal frmMain Main;
         private System.Globalization.CultureInfo uiCulture;
         /// <summary>What the window showed once started: the opened report's work order, the attachments.</summary>
-        public string StartWorkOrder;
+        public string StartWorkOrder, StartAttachmentName;
         public int StartAttachments;
+        private readonly bool serviceWasRunning = new ServiceController("SRIntegratorService").Status == ServiceControllerStatus.Running;
         private readonly Thread uiThread;
 
         /// <summary>A report as RptServer saves it (work order WO-ARGS, model C15, serial ABC123).</summary>
@@ -40,6 +44,7 @@ namespace ServiceReport.Tests
 
         public RptServerFixture()
         {
+            if (!serviceWasRunning) new ServiceController("SRIntegratorService").Start();
             Directory.CreateDirectory(Dir);
             StartReport = Path.Combine(Dir, "start.stw");
             File.WriteAllText(StartReport, ReportXml);
@@ -57,7 +62,9 @@ namespace ServiceReport.Tests
                     Main.Shown += delegate
                     {
                         StartWorkOrder = Find<TextBox>(Main, "txtWorkOrder").Text;
-                        StartAttachments = Find<DataGridView>(Main, "dgvAttachments").Rows.Count;
+                        DataGridView attachments = Find<DataGridView>(Main, "dgvAttachments");
+                        StartAttachments = attachments.Rows.Count;
+                        StartAttachmentName = StartAttachments == 0 ? null : attachments.Rows[0].Cells["Filename"].Value as string;
                         shown.Set();
                     };
                     Application.Run(Main);
@@ -147,8 +154,9 @@ namespace ServiceReport.Tests
 
         public void Dispose()
         {
-            try { Main.BeginInvoke((Action)(() => Application.ExitThread())); } catch (Exception) { }
+            try { Main.Invoke((Action)(() => { Main.parentUC.ServerClosing(); Application.ExitThread(); })); } catch (Exception) { }
             try { Directory.Delete(Dir, true); } catch (Exception) { }
+            if (!serviceWasRunning) new ServiceController("SRIntegratorService").Stop();
         }
     }
 }

@@ -5,6 +5,7 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.ServiceProcess;
 using System.Threading;
 using System.Windows.Forms;
 using Bellatec.ServiceReportSearch;
@@ -157,14 +158,33 @@ namespace ServiceReportSearch.Tests
                 w.Click("btnOpen");
                 Assert.Equal("Service Report Search", w.CloseMessageBox());
 
+                // RptServer joins the SR Integrator service (it starts it when stopped): it is stopped again
+                // at the end if it was not running.
+                var service = new ServiceController("SRIntegratorService");
+                bool serviceWasRunning = service.Status == ServiceControllerStatus.Running;
                 w.Do(() => w.Get<ListView>("lvResults").Items[0].Selected = true);
                 w.Click("btnOpen");
-                // RptServer runs with the report's full path as its argument.
+                // RptServer runs with the report's full path as its argument and opens it (its log says so).
                 int pid = 0;
-                Assert.True(SpinWait.SpinUntil(() => (pid = Directory.GetDirectories("/proc").Select(d => Path.GetFileName(d))
-                    .Where(d => d.All(char.IsDigit)).Select(int.Parse).FirstOrDefault(p => CommandLine(p).Contains("RptServer.exe\0" + report + "\0"))) != 0, 30000));
-                Process.GetProcessById(pid).Kill();
+                string log = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Bellatec", "Service Report", "Log");
+                try
+                {
+                    Assert.True(SpinWait.SpinUntil(() => (pid = Directory.GetDirectories("/proc").Select(d => Path.GetFileName(d))
+                        .Where(d => d.All(char.IsDigit)).Select(int.Parse).FirstOrDefault(p => CommandLine(p).Contains("RptServer.exe\0" + report + "\0"))) != 0, 30000));
+                    Assert.True(SpinWait.SpinUntil(() => Directory.GetFiles(log, "ServiceReportLog*.log").Any(f => LogSays(f, "A service report is being opened: " + report)), 60000));
+                }
+                finally
+                {
+                    try { Process.GetProcessById(pid).Kill(); } catch (Exception) { }
+                    if (!serviceWasRunning && service.Status == ServiceControllerStatus.Running) service.Stop();
+                }
             }
+        }
+
+        /// <summary>Whether the log file holds the text (RptServer's logs come and go as it rotates them).</summary>
+        static bool LogSays(string file, string text)
+        {
+            try { return File.ReadAllText(file).Contains(text); } catch (IOException) { return false; }
         }
 
         static string CommandLine(int pid)

@@ -15,6 +15,8 @@ namespace Bellatec.ServiceReport.Data
 	public class DataAccess
 	{
 		private const string SCHEMA_SCRIPT = "ServiceReport.sql";
+		// Out of the ambient transaction (see ConnectionString).
+		private const string NOT_ENLISTED = ";Enlist=false";
 
 		private readonly string mDBPath;
 		private readonly string mKeyColumn;
@@ -129,7 +131,10 @@ namespace Bellatec.ServiceReport.Data
 
 		/// <summary>
 		/// The SQLite connection string for the database file; an OleDb (Jet) connection string is
-		/// taken by its Data Source.
+		/// taken by its Data Source. As with Jet, opening a missing database does not create it, and
+		/// the connection stays out of the ambient transaction that Mono's WCF client (the
+		/// integrator's netTcp channel) leaves on the UI thread: enlisted in it, the first
+		/// connection would keep its write lock and block every later write.
 		/// </summary>
 		internal static string ConnectionString(string dbPathOrConnection)
 		{
@@ -140,19 +145,30 @@ namespace Bellatec.ServiceReport.Data
 				builder.ConnectionString = path;
 				path = (string)builder["Data Source"];
 			}
-			return "Data Source=" + path.Replace('\\', '/');
+			return "Data Source=" + path.Replace('\\', '/') + ";FailIfMissing=True" + NOT_ENLISTED;
 		}
 
 		/// <summary>
-		/// Creates the database file from the schema script shipped beside this assembly.
+		/// Creates the database file from the schema script shipped beside this assembly (where it
+		/// was installed, also when it runs from a shadow copy). It is built under another name and
+		/// moved into place once whole, so an interrupted creation leaves no half-made database.
 		/// </summary>
 		public static void CreateDatabase(string dbPath)
 		{
-			string script = Path.Combine(Path.GetDirectoryName(typeof(DataAccess).Assembly.Location), SCHEMA_SCRIPT);
-			using (SqliteConnection con = new SqliteConnection(ConnectionString(dbPath)))
+			string script = Path.Combine(Path.GetDirectoryName(new Uri(typeof(DataAccess).Assembly.CodeBase).LocalPath), SCHEMA_SCRIPT);
+			string building = dbPath.Replace('\\', '/') + "." + Guid.NewGuid().ToString("N");
+			try
 			{
-				con.Open();
-				new SqliteCommand(File.ReadAllText(script), con).ExecuteNonQuery();
+				using (SqliteConnection con = new SqliteConnection("Data Source=" + building + NOT_ENLISTED))
+				{
+					con.Open();
+					new SqliteCommand(File.ReadAllText(script), con).ExecuteNonQuery();
+				}
+				File.Move(building, dbPath);
+			}
+			finally
+			{
+				File.Delete(building);
 			}
 		}
 	}

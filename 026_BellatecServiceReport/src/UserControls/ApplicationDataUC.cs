@@ -360,7 +360,12 @@ namespace Bellatec.ServiceReport.UserControls
 
         private void dgvApplicationData_CurrentCellChanged(object sender, EventArgs e)
         {
-            DisplayCurrentReport();
+            // Mono's grid raises this while it binds, also before the report's application data
+            // is set; a failure there would leave the grid unable to bind its columns.
+            if (mApplicationData != null)
+            {
+                DisplayCurrentReport();
+            }
         }
 
         public void EndEdit()

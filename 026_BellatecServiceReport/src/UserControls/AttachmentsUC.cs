@@ -263,6 +263,7 @@ namespace Bellatec.ServiceReport.UserControls
 			this.dgvAttachments.DataError += new System.Windows.Forms.DataGridViewDataErrorEventHandler(this.dgvAttachments_DataError);
 			this.dgvAttachments.CurrentCellChanged += new System.EventHandler(this.dgvAttachments_CurrentCellChanged);
 			this.dgvAttachments.AllowUserToDeleteRows = false;
+			this.dgvAttachments.AllowUserToAddRows = false;
 			// 
 			// gtcName
 			// 
@@ -468,6 +469,12 @@ namespace Bellatec.ServiceReport.UserControls
 							// ErrorDialog shows the Windows error dialog when the file cannot be
 							// started, e.g. when no program is associated with the extension.
 							startInfo.ErrorDialog = true;
+							// Mono's shell opens no documents: the desktop's opener is given the file.
+							if (Environment.OSVersion.Platform == PlatformID.Unix)
+							{
+								startInfo.Arguments = "\"" + attmnt_file_path + "\"";
+								startInfo.FileName = "xdg-open";
+							}
 							
 							Process.Start(startInfo);
 						}
@@ -665,7 +672,12 @@ namespace Bellatec.ServiceReport.UserControls
 		}
         private void dgvAttachments_CurrentCellChanged(object sender, System.EventArgs e)
         {
-            DisplayCurrentFile();
+            // Mono's grid raises this while it binds, also before the report's attachments are
+            // set; a failure there would leave the grid unable to bind its columns.
+            if (mAttachments != null)
+            {
+                DisplayCurrentFile();
+            }
         }
         #endregion
 

@@ -379,6 +379,9 @@ namespace Bellatec.ServiceReport.UserControls
 		private void SetDataBinding()
 		{
 			bindingSource.DataSource = mLabor.LaborTable;
+			// Mono's binding source clears the view's filter when it takes the table: the
+			// current segment's filter is set again.
+			mLabor.SetCurrentSegmentAndOperation(mLabor.CurrentSegment, mLabor.CurrentOperation);
             dgvLabor.DataSource = bindingSource;
 			// Turning AllowNew off hides the grid's append row. Rows are added only through the
 			// New and Copy buttons.

@@ -290,6 +290,9 @@ namespace Bellatec.ServiceReport.UserControls
         private void SetDataBinding()
 		{
 			bindingSource.DataSource = mMileage.MileageTable;
+			// Mono's binding source clears the view's filter when it takes the table: the
+			// current segment's filter is set again.
+			mMileage.SetCurrentSegmentAndOperation(mMileage.CurrentSegment, mMileage.CurrentOperation);
 			this.dgvMileage.DataSource = bindingSource;
 			// This is set after DataSource is assigned so that the grid shows no add-new row.
 			bindingSource.AllowNew= false;

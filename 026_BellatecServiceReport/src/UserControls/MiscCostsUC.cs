@@ -297,6 +297,9 @@ namespace Bellatec.ServiceReport.UserControls
         private void SetDataBinding()
         {
             bindingSource.DataSource = mMiscCosts.MiscCostTable;
+            // Mono's binding source clears the view's filter when it takes the table: the
+            // current segment's filter is set again.
+            mMiscCosts.SetCurrentSegmentAndOperation(mMiscCosts.CurrentSegment, mMiscCosts.CurrentOperation);
             dgvMiscCosts.DataSource = bindingSource;
             // AllowNew stays false except inside New and Copy. This stops the grid from showing
             // its own blank new row, so rows come only from those buttons with their defaults set.

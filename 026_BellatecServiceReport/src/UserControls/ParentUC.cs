@@ -162,9 +162,6 @@ namespace Bellatec.ServiceReport.UserControls
             remove { receivedAttachmentHandler -= value; }
         }
 
-        [System.Runtime.InteropServices.DllImport("user32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto)]
-        internal static extern IntPtr GetFocus();
-
         #region COM Register/Unregister methods
 
         // NOTE: The following functions are required by the .NET Framework when registering/unregistering COM components
@@ -2426,23 +2423,14 @@ namespace Bellatec.ServiceReport.UserControls
 		/// </summary>
         private Control GetFocusedControl()
         {
-            Control focusedControl = null;
-            try
+            // The focused control is the active control of the innermost container below this one
+            // (user32's GetFocus is not there under Mono).
+            Control focusedControl = this.ActiveControl;
+            while (focusedControl is ContainerControl && ((ContainerControl)focusedControl).ActiveControl != null)
             {
-                // GetFocus returns a handle only for this thread's focused window. Non-.NET
-                // windows give a null control.
-                IntPtr focusedHandle = GetFocus();
-                if (focusedHandle != IntPtr.Zero)
-                {
-                    focusedControl = Control.FromHandle(focusedHandle);
-                }
-                return focusedControl;
+                focusedControl = ((ContainerControl)focusedControl).ActiveControl;
             }
-            catch (System.Exception e)
-            {
-                ExceptionWriter.WriteToDBLog(Bellatec.ServiceReport.Exceptions.AppID.ServiceReport, LogLevel.GENERAL_ERROR, System.Reflection.MethodBase.GetCurrentMethod().Name, e.Message);
-                return focusedControl;
-            }
+            return focusedControl;
         }
 
         /// <summary>
@@ -2456,10 +2444,10 @@ namespace Bellatec.ServiceReport.UserControls
 
                 // Take current controll if any
                 currentControl = GetFocusedControl();
-                // Moving focus to the heading and back makes the focused editor commit its pending
-                // value, then each section ends its grid edits. Any exception stops the remaining
-                // sections and is only logged.
-                mReportHeadingUC.Focus();
+                // Activating the heading and focusing back makes the focused editor validate and
+                // commit its pending value, then each section ends its grid edits. Any exception
+                // stops the remaining sections and is only logged.
+                mReportHeadingUC.Select();
                 if (currentControl != null)
                 {
                     currentControl.Focus();

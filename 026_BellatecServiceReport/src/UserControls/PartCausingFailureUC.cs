@@ -447,6 +447,9 @@ namespace Bellatec.ServiceReport.UserControls
             // The grid rows come from PartCausingFailureTable. The two combo columns list every
             // known part number and name, so stored values always display.
             bindingSource.DataSource = mPartFailed.PartCausingFailureTable;
+            // Mono's binding source clears the view's filter when it takes the table: the
+            // current segment's filter is set again.
+            mPartFailed.CurrentSegment = mPartFailed.CurrentSegment;
             dgvPartCausingFailure.DataSource = bindingSource;
 
             // AllowNew stays false so the grid shows no blank new-row line. The buttons turn it on

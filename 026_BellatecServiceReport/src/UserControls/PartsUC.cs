@@ -294,6 +294,7 @@ namespace Bellatec.ServiceReport.UserControls
             dgvOrders.Enter += new System.EventHandler(dgOrders_Enter);
             dgvOrders.DataError += new DataGridViewDataErrorEventHandler(dgvOrders_DataError);
             dgvOrders.CellValidated += new DataGridViewCellEventHandler(dgvOrders_CellValidated);
+            dgvOrders.CurrentCellChanged += new System.EventHandler(dgvOrders_CurrentCellChanged);
             // 
             // gtcOrderID
             // 
@@ -469,21 +470,11 @@ namespace Bellatec.ServiceReport.UserControls
                 dgvOrders.DataSource = mParts.PartsTable;
                 
                 dgvOrders.DataMember = string.Empty;
-                if (mParts.PartsTable.DefaultView.Count > 0)
-                {
-                    // DataMember is set before DataSource so that the grid resolves the
-                    // "PartsAndDetail" member as soon as the source arrives. The parts grid is
-                    // bound only when the order table's default view has rows; otherwise it is
-                    // cleared.
-                    dgvParts.DataMember = "PartsAndDetail";
-
-                    dgvParts.DataSource = mParts.PartsTable;
-                }
-                else
-                {
-                    dgvParts.DataSource = null;
-                    dgvParts.DataMember = string.Empty;
-                }
+                // The parts grid shows the parts table filtered to the current order, not the
+                // orders' "PartsAndDetail" relation: Mono's grid loses a relation's list when the
+                // segment's orders are none, and then fails on the next order added.
+                dgvParts.DataSource = mParts.DetailsTable;
+                dgvOrders_CurrentCellChanged(dgvOrders, EventArgs.Empty);
                 // Delete is enabled from the raw row count, which can include rows already marked
                 // Deleted, while the parts grid above is bound from the DefaultView count, which
                 // excludes them.
@@ -628,6 +619,18 @@ namespace Bellatec.ServiceReport.UserControls
         private void dgvOrders_CellValidated(object sender, DataGridViewCellEventArgs e)
         {
             dgvOrders.Rows[e.RowIndex].ErrorText = string.Empty;
+        }
+
+        // Shows the parts of the current order (none without one). The grid raises this also
+        // while it binds, before the report's parts are set.
+        private void dgvOrders_CurrentCellChanged(object sender, EventArgs e)
+        {
+            if (mParts != null)
+            {
+                CurrencyManager orders = (CurrencyManager)BindingContext[mParts.PartsTable];
+                mParts.DetailsTable.DefaultView.RowFilter = orders.Position < 0 ? "PartOrderID IS NULL"
+                    : "PartOrderID = " + ((DataRowView)orders.Current)["ID"];
+            }
         }
 
         #endregion

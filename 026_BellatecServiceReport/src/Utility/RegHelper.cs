@@ -531,8 +531,8 @@ namespace Bellatec.ServiceReport.Utility
 		}
         
 		/// <summary>
-		/// Case-insensitive prefix test against the temp and Internet cache folders. Throws
-		/// NullReferenceException when strFile is null.
+		/// Case-insensitive prefix test against the temp and Internet cache folders (Mono has no
+		/// Internet cache: its folder is ""). Throws NullReferenceException when strFile is null.
 		/// </summary>
 		public static bool IsFolderTemporary(string strFile)
 		{
@@ -540,7 +540,7 @@ namespace Bellatec.ServiceReport.Utility
 			string strInternetCacheFolder = Environment.GetFolderPath(Environment.SpecialFolder.InternetCache);
 
 			if((strFile.StartsWith(strTempFolder, true, CultureInfo.CurrentCulture)) ||
-				(strFile.StartsWith(strInternetCacheFolder, true, CultureInfo.CurrentCulture)))
+				(strInternetCacheFolder.Length > 0 && strFile.StartsWith(strInternetCacheFolder, true, CultureInfo.CurrentCulture)))
 			{
 				return true;
 			}
