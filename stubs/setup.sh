@@ -161,10 +161,11 @@ chmod -R a+rwX "$cl_logs"
 
 # 023 Pocket TA: the handheld's program folder \Program Files\Pocket TA\ (Registry.xml, language files,
 # ProductFamily.xml, Measurement.xml, family templates in TAE\, Help.htm). With MONO_IOMAP=all the
-# program's rooted paths land in "/Program Files/Pocket TA/". Run from the repository root.
-mkdir -p "/Program Files/Pocket TA"
+# program's rooted paths land in "/Program Files/Pocket TA/". Run from the repository root. The device's
+# \My Documents\, where Save As opens its dialog, lands in "/My Documents".
+mkdir -p "/Program Files/Pocket TA" "/My Documents"
 cp -r 023_TechnicalAnalysis/src/PocketTA/. "/Program Files/Pocket TA/"
-chmod -R a+rwX "/Program Files/Pocket TA"
+chmod -R a+rwX "/Program Files/Pocket TA" "/My Documents"
 
 # 031 Technical Analysis (TA.exe) with 010-012: what its installer leaves. The install key (named as the
 # master installer 020 reads it) with the folders the program, its data layer (TA.db, made from 011's TA.sql
