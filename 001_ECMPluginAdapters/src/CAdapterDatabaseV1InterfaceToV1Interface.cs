@@ -645,7 +645,7 @@ namespace ECMPlugin.Adapters
         /// <param name="NewEventHandler">The Event Handler to remove</param>
         public void UnRegisterAllPIDChangeEvents(EventHandler<CPIDChangeEventArgsV1> NewEventHandler)
         {
-            // Removes every handler stored for each tag, not only NewEventHandler. See
+            // Removes only NewEventHandler from each tag. See
             // CAdapterPIDChanges.UnRegisterAllPIDChangeEvents.
             m_PIDChangedList.UnRegisterAllPIDChangeEvents(NewEventHandler);
         }

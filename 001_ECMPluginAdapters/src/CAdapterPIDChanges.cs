@@ -93,9 +93,8 @@ namespace ECMPlugin.Adapters
 
             foreach (KeyValuePair<ulong, EventHandler<CPIDChangeEventArgsV1>> EventPair in EventList)
             {
-                // The whole stored delegate is removed, which empties the entry. The parameter is
-                // not used, so every tag is cleared.
-                UnRegisterForPIDChange(EventPair.Key, EventPair.Value);
+                // Only the given handler is removed from each tag. Other handlers stay registered.
+                UnRegisterForPIDChange(EventPair.Key, NewEventHandler);
             }
         }
 
