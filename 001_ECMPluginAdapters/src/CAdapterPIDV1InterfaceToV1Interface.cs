@@ -66,8 +66,8 @@ namespace ECMPlugin.Adapters
 
             set
             {
-                // Null is still wrapped on set, although the getter maps a null value to null.
-                m_PID.PIDData = new CAdapterByteDataV1InterfaceToV1Interface(value);
+                // Null is stored as null, matching the getter, which maps a null value to null.
+                m_PID.PIDData = value == null ? null : new CAdapterByteDataV1InterfaceToV1Interface(value);
             }
         }
         public IByteDataV1 OverriddenData
@@ -161,7 +161,7 @@ namespace ECMPlugin.Adapters
 
            set
            {
-               m_PID.PIDInformation = new CAdapterPIDInformationV1InterfaceToV1Interface(value); 
+               m_PID.PIDInformation = value == null ? null : new CAdapterPIDInformationV1InterfaceToV1Interface(value); 
            } 
        }       
        public int TattleTale { get { return m_PID.TattleTale; } set { m_PID.TattleTale = value; } }
