@@ -41,7 +41,9 @@ namespace ECMPlugin.Adapters.Loader
             {
                 DLLName = args.Name.Substring(0, args.Name.IndexOf(","));
                 DLLName = DLLName + ".dll";
-                MyAssembly = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.SetupInformation.PrivateBinPath, DLLName));
+                String BinPath = AppDomain.CurrentDomain.SetupInformation.PrivateBinPath;
+                if (!String.IsNullOrEmpty(BinPath) && File.Exists(Path.Combine(BinPath, DLLName)))
+                    MyAssembly = Assembly.LoadFrom(Path.Combine(BinPath, DLLName));
             }
             return MyAssembly;
 

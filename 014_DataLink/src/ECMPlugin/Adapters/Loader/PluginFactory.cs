@@ -99,13 +99,17 @@ namespace ECMPlugin.Adapters.Loader
 
             // Only names in display form ("Name, Version=..., Culture=...") are handled. The
             // simple name before the first comma gets ".dll" added and is looked up under
-            // PrivateBinPath. Any other name returns null.
+            // PrivateBinPath. Any other name, or a file not found there, returns null.
             if (args.Name.Contains(","))
             {
                 FilenameToOpen = args.Name.Substring(0, args.Name.IndexOf(",")) + ".dll";
                 // The emitted PluginCreator.dll lies in the domain's dynamic directory, which Mono does not probe.
                 String DynamicFile = Path.Combine(AppDomain.CurrentDomain.DynamicDirectory ?? String.Empty, FilenameToOpen);
-                myAssembly = Assembly.LoadFrom(File.Exists(DynamicFile) ? DynamicFile : Path.Combine(AppDomain.CurrentDomain.SetupInformation.PrivateBinPath, FilenameToOpen));
+                String BinPath = AppDomain.CurrentDomain.SetupInformation.PrivateBinPath;
+                if (File.Exists(DynamicFile))
+                    myAssembly = Assembly.LoadFrom(DynamicFile);
+                else if (!String.IsNullOrEmpty(BinPath) && File.Exists(Path.Combine(BinPath, FilenameToOpen)))
+                    myAssembly = Assembly.LoadFrom(Path.Combine(BinPath, FilenameToOpen));
             }
             return myAssembly;
         }
