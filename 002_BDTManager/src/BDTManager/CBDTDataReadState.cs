@@ -85,6 +85,7 @@ namespace BDTManager
         [PIDDataQuickProgram(new ulong[] { 0x92, 0xFE43 }, "COPY(ByteCount, 1) {0:X2} COPY(MessageCount, 1) COPY(MessageIndex, 3)", (byte)(TransferCommand.ClearToSend))]
         protected CState ClearToSend(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         {
+            KillTimer(m_CLEARTOSENDTIMER);
             ResetKillTimer();
             IByteDataV1 ucMessageCount = PIDData["MessageCount"];
             IByteDataV1 ucMessageIndex = PIDData["MessageIndex"];
@@ -117,12 +118,12 @@ namespace BDTManager
             KillTimer(TimerID);
             switch (TimerID)
             {
-                // The timer is killed on entry and not re-armed here, so the request to send is
-                // sent only once per start.
+                // The timer is killed on entry and re-armed here, so the request to send is
+                // repeated until clear to send arrives or the state times out.
                 case m_CLEARTOSENDTIMER:
                     {
-                        ResetKillTimer();
                         SendRequestToSend();
+                        SetupTimer(m_CLEARTOSENDTIMER, 1000);
                         break;
                     }
             }
