@@ -255,7 +255,8 @@ namespace BDTManager
         protected void SendFileSize(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         {
             // File size:
-            this.m_FileSize = (UInt16)this.GetFileSize(this.m_Messages);
+            ulong FileSize = (ulong)this.GetFileSize(this.m_Messages);
+            this.m_FileSize = (UInt16)FileSize;
 
             // Proces to send - Send3 PID142
             MessageToProcess.PID = 0x8E;
@@ -268,7 +269,7 @@ namespace BDTManager
             PIDData.Add(0x22);
 
             // Size is 3 bytes
-            PIDData.AddRange(CConversions.UInt64ToList((ulong)this.m_FileSize, false, 3));
+            PIDData.AddRange(CConversions.UInt64ToList(FileSize, false, 3));
 
             ECMPlugin.Views.Interfaces.IPluginHostV1 Host = Common.Static.Managers.Manager<IPluginHostV1, CBDTPluginManager>.ManagedObject;
             Host.Response(MessageToProcess);
