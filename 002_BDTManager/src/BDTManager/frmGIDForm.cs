@@ -128,16 +128,16 @@ namespace BDTManager
             }
             else
             {
-                // Read as decimal, unlike the hex ID.
-                m_VariableSubstructure.Length = Convert.ToInt32(txtVariableLength.Text);
+                // Read as hex, like the ID.
+                m_VariableSubstructure.Length = Convert.ToInt32(txtVariableLength.Text, 16);
             }
         }
 
         private void frmGIDForm_FormClosing(object sender, FormClosingEventArgs e)
         {
-            // Stays true after a failed save until a later save succeeds, and until then every
-            // close is cancelled.
+            // Set by a failed save, it cancels only the close that follows and is then cleared.
             e.Cancel = m_CancelClose;
+            m_CancelClose = false;
         }
     }
 }
