@@ -91,12 +91,15 @@ namespace BDTManager
 
             m_BlockID.SetValue(m_InddependentVar.BlockID);
             m_IndependentID.SetValue(m_InddependentVar.DimensionID);
-            m_BucketCount.SetValue(m_InddependentVar.BucketCount);
             m_DimType.SetValue(m_InddependentVar.Type);
+            m_BucketCount.SetValue(m_InddependentVar.BucketCount);
             this.m_OverUnderFlow.SetValue(m_InddependentVar.OverUnder);
             // NumericUpDown throws ArgumentOutOfRangeException for values outside its range, which
-            // the designer sets to 0 through 10,000,000 for both fields.
-            this.nmcMinimum.Value = Convert.ToDecimal(m_InddependentVar.MinimumValue);
+            // the designer sets to 0 through 10,000,000 for both fields; the minimum field's lower
+            // bound is lowered to take a negative minimum.
+            decimal MinimumValue = Convert.ToDecimal(m_InddependentVar.MinimumValue);
+            this.nmcMinimum.Minimum = Math.Min(this.nmcMinimum.Minimum, MinimumValue);
+            this.nmcMinimum.Value = MinimumValue;
             this.nmcWidth.Value = Convert.ToDecimal(m_InddependentVar.BucketWidth);
             lstValues.Items.Clear();
             for(int i = 0; i < m_InddependentVar.DataPoints.Count;i++)
