@@ -454,7 +454,7 @@ namespace UnversionedData.BDT
                         // digits and also becomes 2 bytes. The current value is read through the
                         // pointer at call time, so the result follows any later change to the
                         // pointed-at integer.
-                        Data = CConversions.UInt64ToList((ulong)*(m_pData), false, (int)Math.Ceiling((Math.Floor(Math.Log(*(m_pData), 16)) + 1) / 2.0));
+                        Data = CConversions.UInt64ToList((ulong)*(m_pData), false, *(m_pData) == 0 ? 1 : (int)Math.Ceiling((Math.Floor(Math.Log(*(m_pData), 16)) + 1) / 2.0));
 						break;
 				}
 
@@ -930,6 +930,7 @@ namespace UnversionedData.BDT
 			{
 				if ( ToBeParsed.Contains( "(" ) && ToBeParsed.Contains( ")" ) )
 				{
+					int Offset = 0;
 					foreach ( Match Function in Functions.Matches( ToBeParsed ) )
 					{
 						string FunctionName;
@@ -950,10 +951,11 @@ namespace UnversionedData.BDT
 						ReplaceString = ExecuteFunction( FunctionName, Parameters );
 
 						// The match positions refer to the original input. Because the replacement
-						// text can differ in length, a second function in the same string is
-						// matched at its original position.
-						ToBeParsed = ToBeParsed.Remove( Function.Index, Function.Length );
-						ToBeParsed = ToBeParsed.Insert( Function.Index, ReplaceString.ToString() );
+						// text can differ in length, Offset moves each later match by the length
+						// change of the earlier ones.
+						ToBeParsed = ToBeParsed.Remove( Function.Index + Offset, Function.Length );
+						ToBeParsed = ToBeParsed.Insert( Function.Index + Offset, ReplaceString.ToString() );
+						Offset += ReplaceString.ToString().Length - Function.Length;
 					}
 				}
 
@@ -1136,7 +1138,7 @@ namespace UnversionedData.BDT
 
 							if ( ToBeParsed[ Index2 ] == ' ' || !char.IsLetterOrDigit( ToBeParsed[ Index2 ] ) || Index2 == 0 )
 							{
-								StartingNamespacePosition = Index2;
+								StartingNamespacePosition = char.IsLetterOrDigit( ToBeParsed[ Index2 ] ) ? Index2 : Index2 + 1;
 								break;
 							}
 						}
@@ -1379,7 +1381,7 @@ namespace UnversionedData.BDT
 				
 				// Only data nodes are written. Variables are computed values and add no bytes.
 				if ( !m_Variable )
-					if ( GetVariable( new CBDTVariable( m_Name ), out Value ) == true )
+					if ( GetVariable( new CBDTVariable( m_Name, m_Namespace ), out Value ) == true )
                     {
                         // Typed values write all of their bytes. Untyped values are cut to
                         // ByteSize.
@@ -1551,6 +1553,7 @@ namespace UnversionedData.BDT
 				if ( BDTNavigator.MoveToAttribute( "Name", "" ) )
 				{
 					m_Name = BDTNavigator.Value;
+					BDTNavigator.MoveToParent();
 				}
 				else
 				{
@@ -1568,8 +1571,6 @@ namespace UnversionedData.BDT
 				{
 					AddVariable( new CBDTVariable( m_Name ), ReturnData );
 				}
-
-				BDTNavigator.MoveToParent();
 			}
 
 			private CBDTData GetDataType( string DataType, XPathNavigator BDTNavigator )
