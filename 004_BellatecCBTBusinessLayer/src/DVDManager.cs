@@ -62,8 +62,8 @@ namespace Bellatec.CBT.BusinessLayer
                         //1. pass codepage to callee_if processing intg and DVD is absent
                         if (CBTProperties.IsCATETIntegration && CBTProperties.ETCode != string.Empty)
                         {
-                            // The lookup uses m_strDatasetID, not the strDatasetID parameter.
-                            string strCodePage = CBTDAO.GetCodePage(m_strDatasetID, CBTProperties.ETCode);
+                            // The lookup uses the strDatasetID parameter.
+                            string strCodePage = CBTDAO.GetCodePage(strDatasetID, CBTProperties.ETCode);
                             if (strCodePage != null)
                             {
                                 dvdData.CodePage = strCodePage;
