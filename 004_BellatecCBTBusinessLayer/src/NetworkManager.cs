@@ -41,14 +41,11 @@ namespace Bellatec.CBT.BusinessLayer
 
         protected override List<string> GetSISPathAndParameters(string strLink)
         {
-            string[] strSplittedLink;
             string strParameter;
 
-            // Takes the text after the first "/sisweb". Example: "x/sisweb/sisweb/p" splits to
-            // ["x", "/sisweb/p"], giving "/sisweb/sisweb/p". If "/sisweb" is absent or leads the
-            // link, index 1 may be missing or wrong.
-            strSplittedLink = strLink.Split(new string[] { "/sisweb" }, StringSplitOptions.RemoveEmptyEntries);
-            strParameter = "/sisweb" + strSplittedLink[1];
+            // Takes the text from the first "/sisweb" onward. Example: "x/sisweb/sisweb/p" gives
+            // "/sisweb/sisweb/p", and "/sisweb/p" gives "/sisweb/p". "/sisweb" must be present.
+            strParameter = strLink.Substring(strLink.IndexOf("/sisweb", StringComparison.Ordinal));
 
             List<string> lstSISPathAndLink = new List<string>();
             // Returns a single entry: the full network URL, with no separate executable path.
