@@ -276,9 +276,11 @@ namespace Bellatec.CBT.Common
                 {
                     string strFileInDir = Path.GetFileName(file);
 
-                    // Every file in the folder not in the keep list is deleted, whatever its name
-                    // or extension, and the comparison is case sensitive.
-                    if (!logFilesToKeep.Contains(strFileInDir))
+                    // Only monthly log files (CBTLOG_*.log) not in the keep list are deleted, and
+                    // the comparisons are case sensitive.
+                    if (strFileInDir.StartsWith("CBTLOG_", StringComparison.Ordinal) &&
+                        strFileInDir.EndsWith(".log", StringComparison.Ordinal) &&
+                        !logFilesToKeep.Contains(strFileInDir))
                     {
                         File.Delete(file);
                     }
