@@ -145,14 +145,15 @@ namespace Bellatec.CBT.DataLayer
 
             String strConnString = GetConnectionString();
 
-            IDataReader oReader = OleDbHelper.ExecuteReader(strConnString, sbSelect.ToString());
-
             listDatasetIDs = new List<string>();
 
-            // The reader is never closed or disposed here.
-            while (oReader.Read())
+            // The reader is disposed once all rows have been read.
+            using (IDataReader oReader = OleDbHelper.ExecuteReader(strConnString, sbSelect.ToString()))
             {
-                listDatasetIDs.Add(oReader["DatasetID"].ToString());
+                while (oReader.Read())
+                {
+                    listDatasetIDs.Add(oReader["DatasetID"].ToString());
+                }
             }
 
             if (listDatasetIDs.Count > 0)
@@ -319,12 +320,13 @@ namespace Bellatec.CBT.DataLayer
 
             String strConnString = GetConnectionString();
 
-            IDataReader oReader = OleDbHelper.ExecuteReader(strConnString, sbSelect.ToString());
-
-            // If several rows match, the last one read wins. No rows gives null.
-            while (oReader.Read())
+            using (IDataReader oReader = OleDbHelper.ExecuteReader(strConnString, sbSelect.ToString()))
             {
-                strCodePage = oReader["CodePage"].ToString();
+                // If several rows match, the last one read wins. No rows gives null.
+                while (oReader.Read())
+                {
+                    strCodePage = oReader["CodePage"].ToString();
+                }
             }
 
             return strCodePage;
