@@ -1,9 +1,10 @@
 // Stand-in for Windows service control, which Mono does not implement (its ServiceController
 // throws NotImplementedException): System.ServiceProcess.ServiceController with the members the
-// suite calls (Status, Start, ExecuteCommand; Stop for the command line), over services as an
-// install leaves them: HKLM\SYSTEM\CurrentControlSet\Services\<name>, value ImagePath = the
-// service program. A started service runs in its own process (see ServiceHostProcess.cs), which
-// takes control requests on a loopback port written to <temp>/<name>.scm as "port pid".
+// suite calls (Status, Start, WaitForStatus, ExecuteCommand; Stop for the command line), over
+// services as an install leaves them: HKLM\SYSTEM\CurrentControlSet\Services\<name>, value
+// ImagePath = the service program. A started service runs in its own process (see
+// ServiceHostProcess.cs), which takes control requests on a loopback port written to
+// <temp>/<name>.scm as "port pid".
 using System.Diagnostics;
 using System.IO;
 using System.Net.Sockets;
@@ -47,6 +48,18 @@ namespace System.ServiceProcess
                 Thread.Sleep(100);
             if (Status != ServiceControllerStatus.Running)
                 throw new InvalidOperationException("Cannot start service " + ServiceName + " on computer '.'.");
+        }
+
+        /// <summary>Returns once the service has the given status; throws when the time runs out first.</summary>
+        public void WaitForStatus(ServiceControllerStatus desiredStatus, TimeSpan timeout)
+        {
+            DateTime end = DateTime.Now + timeout;
+            while (Status != desiredStatus)
+            {
+                if (DateTime.Now >= end)
+                    throw new TimeoutException("Time out has expired and the operation has not been completed.");
+                Thread.Sleep(250);
+            }
         }
 
         public void ExecuteCommand(int command)

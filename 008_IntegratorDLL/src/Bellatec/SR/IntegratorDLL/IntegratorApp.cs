@@ -49,12 +49,16 @@ namespace Bellatec.SR.IntegratorDLL
         public IntegratorAppProxy()
         {
             serviceController = new ServiceController(SRIntergratorServiceCons);
-            if (serviceController.Status == ServiceControllerStatus.Stopped)
+            ServiceControllerStatus status = serviceController.Status;
+            if (status == ServiceControllerStatus.Stopped || status == ServiceControllerStatus.StartPending)
             {
-                serviceController.Start();
-                // Start returns before the service is running, so a fixed 2.5 second pause gives
-                // it time to come up before any command is sent.
-                Thread.Sleep(2500);
+                if (status == ServiceControllerStatus.Stopped)
+                {
+                    serviceController.Start();
+                }
+                // Start returns before the service is running, so this waits for it to run before
+                // any command is sent.
+                serviceController.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30));
             }
         }
         #endregion

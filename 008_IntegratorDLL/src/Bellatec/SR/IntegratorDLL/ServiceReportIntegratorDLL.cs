@@ -49,12 +49,16 @@ namespace Bellatec.SR.IntegratorDLL
         {
 
             serviceController = new ServiceController(SRIntegratorServiceCons);
-            if (serviceController.Status == ServiceControllerStatus.Stopped)
+            ServiceControllerStatus status = serviceController.Status;
+            if (status == ServiceControllerStatus.Stopped || status == ServiceControllerStatus.StartPending)
             {
-                serviceController.Start();
-                // Start returns before the service is running, so this pause gives it time before
+                if (status == ServiceControllerStatus.Stopped)
+                {
+                    serviceController.Start();
+                }
+                // Start returns before the service is running, so this waits for it to run before
                 // CreateHost sends command 255.
-                Thread.Sleep(2500);
+                serviceController.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30));
             }
         }
         #endregion
