@@ -70,7 +70,7 @@ namespace Bellatec.TA.DataLayer
 					    strSQL.Append(SNRange);
 
                     }
-                    else if (ValidateSNPrefixForInspection(manufacturer,SNPrefix) >= 1)
+                    else
                     {
 						strSQL.Append(" AND MDL_PRODUCT.MDL_SN_PREFIX = ");
 					    strSQL.Append("'");
@@ -270,7 +270,7 @@ namespace Bellatec.TA.DataLayer
 					    strSQL.Append(SNRange);
 
                     }
-                    else if (ValidateSNPrefixForInspection(manufacturer,SNPrefix) >= 1)
+                    else
                     {
 						strSQL.Append(" AND MDL_PRODUCT.MDL_SN_PREFIX = ");
 					    strSQL.Append("'");

@@ -78,7 +78,7 @@ namespace Bellatec.TA.DataLayer
 					    strSQL.Append(SNRange);
 
                     }
-                    else if (inspectionDAO.ValidateSNPrefixForInspection(manufacturer,SNPrefix) >= 1)
+                    else
                     {
 						strSQL.Append(" AND MDL_PRODUCT.MDL_SN_PREFIX = ");
 					    strSQL.Append("'");
@@ -169,7 +169,7 @@ namespace Bellatec.TA.DataLayer
 					    strSQL.Append(SNRange);
 
                     }
-                    else if (inspectionDAO.ValidateSNPrefixForInspection(manufacturer,SNPrefix) >= 1)
+                    else
                     {
 						strSQL.Append(" AND MDL_PRODUCT.MDL_SN_PREFIX = ");
 					    strSQL.Append("'");
@@ -292,7 +292,7 @@ namespace Bellatec.TA.DataLayer
 						strSQL.Append(SNRange);
 
 					}
-					else if (inspectionDAO.ValidateSNPrefixForInspection(manufacturer,SNPrefix) >= 1)
+					else
 					{
 						strSQL.Append(" AND MDL_PRODUCT.MDL_SN_PREFIX = ");
 						strSQL.Append("'");

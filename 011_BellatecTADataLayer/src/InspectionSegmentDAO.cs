@@ -47,7 +47,7 @@ namespace Bellatec.TA.DataLayer
 					strSQL.Append("'");
 
                    // With SNRange 0, or no range match, it falls back to the generic prefix rows;
-                   // with neither, all segments of the manufacturer come back.
+                   // a prefix with no rows gives none.
                    if( SNRange != 0 && inspectionDAO.ValidateSNRangeForInspection(manufacturer,SNPrefix, SNRange) >= 1)
                     {
                        
@@ -62,7 +62,7 @@ namespace Bellatec.TA.DataLayer
 					    strSQL.Append(SNRange);
 
                     }
-                    else if (inspectionDAO.ValidateSNPrefixForInspection(manufacturer,SNPrefix) >= 1)
+                    else
                     {
 						strSQL.Append(" AND MDL_PRODUCT.MDL_SN_PREFIX = ");
 					    strSQL.Append("'");
