@@ -316,9 +316,9 @@ namespace DiagnosticCodesManager
                     case 0x1:
                         if (SelectedCode != null && SelectedCode.CID != null)
                         {
-                            // The description is sent from character 21 onward, so it throws if
-                            // the description is shorter than 21 characters.
-                            RetVal.AddRange(HelperFunctions.AsciiStringToByteList(SelectedCode.CID.CIDDescription.Substring(21)));
+                            // The description is sent trimmed to at most its first 21 characters.
+                            string Description = SelectedCode.CID.CIDDescription;
+                            RetVal.AddRange(HelperFunctions.AsciiStringToByteList(Description.Substring(0, Math.Min(21, Description.Length))));
                         }
                         else
                         {
