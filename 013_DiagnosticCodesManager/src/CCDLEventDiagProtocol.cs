@@ -98,8 +98,8 @@ namespace DiagnosticCodesManager
         private List<IDiagnosticCodesV1> m_ChangedEventCodes = new List<IDiagnosticCodesV1>();
 
         /// <summary>
-        /// Static, yet each constructor replaces it, so the last instance built decides which mutex
-        /// every instance uses. It serializes grid-change updates with list sends.
+        /// Static and created once by the first instance built, so every instance uses the same
+        /// mutex. It serializes grid-change updates with list sends.
         /// </summary>
         private static Mutex m_SendMutex;
 
@@ -116,9 +116,11 @@ namespace DiagnosticCodesManager
             m_NumCodesPerMessage = 5;
             m_SendUpdateAfterClear = true;
 
-            // Replacing the shared mutex while another instance holds the old one leaves that
-            // holder releasing a mutex nobody else waits on.
-            m_SendMutex = new Mutex();
+            // The shared mutex is created only once and then kept by every later instance.
+            if (m_SendMutex == null)
+            {
+                Interlocked.CompareExchange(ref m_SendMutex, new Mutex(), null);
+            }
         }
         #endregion - Construction -
 
@@ -278,6 +280,10 @@ namespace DiagnosticCodesManager
                             ByteList = new List<byte>(2);
                             // Little-endian: data [0xF4, 0x01] gives 0x01F4 = 500.
                             ushort Rate = (ushort)((FirstPIDData[1] << 8) | FirstPIDData[0]);
+                            if (Rate < m_MINUPDATERATE)
+                            {
+                                Rate = (ushort)m_MINUPDATERATE;
+                            }
                             // The stored rate can only go down, never up. A request for 1000 while
                             // 500 is stored still answers 500.
                             if (Rate < Manager<ISettingsV1, CDiagnosticCodesPlugin>.ManagedObject.UpdateRate)
@@ -534,11 +540,12 @@ namespace DiagnosticCodesManager
                     PIDData = DMMessage.PIDData;
 
                     // An empty change list with no baseline or heartbeat makes the loop below skip
-                    // entirely, so nothing is sent, sequence numbers stay put and the timers are
-                    // not reloaded.
+                    // entirely, so nothing is sent and sequence numbers stay put; only the short
+                    // timer is re-armed so later changes still go out.
                     if (MessageCodeList.Count == 0 && Heartbeat == false && Baseline == false)
                     {
                         CodeIndex++;
+                        SetupTimer(m_MINUPDATETIMERID, m_MINUPDATERATE);
                     }
 
                     // The <= bound lets an empty baseline or heartbeat still send one frame. When
