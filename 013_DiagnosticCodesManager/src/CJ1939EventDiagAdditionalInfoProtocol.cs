@@ -113,10 +113,9 @@ namespace DiagnosticCodesManager
                         CodeType = CodeSendType.SPN;
                         break;
                 }
-                // Shifting byte 0 left by 16 and then masking with 0x700 leaves bits 8 to 10 of
-                // byte 0 shifted. For those to fall within the mask, byte 0 would need bits at
-                // positions -8 to -6, so in practice only bytes 1 and 2 contribute to the CID.
-                CID = ((PIDData[0] << 16) & 0x700) | (PIDData[1] << 8) | PIDData[2];
+                // The low three bits of byte 0 supply bits 16 to 18 of the CID, and bytes 1 and 2
+                // supply the remaining bits.
+                CID = ((PIDData[0] & 0x7) << 16) | (PIDData[1] << 8) | PIDData[2];
                 RetVal = new List<byte>(4);
                 // The four-byte header echoed back covers bytes 0 to 3, including the type bits
                 // and the FMI byte.
