@@ -27,8 +27,9 @@ namespace Common
         public void Enqueue(ECMPlugin.Views.Interfaces.IDataLinkMessageV1 NewMessage)
         {
             // The message is queued before Release, so a waiter woken by the semaphore always
-            // finds it. Queue itself has no locking.
-            m_WriteQueue.Enqueue(NewMessage);
+            // finds it. Queue itself has no locking, so each access locks it.
+            lock (m_WriteQueue)
+                m_WriteQueue.Enqueue(NewMessage);
             ((Semaphore)(m_Handles[m_QueueHandle])).Release();
         }
         public int WaitForMessage(ref IDataLinkMessageV1 Message)
@@ -38,7 +39,8 @@ namespace Common
             // shutdown is reported.
             Index = WaitHandle.WaitAny(m_Handles);
             if (Index == m_QueueHandle)
-                Message = m_WriteQueue.Dequeue();
+                lock (m_WriteQueue)
+                    Message = m_WriteQueue.Dequeue();
             return Index;
         }
 
@@ -51,7 +53,8 @@ namespace Common
             int Index = -1;
             Index = WaitHandle.WaitAny(m_Handles, TimeOut, false);
             if (Index == m_QueueHandle)
-                Message = m_WriteQueue.Dequeue();
+                lock (m_WriteQueue)
+                    Message = m_WriteQueue.Dequeue();
             return Index;
         }
         public int Count
