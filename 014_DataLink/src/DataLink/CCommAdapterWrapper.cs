@@ -136,6 +136,7 @@ namespace DataLink
                 }
                 catch (Exception)
                 {
+                    return;
                 }
 			    // On J1939, the ECM address is protected on the adapter before any filter is
 			    // installed.
