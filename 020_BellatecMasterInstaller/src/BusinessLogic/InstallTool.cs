@@ -380,6 +380,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic
                         app.CurrentState = STWInstallStates.Existing;
                         app.InstallingState = STWInstallerState.Completed;
                         OnInstallerSuccess(new InstallEventsArgs(apps, "Install Success"));
+                        this.restartRequired = true;
                     }
                     else // for any other cases, the installer failed
                     {
