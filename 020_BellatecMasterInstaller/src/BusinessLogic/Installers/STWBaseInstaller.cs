@@ -1023,8 +1023,8 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
             if (key != null)
             {
                 logger.Add(string.Format("[{0}] Upgrade Code found on PC", this.Name));
-                // Assumes at least one value exists under the key. An empty key throws here.
-                string val = key.GetValueNames()[0];
+                // An empty key has no value name and counts as not installed.
+                string val = key.GetValueNames().Length > 0 ? key.GetValueNames()[0] : "";
                 if (val.Length > 0)
                 {
                     string productCode = GetUnPackedGuid(val);
@@ -1073,7 +1073,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
                     if (key != null)
                     {
                         logger.Add("Standalone ET found");
-                        RegKey = key.GetValueNames()[0];
+                        RegKey = key.GetValueNames().Length > 0 ? key.GetValueNames()[0] : "";
                         if (RegKey.Length > 0)
                         {
                             productCode = GetUnPackedGuid(RegKey);

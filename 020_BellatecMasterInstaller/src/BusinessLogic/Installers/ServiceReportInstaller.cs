@@ -164,7 +164,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
                 logger.Add(string.Format("[{0}] Upgrade Code found on PC",
                                      Name));
                 //this entry has only 1 name
-                String ValueName = hklm.GetValueNames()[0];
+                String ValueName = hklm.GetValueNames().Length > 0 ? hklm.GetValueNames()[0] : "";
                 // An empty value name is the key's default value, so no product code can be taken
                 // from it.
                 if (ValueName.Length > 0)

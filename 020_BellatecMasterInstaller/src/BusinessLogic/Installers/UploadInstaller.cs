@@ -105,7 +105,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
                 logger.Add(string.Format("[{0}] Upgrade Code found on PC", Name));
                 string[] names = reg.GetValueNames();
                 // The key name is the packed form; only the first value name is used.
-                string ProductCode = names[0];  //Should only be one value.
+                string ProductCode = names.Length > 0 ? names[0] : "";  //Should only be one value.
                 if (ProductCode.Length > 0 )
                 {
                     // The registry stores product codes in packed order, so the code is converted
@@ -167,9 +167,11 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
                     }
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
-
+                logger.Add(string.Format("[{0}] Restoring Config.xml failed: {1}", Name, ex.Message));
+                // Shown in the silent pass too: the master installer's own window is still up.
+                MessageBox.Show(string.Format("The saved configuration could not be restored to {0}. A copy is kept at {1}.", configLocFile, tempConfig), APP_NAME, MessageBoxButtons.OK, MessageBoxIcon.Warning);
             }
             return retVal;
         }
