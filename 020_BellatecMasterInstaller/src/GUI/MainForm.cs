@@ -512,10 +512,9 @@ namespace Bellatec.MasterInstaller.GUI
 		{
             // Check for applications started and show the stop form if necessary
             AppsRunning = AppInstaller.GetRunningApps();
-            // Repeats until nothing blocking is running. Each pass calls InitializeInstallers,
-            // which rebuilds the list with default checks and refreshes AppsRunning, so check
-            // changes made before this point are replaced. Cancel returns without installing
-            // anything.
+            // Repeats until nothing blocking is running. Each pass refreshes AppsRunning and keeps
+            // the user's checks, repair choices and install paths. Cancel returns without
+            // installing anything.
             while (AppsRunning.Count > 0)
             {
                 AppStartedForm appform = new AppStartedForm();
@@ -523,11 +522,10 @@ namespace Bellatec.MasterInstaller.GUI
                 DialogResult result = appform.ShowDialog(this);
                 if (result == DialogResult.Cancel)
                     return;
-                InitializeInstallers();
+                AppsRunning = AppInstaller.GetRunningApps();
             }
 
-            // Actions are recomputed from the current check states, since the loop above may have
-            // rebuilt the list.
+            // Actions are recomputed from the current check states.
             SetInstallerAction();
 
             // show the crypkey licenses for ET and SIS - must do this before license agreement
