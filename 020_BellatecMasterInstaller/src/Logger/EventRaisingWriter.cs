@@ -45,6 +45,11 @@ namespace Bellatec.MasterInstaller.Logger
             OnTextWritten(new TextWrittenEventArgs(value));
         }
 
+        public override void Write(char value)
+        {
+            this.Write(value.ToString());
+        }
+
         public override void WriteLine(string value)
         {
             // Appends NewLine here so handlers receive one chunk per line rather than two events.
