@@ -101,9 +101,8 @@ namespace SellaDor
             InitializeComponent();
             //Get the log files path entry from the registry
             RegistryKey regKey  = Registry.LocalMachine;
-            // CreateSubKey opens the key for writing and creates it if absent, so it needs write
-            // access to HKLM; without it the constructor throws.
-            regKey              = regKey.CreateSubKey(OIPLOGFILESREGISTRYPATH);
+            // OpenSubKey opens the key read-only, so no write access to HKLM is needed.
+            regKey              = regKey.OpenSubKey(OIPLOGFILESREGISTRYPATH);
             // A missing Path value makes GetValue return null and ToString throw. The added
             // separator lets file names be appended directly to build full paths.
             m_BRIDEMEXLogFilesPath   = regKey.GetValue(OIPLOGFILESREGISTRYKEY).ToString() + Path.DirectorySeparatorChar;
@@ -282,7 +281,10 @@ namespace SellaDor
                 //Store the current index for next iteration
                 m_ListBoxIndex                   = LogFilesChkListBox.SelectedIndex;
                 //Call method to load the ECM Info in the tree portion
-                loadECMInfoInTree(LogFilesChkListBox.SelectedItem.ToString());
+                if (LogFilesChkListBox.SelectedItem != null)
+                {
+                    loadECMInfoInTree(LogFilesChkListBox.SelectedItem.ToString());
+                }
             }
         }
 
