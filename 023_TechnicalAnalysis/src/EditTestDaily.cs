@@ -391,6 +391,9 @@ namespace TechnicalAnalysis
 				Cursor.Current = Cursors.WaitCursor;
 				
 				//Update data in table
+				// In add mode the new test gets its own row when the form closes.
+				if (TALaunch.blnAddTest == false)
+				{
 				TALaunch.dtTemporaryDaily.Rows[intTestNumber][0] = this.cboStatus.Text;
 				// The description comes from the static strDescription, which only
 				// txtDescription_TextChanged sets. The other columns are read straight from the
@@ -398,6 +401,7 @@ namespace TechnicalAnalysis
 				TALaunch.dtTemporaryDaily.Rows[intTestNumber][1]  = strDescription;
 				TALaunch.dtTemporaryDaily.Rows[intTestNumber][2]  = this.txtComments.Text;
 				TALaunch.dtTemporaryDaily.Rows[intTestNumber][3]  = this.txtRepairrecommendation.Text;
+				}
 					
 				//Set changes to acceptchanges method
 				TALaunch.dtTemporaryDaily.AcceptChanges();
@@ -446,7 +450,8 @@ namespace TechnicalAnalysis
 		{
 			try
 			{
-				if (cboTestsDescription.SelectedIndex != -1)
+				// In add mode the list is disabled; a change from rebinding loads no test.
+				if (cboTestsDescription.SelectedIndex != -1 && TALaunch.blnAddTest == false)
 				{
 					blnSelectedIndexChanged = true ;
 					bIsSavedDaily = false;
@@ -688,7 +693,7 @@ namespace TechnicalAnalysis
 
 				// Only the first save in add mode inserts a row, because intNumberOfUpdates goes
 				// to 1 after it. Later saves on the same form take the update branch, which looks
-				// the row up by intId.
+				// the row up by intIdValue in add mode and by intId otherwise.
 				if (TALaunch.blnAddTest==true && intNumberOfUpdates == 0 )
 				{
 					
@@ -722,7 +727,7 @@ namespace TechnicalAnalysis
 				{
 					//update description list
 			
-					DataRow[] rowTestSelected = TACommon.dsTA.Tables["test"].Select("test_Id="+intId);
+					DataRow[] rowTestSelected = TACommon.dsTA.Tables["test"].Select("test_Id="+(TALaunch.blnAddTest ? intIdValue : intId));
 
 					//Pass to row to update
 					DataRow row = rowTestSelected[0];
