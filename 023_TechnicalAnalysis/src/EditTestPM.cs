@@ -485,10 +485,13 @@ namespace TechnicalAnalysis
 			try
 			{
 				System.Windows.Forms.Cursor.Current = Cursors.WaitCursor;
-				TALaunch.dtTemporaryPM.Rows[intTestNumber][(int)DataCol_TempPM.Status] = cboStatus.Text;
-				TALaunch.dtTemporaryPM.Rows[intTestNumber][(int)DataCol_TempPM.Description] = strDescription ;
-				TALaunch.dtTemporaryPM.Rows[intTestNumber][(int)DataCol_TempPM.Comments] = txtComments.Text ;
-				TALaunch.dtTemporaryPM.Rows[intTestNumber][(int)DataCol_TempPM.Repairrecommendation] = txtRepairrecommendation.Text ;
+				if (!TALaunch.blnAddTest)
+				{
+					TALaunch.dtTemporaryPM.Rows[intTestNumber][(int)DataCol_TempPM.Status] = cboStatus.Text;
+					TALaunch.dtTemporaryPM.Rows[intTestNumber][(int)DataCol_TempPM.Description] = strDescription ;
+					TALaunch.dtTemporaryPM.Rows[intTestNumber][(int)DataCol_TempPM.Comments] = txtComments.Text ;
+					TALaunch.dtTemporaryPM.Rows[intTestNumber][(int)DataCol_TempPM.Repairrecommendation] = txtRepairrecommendation.Text ;
+				}
 				// The edits are committed at once, so the temporary table keeps no pending row
 				// state between saves.
 				TALaunch.dtTemporaryPM.AcceptChanges();
@@ -527,7 +530,8 @@ namespace TechnicalAnalysis
 		{
 			try
 			{ 
-				if ( cboTestsDescription.SelectedIndex != -1)
+				// In add mode the list is disabled; a change from rebinding loads no test.
+				if ( cboTestsDescription.SelectedIndex != -1 && !TALaunch.blnAddTest)
 				{
 					blnSelectedIndexChanged = true;
 					bIsSavedPM = false;
@@ -750,7 +754,8 @@ namespace TechnicalAnalysis
 			{  
 				int count = TACommon.dsTA.Tables["test"].Rows.Count;
 				// In add mode only the first save inserts a row. Later saves go to the update
-				// branch, which looks the row up by intId, not by the id just assigned.
+				// branch, which looks the row up by the id just assigned in add mode and by intId
+				// otherwise.
 				if (TALaunch.blnAddTest && (intNumberOfUpdates == 0))
 				{
 					DataRow thermotestrow = TACommon.dsTA.Tables["test"].NewRow();
@@ -773,7 +778,7 @@ namespace TechnicalAnalysis
 				{
 					// When no row has this test_Id, foundRows is empty, the next line throws, and
 					// the general handler only logs it.
-					DataRow[] foundRows = TACommon.dsTA.Tables["test"].Select("test_Id=" + intId);
+					DataRow[] foundRows = TACommon.dsTA.Tables["test"].Select("test_Id=" + (TALaunch.blnAddTest ? intIdValue : intId));
 					DataRow thermotestrow = foundRows[0];
 					thermotestrow["status"] = cboStatus.Text;
 					thermotestrow["description"] = txtDescription.Text;
