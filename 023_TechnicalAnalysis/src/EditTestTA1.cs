@@ -345,6 +345,8 @@ namespace TechnicalAnalysis
                 // Columns are addressed by position: 0 status, 1 description, 2 comments, 3 repair
                 // recommendation. intTestNumber is static, so it holds the index last chosen in
                 // any instance of this form.
+                if (!TALaunch.blnAddTest)
+                {
                 TALaunch.dtTemporaryTA1.Rows[intTestNumber][0] = cboStatus.Text;    // To save the status to local dataset.
                 // The description comes from the static strDescription, which
                 // txtDescription_TextChanged keeps in step with the text box. The other columns
@@ -352,6 +354,7 @@ namespace TechnicalAnalysis
                 TALaunch.dtTemporaryTA1.Rows[intTestNumber][1] = strDescription;    // To save the description to local dataset.
                 TALaunch.dtTemporaryTA1.Rows[intTestNumber][2] = txtComments.Text;  // To save the comments to local dataset.
                 TALaunch.dtTemporaryTA1.Rows[intTestNumber][3] = txtRepairrecommendation.Text; // To save the repair recommendation to local dataset.
+                }
                
                 TALaunch.dtTemporaryTA1.AcceptChanges();
                 // update the global test dataset with the updated values
@@ -387,7 +390,8 @@ namespace TechnicalAnalysis
         {
             try
             {
-                if (cboTestsDescription.SelectedIndex != -1)
+                // In add mode the list is disabled; a change from rebinding loads no test.
+                if (cboTestsDescription.SelectedIndex != -1 && !TALaunch.blnAddTest)
                 {
                     blnSelectedIndexChanged = true;
                     bIsSavedTA1 = false; 
@@ -591,7 +595,8 @@ namespace TechnicalAnalysis
                 int intTestRecordCount;
                 intTestRecordCount = TACommon.dsTA.Tables["test"].Rows.Count;
                 // In add mode only the first save inserts a row, because intNumberOfUpdates counts
-                // it. Later saves take the else branch and look up the row by intId.
+                // it. Later saves take the else branch and look up the row by intIdValue in add
+                // mode and by intId otherwise.
                 if (TALaunch.blnAddTest && intNumberOfUpdates == 0)
                 {
                     // If a new test is added, the data should be directly stored in the data set rather than the temporary dataset.
@@ -615,7 +620,7 @@ namespace TechnicalAnalysis
                 else
                 {
                     // No new value is added, the data is modified
-                    DataRow[] drFound = TACommon.dsTA.Tables["test"].Select("test_Id=" + intId);
+                    DataRow[] drFound = TACommon.dsTA.Tables["test"].Select("test_Id=" + (TALaunch.blnAddTest ? intIdValue : intId));
                     DataRow dr = drFound[0];
                     dr["status"] = cboStatus.Text;
                     dr["description"] = txtDescription.Text;

@@ -610,7 +610,8 @@ namespace TechnicalAnalysis
 		{
 			try
 			{
-				if(this.cboTestsDescription.SelectedIndex!=-1)
+				// In add mode the list is disabled; a change from rebinding loads no test.
+				if(this.cboTestsDescription.SelectedIndex!=-1 && TALaunch.blnAddTest==false)
 				{
 					blnSelectedIndexChanged=true;
 					this.bIsSavedTA2=false;
@@ -881,7 +882,10 @@ namespace TechnicalAnalysis
 				Cursor.Current = Cursors.WaitCursor;
 				// Columns of dtTemporaryTA2 as used here: 0 status, 1 description, 2 type, 3
 				// units, 4 observation, 5 specification, 6 (+)Tol, 7 (-)Tol, 8 comments, 9 repair
-				// recommendation, 10 test id.
+				// recommendation, 10 test id. In add mode the new test gets its own row when the
+				// form closes.
+				if(TALaunch.blnAddTest==false)
+				{
 				TALaunch.dtTemporaryTA2.Rows[intTestNumber][0]=strStatusCombo;
 				TALaunch.dtTemporaryTA2.Rows[intTestNumber][2]=strTypeCombo;
 				TALaunch.dtTemporaryTA2.Rows[intTestNumber][3]=strUnitsCombo;
@@ -923,6 +927,7 @@ namespace TechnicalAnalysis
 				TALaunch.dtTemporaryTA2.Rows[intTestNumber][8]=this.txtComments.Text;
 				TALaunch.dtTemporaryTA2.Rows[intTestNumber][9]=this.txtRepairRecommendation.Text;
 				TALaunch.dtTemporaryTA2.Rows[intTestNumber][1]=strDescription;
+				}
 
 				// Updates the shared dataset after the temporary row so status computed there can
 				// overwrite column 0.
@@ -1139,7 +1144,8 @@ namespace TechnicalAnalysis
 				int Test_ID = TACommon.dsTA.Tables["test"].Rows.Count;
 
 				// A new row is created only on the first save of an added test. Later saves in the
-				// same session take the edit path and look the row up by intId.
+				// same session take the edit path and look the row up by intIdValue in add mode and
+				// by intId otherwise.
 				if(TALaunch.blnAddTest==true && intNumberOfUpdates==0)
 				{
 					DataRow newRow;
@@ -1257,9 +1263,9 @@ namespace TechnicalAnalysis
 					decimal mergefinalnumber = 0;
 
 					// Edits find the row by intId, which is set only when a test is picked in
-					// cboTestsDescription. dr[0] throws if no row has that id, and the catch only
-					// logs it.
-					dr = TACommon.dsTA.Tables["test"].Select("test_Id="+intId);
+					// cboTestsDescription, or by intIdValue for an added test. dr[0] throws if no
+					// row has that id, and the catch only logs it.
+					dr = TACommon.dsTA.Tables["test"].Select("test_Id="+(TALaunch.blnAddTest ? intIdValue : intId));
 					editRow = dr[0];
 					editRow["description"] = this.txtDesc.Text;
 
@@ -1326,20 +1332,23 @@ namespace TechnicalAnalysis
 					if(observation>mergefinalnumber || observation<start)
 					{
 						editRow["status"] = "Action";
-						TALaunch.dtTemporaryTA2.Rows[intTestNumber][0]="Action";
+						if(TALaunch.blnAddTest==false)
+							TALaunch.dtTemporaryTA2.Rows[intTestNumber][0]="Action";
 						this.cboStatus.Text = "Action";
 					}
 					else
 						if(observation>=start && observation<=mergefinalnumber)
 					{
 						editRow["status"] = "Normal";
-						TALaunch.dtTemporaryTA2.Rows[intTestNumber][0]="Normal";
+						if(TALaunch.blnAddTest==false)
+							TALaunch.dtTemporaryTA2.Rows[intTestNumber][0]="Normal";
 						this.cboStatus.Text = "Normal";
 					}
 					else
 					{
 						editRow["status"] = this.cboStatus.Text;
-						TALaunch.dtTemporaryTA2.Rows[intTestNumber][0]=this.cboStatus.Text;
+						if(TALaunch.blnAddTest==false)
+							TALaunch.dtTemporaryTA2.Rows[intTestNumber][0]=this.cboStatus.Text;
 					}
 					
 					editRow.AcceptChanges();
