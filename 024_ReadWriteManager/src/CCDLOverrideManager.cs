@@ -155,7 +155,10 @@ namespace ReadWriteManager
                         // skipped.
                         if (PIDTag > 0)
                         {
-                            CManager<IPluginDatabaseInterfaceV1>.ManagedObject.GetPIDValue(DATALINK.CDL, PIDTag, out IPIDBaseV1 PID);
+                            if (!CManager<IPluginDatabaseInterfaceV1>.ManagedObject.GetPIDValue(DATALINK.CDL, PIDTag, out IPIDBaseV1 PID))
+                            {
+                                continue;
+                            }
                             // The high bit of the first data byte turns the override on, and a
                             // clear bit turns it off. Each PID is tracked once, so it can be
                             // released in End.
