@@ -107,7 +107,7 @@ namespace ReadWriteManager
                     // NewValues is read at the same byte offsets as the whole PGN buffer, starting
                     // at StartByte. The loop stops early when the incoming data is shorter than
                     // the field.
-                    for (int i = StartByte; (i < NewValues.Count) && (i <= EndByte); i++)
+                    for (int i = StartByte; (i < NewValues.Count) && (i < EndByte); i++)
                     {
                         // Except on the first pass, this folds the top StartBitRemainder bits of
                         // the current source byte into the low end of the byte built on the
@@ -120,11 +120,11 @@ namespace ReadWriteManager
 
                         NewData.Add((byte)(NewValues[i] << StartBitRemainder));
 
-                        // Only the byte taken at EndByte is masked. The mask 0xFF << (7 -
-                        // EndBitRemainder) keeps its high bits and clears the rest.
-                        if (i == EndByte)
+                        // Only the byte taken at EndByte - 1 is masked. The mask keeps the high
+                        // bits that still belong to the field after the shift and clears the rest.
+                        if (i == EndByte - 1)
                         {
-                            NewData[NewData.Count - 1] = (byte)((NewData[NewData.Count - 1] & (0xFF << (7 - EndBitRemainder))));
+                            NewData[NewData.Count - 1] = (byte)((NewData[NewData.Count - 1] & (0xFF << (((8 - EndBitRemainder) % 8) + StartBitRemainder))));
                         }
                     }
                 }
@@ -258,11 +258,11 @@ namespace ReadWriteManager
                         // as CarryOverData.
                         DestinationData = (byte)(CarryOverData | (NewData[i] >> StartBitRemainder));
 
-                        if (StartByte == EndByte)
+                        if (StartByte == EndByte - 1)
                         {
-                            // When the field lies within one byte, the bits after its end are
+                            // In the last byte of the field, the bits after its end are
                             // masked off so neighbouring fields are not disturbed.
-                            DestinationData = (byte)(DestinationData & ((0xFF << (7 - EndBitRemainder))));
+                            DestinationData = (byte)(DestinationData & ((0xFF << ((8 - EndBitRemainder) % 8))));
                         }
 
                         // OR rather than assign, so other fields already packed into the same byte
@@ -272,6 +272,19 @@ namespace ReadWriteManager
                         CarryOverData = (byte)(NewData[i] << (8 - StartBitRemainder));
 
                         StartByte++;
+                    }
+
+                    // The bits carried out of the last source byte go into the next byte of the field.
+                    if (StartByte < EndByte)
+                    {
+                        DestinationData = CarryOverData;
+
+                        if (StartByte == EndByte - 1)
+                        {
+                            DestinationData = (byte)(DestinationData & ((0xFF << ((8 - EndBitRemainder) % 8))));
+                        }
+
+                        Data[StartByte] = (byte)(Data[StartByte] | DestinationData);
                     }
                 }
                 else
@@ -658,6 +671,14 @@ namespace ReadWriteManager
                     this.WritePID(DATALINK.J1939, Dictionary[Key], TempPIDData, true);
 
                     CopiedPIDData.RemoveVariable("CurrentIdentifier");
+                }
+                else
+                {
+                    // The data bytes of an entry that is not written are skipped.
+                    for (int i = 0; (i < Length) && (CopiedPIDData.Count > 0); i++)
+                    {
+                        CopiedPIDData.RemoveAt(0);
+                    }
                 }
             }
         }
