@@ -135,9 +135,9 @@ namespace ReadWriteManager
 							// In the J1939 area the count byte stays at the front of the data that
 							// is written.
 							PIDLength = PID[0];
-							if ( PID.DataLength > PIDLength )
+							if ( PID.DataLength > PIDLength + 1 )
 							{
-								PID.RemoveRange(PIDLength, PID.DataLength - PIDLength);
+								PID.RemoveRange(PIDLength + 1, PID.DataLength - (PIDLength + 1));
 							}
 							
 							ReadWritePluginManager.UpdateGrid(DATALINK.CDL, m_PID, PGN, PID.GetAllData());
