@@ -132,7 +132,7 @@ namespace ReadWriteManager
                         }
                     }
                     if (!PIDFound)
-                        k++;
+                        k = k - j + 1;
                 }
                 if (Operation == ParamOperation.Add && !PIDFound)
                 {
