@@ -356,6 +356,7 @@ namespace ReadWriteManager
             // Detached so a level that came from the settings is not written straight back to
             // them.
             cmbSecLevel.SelectedIndexChanged -= new EventHandler(cmbSecLevel_SelectedIndexChanged);
+            m_SecurityLevel = e.Setting;
             SetSecurityLevel(e.Setting);
             cmbSecLevel.SelectedIndexChanged += new EventHandler(cmbSecLevel_SelectedIndexChanged);
         }
