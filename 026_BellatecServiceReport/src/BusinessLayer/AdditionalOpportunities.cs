@@ -170,6 +170,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 
         public void SaveToDB()
         {
+            fileOperationSucceeded = false;
             try
             {
                 foreach (DataRow dr in mDataTable.Rows)
@@ -185,6 +186,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 // Reloading after the update replaces the table and picks up IDs the database
                 // generated. IsDirty is not cleared here.
                 RetrieveFromDB();
+                fileOperationSucceeded = true;
             }
             catch (Exception ex)
             {

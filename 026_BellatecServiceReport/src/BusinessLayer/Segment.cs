@@ -1334,6 +1334,10 @@ namespace Bellatec.ServiceReport.BusinessLayer
 					SegmentInfoSection.WOID = mintWOID;
 					SegmentInfoSection.SaveToDB();
 
+				// These sections log a failed save and clear their flag instead of throwing.
+				if (!MiscCostsSection.FileOperationSucceeded || !SegmentInfoSection.FileOperationSucceeded)
+					throw new Exception("A section could not be saved");
+
 				// Throws if the current selection was removed by the save; the exception is logged
 				// and not passed on to the caller.
 				this.SetCurrentSegmentAndOperation(CurrentSegment, CurrentOperation);

@@ -366,7 +366,10 @@ namespace Bellatec.ServiceReport.BusinessLayer
 
                 mSegment.WOID = mReportHeader.WOID;
                 mSegment.SaveToDB();
-                
+
+                // These sections log a failed save and clear their flag instead of throwing.
+                if (!mTruck.FileOperationSucceeded || !mAdditionalOpportunities.FileOperationSucceeded)
+                    throw new Exception("A section could not be saved");
             }
             catch (Exception exp)
             {
