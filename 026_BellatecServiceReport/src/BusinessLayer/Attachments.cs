@@ -181,7 +181,13 @@ namespace Bellatec.ServiceReport.BusinessLayer
 			// when the import failed.
 			mDataTable.RowChanged -= new DataRowChangeEventHandler(mDataTable_RowChanged);
 			//
-			mDataTable.Rows.Clear();
+			for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
+			{
+				if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
+				{
+					mDataTable.Rows[i].Delete();
+				}
+			}
 			try
 			{
 				foreach (DataRow dRow in dtAttachments.Rows)
