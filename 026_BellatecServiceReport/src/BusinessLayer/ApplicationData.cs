@@ -357,7 +357,11 @@ namespace Bellatec.ServiceReport.BusinessLayer
 			mDataTable.RowChanging	-= new DataRowChangeEventHandler(mDataTable_RowChanging);
 			mDataTable.RowChanged	-= new DataRowChangeEventHandler(mDataTable_RowChanged);
 
-			mDataTable.Rows.Clear();
+			for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
+			{
+				if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
+					mDataTable.Rows[i].Delete();
+			}
 			
 			mDataTable.RowChanging	+= new DataRowChangeEventHandler(mDataTable_RowChanging);
 			mDataTable.RowChanged	+= new DataRowChangeEventHandler(mDataTable_RowChanged);

@@ -270,9 +270,15 @@ namespace Bellatec.ServiceReport.BusinessLayer
             mDataTable.RowChanged -= new DataRowChangeEventHandler(mDataTable_RowChanged);
             mDataTable.ColumnChanged -= new DataColumnChangeEventHandler(mDataTable_ColumnChanged);
 
-            // Runs before the try block, so the old rows are gone even if the import fails
-            // partway.
-            mDataTable.Rows.Clear();
+            // Runs before the try block, so the old rows are removed or marked deleted even if
+            // the import fails partway.
+            for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
+            {
+                if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
+                {
+                    mDataTable.Rows[i].Delete();
+                }
+            }
 
             try 
             {

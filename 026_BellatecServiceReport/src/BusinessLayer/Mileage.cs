@@ -215,7 +215,11 @@ namespace Bellatec.ServiceReport.BusinessLayer
             mDataTable.ColumnChanged -= new DataColumnChangeEventHandler(mDataTable_ColumnChanged);
     		try
 			{
-                mDataTable.Rows.Clear();
+                for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
+                {
+                    if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
+                        mDataTable.Rows[i].Delete();
+                }
                 DataRow row;
                 String strSegmentName,strOperationName;
 

@@ -180,9 +180,13 @@ namespace Bellatec.ServiceReport.BusinessLayer
 
             try
             {
-                // Importing replaces every existing row. Rows cleared here are removed from the
-                // table, not marked Deleted.
-                mDataTable.Rows.Clear();
+                // Importing replaces every existing row. Rows loaded from the database are marked
+                // Deleted, so the next Update removes them.
+                for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
+                {
+                    if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
+                        mDataTable.Rows[i].Delete();
+                }
 
                 foreach (DataRow dr in dtMiscCosts.Rows)
                 {

@@ -397,7 +397,11 @@ namespace Bellatec.ServiceReport.BusinessLayer
             // detach the event to prevent the prog from hanging
             mDataTable.RowChanging -= new DataRowChangeEventHandler(mDataTable_RowChanging);
             mDataTable.RowChanged -= new DataRowChangeEventHandler(mDataTable_RowChanged);
-            mDataTable.Rows.Clear();
+            for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
+            {
+                if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
+                    mDataTable.Rows[i].Delete();
+            }
             try
 			{
 				// Write the rows from the parameter into the base DataTable
@@ -489,7 +493,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 string primary, secondary, primaryCode, secondaryCode, id, name;
                 foreach (DataRow row in mDataTable.Rows)
                 {
-
+                    if (row.RowState == DataRowState.Deleted) continue;
                     primary = row["PrimaryReason"].ToString();
                     secondary = row["SecondaryReason"].ToString();
 

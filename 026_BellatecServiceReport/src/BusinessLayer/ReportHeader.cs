@@ -176,10 +176,14 @@ namespace Bellatec.ServiceReport.BusinessLayer
             mDataTable.ColumnChanged -= new DataColumnChangeEventHandler(mDataTable_ColumnChanged);
             try
             {
-                // The old row is cleared before anything is read from the input. If the input has
-                // no rows, the Rows[0] access below throws, the error is logged, and the table is
-                // left empty.
-                mDataTable.Rows.Clear();
+                // The old row is marked Deleted before anything is read from the input. If the
+                // input has no rows, the Rows[0] access below throws, the error is logged, and the
+                // table is left with no live row.
+                for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
+                {
+                    if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
+                        mDataTable.Rows[i].Delete();
+                }
                 DataRow newRow = mDataTable.NewRow();
                 // Only the first row of the input table is used. Any further rows are ignored.
                 DataRow drConvert = dtReportHeader.Rows[0];
@@ -287,8 +291,8 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 newRow["SessionID"] = mintSessionID;
                 newRow.EndEdit();
                 // The row is added only after EndEdit, so a failure partway through leaves no
-                // half-filled row in the table.
-                mDataTable.Rows.Add(newRow);
+                // half-filled row in the table. It goes first, ahead of the deleted old row.
+                mDataTable.Rows.InsertAt(newRow, 0);
                 fileOperationSucceeded = true;
             }
             catch (Exception ex)

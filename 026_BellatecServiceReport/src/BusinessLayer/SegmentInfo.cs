@@ -310,9 +310,13 @@ namespace Bellatec.ServiceReport.BusinessLayer
             // RowChanged overwrite SegmentNo and OperationNo with the current pair.
             mDataTable.RowChanging -= new DataRowChangeEventHandler(mDataTable_RowChanging);
             mDataTable.RowChanged -= new DataRowChangeEventHandler(mDataTable_RowChanged);
-            // The import replaces everything. Rows are cleared, not deleted, so rows already in
-            // the database are not removed by the next Update.
-            mDataTable.Rows.Clear();
+            // The import replaces everything. Rows already in the database are marked Deleted,
+            // so the next Update removes them.
+            for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
+            {
+                if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
+                    mDataTable.Rows[i].Delete();
+            }
 
             try
             {
