@@ -164,6 +164,12 @@ namespace Bellatec.ServiceReport.BusinessLayer
 
 				xdoc.Load(LanguageManager.GetLabelFileName(m_langNewLanguage.FileSuffix));
 				
+				foreach(DataRow aRow in m_dtLanguage.Rows)
+				{
+					if(aRow.RowState != DataRowState.Deleted)
+						aRow[XML_NEW_LANG_STRING]="";
+				}
+				
 				//move the labels to the Data Table
 				for(int index=0;index < xdoc.ChildNodes[0].ChildNodes.Count;index++)
 				{
