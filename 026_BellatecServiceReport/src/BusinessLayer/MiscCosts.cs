@@ -418,6 +418,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
         /// </summary>
         public void SaveToDB()
         {
+            fileOperationSucceeded = false;
             try
             {
                 // Every row that is not deleted is stamped with the work order id before Update.
@@ -432,6 +433,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 
                 // NOTE: it is required to get back the last inserted row id
                 RetrieveFromDB();
+                fileOperationSucceeded = true;
             }
             catch(Exception ex)
             {
