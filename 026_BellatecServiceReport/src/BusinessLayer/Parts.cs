@@ -301,8 +301,22 @@ namespace Bellatec.ServiceReport.BusinessLayer
                     DataTable importTable = dsParts.Tables["PARTORDERREC"];
 
                     // Clear the existing part information.
-                    mPartsTable.Rows.Clear();
-                    mOrderTable.Rows.Clear();
+                    for (int ctr = mPartsTable.Rows.Count - 1; ctr >= 0; ctr--)
+                    {
+                        DataRow row = mPartsTable.Rows[ctr];
+                        if (row.RowState == DataRowState.Added)
+                            mPartsTable.Rows.Remove(row);
+                        else if (row.RowState != DataRowState.Deleted)
+                            row.Delete();
+                    }
+                    for (int ctr = mOrderTable.Rows.Count - 1; ctr >= 0; ctr--)
+                    {
+                        DataRow row = mOrderTable.Rows[ctr];
+                        if (row.RowState == DataRowState.Added)
+                            mOrderTable.Rows.Remove(row);
+                        else if (row.RowState != DataRowState.Deleted)
+                            row.Delete();
+                    }
 
                     foreach (DataRow dr in importTable.Rows)
                     {
@@ -408,14 +422,30 @@ namespace Bellatec.ServiceReport.BusinessLayer
             {
                 // Old files hold one flat row per part. mOldChecker keeps one key per distinct
                 // order, in the same order the orders are added. A key's index is therefore the
-                // row index of its order in mOrderTable, which was cleared just below.
+                // row index of its order among the rows added after the old ones just below.
                 ArrayList mOldChecker = new ArrayList();
 
                 // Have to look for unique WOCustomerNo/SegmentNo pairs and other info.
                 DataTable oldData = dsParts.Tables["PARTINFOREC"];
 
-                mPartsTable.Rows.Clear();
-                mOrderTable.Rows.Clear();
+                for (int ctr = mPartsTable.Rows.Count - 1; ctr >= 0; ctr--)
+                {
+                    DataRow row = mPartsTable.Rows[ctr];
+                    if (row.RowState == DataRowState.Added)
+                        mPartsTable.Rows.Remove(row);
+                    else if (row.RowState != DataRowState.Deleted)
+                        row.Delete();
+                }
+                for (int ctr = mOrderTable.Rows.Count - 1; ctr >= 0; ctr--)
+                {
+                    DataRow row = mOrderTable.Rows[ctr];
+                    if (row.RowState == DataRowState.Added)
+                        mOrderTable.Rows.Remove(row);
+                    else if (row.RowState != DataRowState.Deleted)
+                        row.Delete();
+                }
+                // Stored orders stay in the table marked Deleted, so the new orders start here.
+                int firstNewOrder = mOrderTable.Rows.Count;
 
                 foreach (DataRow dr in oldData.Rows)
                 {
@@ -473,7 +503,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                             {
                                 // This lookup relies on the index match kept by mOldChecker and
                                 // the order table.
-                                order_id = (int)mOrderTable.Rows[mOldChecker.IndexOf(mOldCheckerString)]["ID"];
+                                order_id = (int)mOrderTable.Rows[firstNewOrder + mOldChecker.IndexOf(mOldCheckerString)]["ID"];
                             }
 
                             // Whether or not hte parent parent is created, the child data (parts) are.
@@ -718,6 +748,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
             catch (Exception ex)
             {
                 ExceptionWriter.WriteToDBLog(ExceptionWriter.Modules.ServiceReport, ExceptionWriter.ProductAreas.Database, MethodBase.GetCurrentMethod().Name, ex.Message);
+                throw new System.Exception("Error in saving Parts", ex);
             }
         }
 
