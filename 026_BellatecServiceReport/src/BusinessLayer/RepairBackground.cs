@@ -97,12 +97,13 @@ namespace Bellatec.ServiceReport.BusinessLayer
 		{
 			get
 			{
-				// Rows are matched by SegmentNo only, so the first live row of the segment is
-				// returned whatever its operation is.
+				// Rows are matched by SegmentNo and OperationNo, so the first live row of the
+				// current segment and operation is returned.
 				foreach(DataRow drRow in mDataTable.Rows)
 				{
 					if(drRow.RowState != DataRowState.Deleted 
-						&& drRow["SegmentNo"].Equals(mstrCurrentSegment))
+						&& drRow["SegmentNo"].Equals(mstrCurrentSegment)
+						&& drRow["OperationNo"].ToString() == mstrCurrentOperation)
 					{
 						return drRow;
 					}
@@ -202,9 +203,16 @@ namespace Bellatec.ServiceReport.BusinessLayer
 			mDataTable.RowChanging -=new DataRowChangeEventHandler(mDataTable_RowChanging);
 			mDataTable.RowChanged -=new DataRowChangeEventHandler(mDataTable_RowChanged);
 		
-			// Clear removes the rows outright rather than marking them Deleted. The imported rows
+			// Stored rows are marked Deleted and unsaved Added rows are removed. The imported rows
 			// then replace the table contents as new Added rows.
-			mDataTable.Rows.Clear();
+			for( int i = mDataTable.Rows.Count - 1; i >= 0; i-- )
+			{
+				DataRow oldRow = mDataTable.Rows[i];
+				if(oldRow.RowState == DataRowState.Added)
+					mDataTable.Rows.Remove(oldRow);
+				else if(oldRow.RowState != DataRowState.Deleted)
+					oldRow.Delete();
+			}
 
 			try
 			{
@@ -242,6 +250,8 @@ namespace Bellatec.ServiceReport.BusinessLayer
 			catch(Exception ex)
 			{
 				ExceptionWriter.WriteToDBLog(1011,3009,System.Reflection.MethodInfo.GetCurrentMethod().Name,ex.Message);
+				mDataTable.RowChanging+=new DataRowChangeEventHandler(mDataTable_RowChanging);
+				mDataTable.RowChanged+=new DataRowChangeEventHandler(mDataTable_RowChanged);
 				return;
 			}
 
