@@ -1247,7 +1247,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 			// The display column is added after Retrieve because it does not come from the query.
 			mDataTable.Columns.Add(new DataColumn("SegmentDisplayDesc", typeof(string)));
 			// With no stored rows the default segment is added and selected; otherwise the current
-			// selection keeps its earlier values.
+			// selection keeps its earlier values when they exist in the stored rows.
 			if(mDataTable.Rows.Count <= 0)
 				AddDefaultSegment();
 			else
@@ -1259,6 +1259,8 @@ namespace Bellatec.ServiceReport.BusinessLayer
 						row["SegmentDisplayDesc"]	= this.FormatSegmentOperationForDisplay(row["SegmentNo"].ToString(), row["SegmentDesc"].ToString(), row["OperationNo"].ToString(), row["OperationDesc"].ToString());
 					}
 				}
+				if(mDataTable.Rows.Find(new object[]{this.WOID, this.mstrCurrentSegment, this.mstrCurrentOperation}) == null)
+					SetCurrentSegment(this.mDataTable.Rows[0]["SegmentNo"].ToString());
 			}
 
 			// Call the WOID, CurrentSegment and CurrentOperation Set methods in each section
@@ -1339,7 +1341,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 					throw new Exception("A section could not be saved");
 
 				// Throws if the current selection was removed by the save; the exception is logged
-				// and not passed on to the caller.
+				// and passed on to the caller.
 				this.SetCurrentSegmentAndOperation(CurrentSegment, CurrentOperation);
 			}
 			catch (Exception ex)
@@ -1349,6 +1351,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                     ErrorTypes.ERR_DATAPROCESSING,
                     System.Reflection.MethodBase.GetCurrentMethod().Name,
                     ex.Message);
+				throw;
 			}
 		}
 
