@@ -648,6 +648,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
         /// </summary>
         public void SaveToDB()
         {
+            fileOperationSucceeded = false; //Set if the data is saved without errors
             try
             {
                 foreach (DataRow row in mDataTable.Rows)
@@ -661,6 +662,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 mDataAccess.Update();
                 //when you update, the newly added records assume new ID. Therefore, refresh
                 RetrieveFromDB();
+                fileOperationSucceeded = true; //Data is saved without any error
             }
             catch (Exception e)
             {
