@@ -119,11 +119,15 @@ namespace Bellatec.ServiceReport.BusinessLayer
 
             try
             {
-                mDataTable.Rows.Clear();
+                for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
+                {
+                    if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
+                        mDataTable.Rows[i].Delete();
+                }
                 DataRow row = mDataTable.NewRow();
 
                 // Only the first source row is used. An empty source table throws, which is logged
-                // and leaves this table empty.
+                // and leaves this table with no live row.
                 DataRow sourceRow = dtReportHeader.Rows[0];
                 row.BeginEdit();
 
@@ -154,7 +158,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 }
 
                 row.EndEdit();
-                mDataTable.Rows.Add(row);
+                mDataTable.Rows.InsertAt(row, 0);
 
                 fileOperationSucceeded = true; //Data is updated without any error
             }
@@ -186,7 +190,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 XMLHelper.AddDocumentElement2XmlDoc(ref xmlDoc, "REPHEADER");
 
                 // Relies on RetrieveFromDB having always added a row. After a failed SetData left
-                // the table empty, this throws and returns an empty string.
+                // no live row first, this throws and returns an empty string.
                 DataRow row = mDataTable.Rows[0];
 
                 // An unset or null flag writes an empty element, whatever is in DeliveryDate.
@@ -228,6 +232,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
         /// </summary>
         public void SaveToDB()
         {
+            fileOperationSucceeded = false; //Set if the data is saved without errors
             try
             {
                 foreach (DataRow row in mDataTable.Rows)
@@ -236,6 +241,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 }
                 // Rows added by SetData are inserted, and the new ID only shows after the reload.
                 mDataAccess.Update();
+                fileOperationSucceeded = true; //Data is saved without any error
                 //when you update, the newly added records assume new ID. Therefore, refresh
                 RetrieveFromDB();
             }
