@@ -22,7 +22,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 		/// Rows whose SessionID is 0, NULL or the current session are kept; the current session is
 		/// bound as the single parameter between the two halves of the statement.
 		/// </summary>
-		private const string DELETE_QRY_1 = "DELETE FROM Workorder WHERE SessionID NOT IN (0, NULL, ";
+		private const string DELETE_QRY_1 = "DELETE FROM Workorder WHERE SessionID IS NOT NULL AND SessionID NOT IN (0, ";
 		private const string DELETE_QRY_2 = ")";
 		#endregion
 
