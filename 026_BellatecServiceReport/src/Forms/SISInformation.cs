@@ -672,7 +672,15 @@ namespace Bellatec.ServiceReport.Forms
             // check if all orders have the segments mapped
             if (this.IsMappingValid())
             {
-                this.SetPartAndPCFData();
+                try
+                {
+                    this.SetPartAndPCFData();
+                }
+                catch (Exception)
+                {
+                    MsgBox.Show(SISInformation.ERR_MSG_PARTSINFO, MsgBoxButtons.OK);
+                    return;
+                }
                 // Setting DialogResult closes the modal form, and OnClosing then checks the
                 // mapping again before the close goes through.
                 this.DialogResult = System.Windows.Forms.DialogResult.OK;
@@ -708,7 +716,7 @@ namespace Bellatec.ServiceReport.Forms
                     // Rows.RemoveAt takes the row out of the table instead of marking it Deleted.
                     // The order therefore drops out of IsMappingValid and out of the copy sent to
                     // the report.
-                    this.dsSIS.Tables["PARTSLIST"].Rows.RemoveAt(this.dgvOrders.CurrentRow.Index);
+                    this.dsSIS.Tables["PARTSLIST"].Rows.Remove(((DataRowView)this.dgvOrders.CurrentRow.DataBoundItem).Row);
                 }
                 catch (Exception exc)
                 {
@@ -841,11 +849,20 @@ namespace Bellatec.ServiceReport.Forms
                 // The relation has to be removed before its foreign key constraint.
                 // ConstraintCollection refuses to remove a constraint that a relation still uses,
                 // so swapping these two lines throws.
-                dscopy.Relations.Remove("PARTSFILE_PARTSLIST");
-                dscopy.Tables["PARTSLIST"].Constraints.Remove("PARTSFILE_PARTSLIST");
+                if (dscopy.Relations.Contains("PARTSFILE_PARTSLIST"))
+                {
+                    dscopy.Relations.Remove("PARTSFILE_PARTSLIST");
+                }
+                if (dscopy.Tables["PARTSLIST"].Constraints.Contains("PARTSFILE_PARTSLIST"))
+                {
+                    dscopy.Tables["PARTSLIST"].Constraints.Remove("PARTSFILE_PARTSLIST");
+                }
                 // The table and relation names become the element names the parts section
                 // receives: PARTORDERRECS, then PARTORDERREC, then PART.
-                dscopy.Relations["PARTSLIST_PARTDETAILS"].RelationName = "PARTORDERREC_PART";
+                if (dscopy.Relations.Contains("PARTSLIST_PARTDETAILS"))
+                {
+                    dscopy.Relations["PARTSLIST_PARTDETAILS"].RelationName = "PARTORDERREC_PART";
+                }
                 dscopy.Tables["PARTSLIST"].TableName = "PARTORDERREC";
 
                 // now copy the column REPORTSEGMENT into SEGMENT (and remove the old SEGMENT)
@@ -885,6 +902,7 @@ namespace Bellatec.ServiceReport.Forms
             catch (Exception exc)
             {
                 ExceptionWriter.WriteToDBLog(MsgSource.UI, MsgLevel.Error, MethodInfo.GetCurrentMethod().Name, exc.Message);
+                throw;
             }
         }
 		/// <summary>
