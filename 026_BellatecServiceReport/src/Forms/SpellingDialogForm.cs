@@ -170,7 +170,7 @@ namespace Bellatec.ServiceReport.Forms
 			// 
 			// IgnoreAllBtn
 			// 
-			this.IgnoreAllBtn.DialogResult = System.Windows.Forms.DialogResult.Cancel;
+			this.IgnoreAllBtn.DialogResult = System.Windows.Forms.DialogResult.None;
 			this.IgnoreAllBtn.Location = new System.Drawing.Point(344, 56);
 			this.IgnoreAllBtn.Name = "IgnoreAllBtn";
 			this.IgnoreAllBtn.Size = new System.Drawing.Size(128, 24);
