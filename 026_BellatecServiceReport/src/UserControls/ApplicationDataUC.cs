@@ -266,9 +266,9 @@ namespace Bellatec.ServiceReport.UserControls
                 // regenerate its preview even if its OID equals the one last shown.
                 mCurrentlyDisplayedAttachmentOID = "";
                 ClearBinding();
-                // A null value leaves the previous DataSource on the binding source, since only
-                // DataBindings is cleared.
+                // A null value also removes the previous DataSource from the binding source.
                 if (mApplicationData != null) SetDataBinding();
+                else bindingSource.DataSource = null;
             }
             get { return mApplicationData; }
         }
@@ -287,6 +287,8 @@ namespace Bellatec.ServiceReport.UserControls
         /** @brief Get the currently selected report, transform it and write it out to an HTML file. */
         private void DisplayCurrentReport()
         {
+            if (mApplicationData == null) return;
+
             DataRowView currentItem =
                 (DataRowView)bindingSource.Current;
 
