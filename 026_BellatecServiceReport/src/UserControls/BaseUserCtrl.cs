@@ -157,7 +157,10 @@ namespace Bellatec.ServiceReport.UserControls
 			// Capture the full height before shrinking. grpContainer is docked Fill, so its height
 			// follows this control's height and would read wrong after the next line. With the
 			// designer sizes this is 32 + 218 = 250.
-			this.mintMaxHeight = this.lblSectionTitle.Height + this.grpContainer.Height;
+			if (this.Height > this.lblSectionTitle.Height)
+			{
+				this.mintMaxHeight = this.lblSectionTitle.Height + this.grpContainer.Height;
+			}
 			
 			this.Height = this.lblSectionTitle.Height;
 
@@ -188,7 +191,10 @@ namespace Bellatec.ServiceReport.UserControls
 			this.lblSectionTitle.ImageIndex = 0;
 
 			// Restore the height
-			this.Height = this.mintMaxHeight;
+			if (this.mintMaxHeight > 0)
+			{
+				this.Height = this.mintMaxHeight;
+			}
 		}
 
 		//////////////////////////////////////////////////////////////////////
