@@ -307,6 +307,8 @@ namespace Bellatec.ServiceReport.UserControls
 		private void ClearBinding()
 		{
 			this.dgvMileage.DataBindings.Clear();
+			this.dgvMileage.DataSource = null;
+			bindingSource.DataSource = null;
 			this.gccChargeCode.DataSource = null;
 		}
 
