@@ -845,7 +845,11 @@ namespace Bellatec.ServiceReport.UserControls
                     // in SetDataBinding, so the tooltip text matches what the row shows. The cast
                     // to DataRowView holds only while the list is bound to a DataTable.
                     string itemString = ((DataRowView)lstSegments.Items[index])["SegmentDisplayDesc"].ToString();
-                        int itemWidth = (int)lstSegments.CreateGraphics().MeasureString(itemString, lstSegments.Font).Width;
+                        int itemWidth;
+                        using (Graphics g = lstSegments.CreateGraphics())
+                        {
+                            itemWidth = (int)g.MeasureString(itemString, lstSegments.Font).Width;
+                        }
                         // The tooltip is shown only when the measured text is wider than the list,
                         // meaning the row is cut off. Rows that fit hide any tooltip still open
                         // from an earlier row.
