@@ -86,12 +86,17 @@ namespace Bellatec.ServiceReport.UserControls
 				helpProvider.SetShowHelp(this, true);
 			}
 
+			ClearDataBinding();
 			SetComboDataSource(cboIsJobCompleted);
 			SetComboDataSource(cboIsPartsRestocked);
 			SetComboDataSource(cboIsRemanCoreReturned);
 			SetComboDataSource(cboIsPartsReturned);
 			SetComboDataSource(cboIsSimsEntered);
 			SetComboDataSource(cboIsToolsReturned);
+			if(mWOClosing != null)
+			{
+				SetDataBinding();
+			}
 		}
 		#endregion
 
