@@ -52,16 +52,12 @@ namespace Bellatec.ServiceReport.Utility
         {
             int i = List.Add( value );
 
-            OnInsertComplete( i, value ) ;
-
             return ( i ) ;
         }
 
         public void Insert( int index, NameValuePair value )
         {
             List.Insert( index, value ) ;
-
-            OnInsertComplete( index, value ) ;
         }
 
         public int IndexOf( NameValuePair value )
@@ -75,13 +71,11 @@ namespace Bellatec.ServiceReport.Utility
         }
 
         /// <summary>
-        /// The notification is sent while the item is still in the list, so handlers see the index
-        /// it had before removal. If the value is absent, the index is -1.
+        /// The notification is sent by the base collection after removal, with the index the item
+        /// had before removal.
         /// </summary>
         public void Remove( NameValuePair value )
         {
-            OnRemoveComplete( IndexOf( value ), value ) ;
-
             List.Remove( value ) ;
         }
 
@@ -136,7 +130,7 @@ namespace Bellatec.ServiceReport.Utility
         {
             if( oldValue != newValue )
             {
-                OnListChanged( new ListChangedEventArgs( ListChangedType.ItemAdded, index ) ) ;                
+                OnListChanged( new ListChangedEventArgs( ListChangedType.ItemChanged, index ) ) ;                
             }
         }
 
@@ -153,8 +147,6 @@ namespace Bellatec.ServiceReport.Utility
         {
             NameValuePair pair = new NameValuePair() ;
             int i = List.Add( pair ) ;
-
-            OnInsertComplete( i, pair ) ;
 
             return ( pair ) ;
         }
