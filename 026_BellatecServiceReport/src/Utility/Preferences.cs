@@ -1040,6 +1040,8 @@ namespace Bellatec.ServiceReport.Utility
 
 				dtCompCodeTable.PrimaryKey = primaryKeyColumns;
 				XmlDocument xmlDocFlagCodes = new XmlDocument();
+				if (strCompCodeFile == "")
+					return dtCompCodeTable;
 				try 
 				{
 					xmlDocFlagCodes.Load(strCompCodeFile);
