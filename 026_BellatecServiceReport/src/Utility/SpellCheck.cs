@@ -64,8 +64,8 @@ namespace Bellatec.ServiceReport.Utility
 		}
 		/// <summary>
 		/// Unlike the ref overload this one catches nothing, and cancel is decided by DialogResult
-		/// instead of the form's bCancel flag. The box receives strText after Start, so any change
-		/// Start made to it is applied.
+		/// instead of the form's bCancel flag. The box receives the corrected text from the dialog's
+		/// phrase control.
 		/// </summary>
 		public static int CheckSpelling(TextBox theTextBox, AxWSPELLLib.AxWSpell objAxWSpell)
 		{
@@ -87,7 +87,7 @@ namespace Bellatec.ServiceReport.Utility
 				}
 				else
 				{
-					theTextBox.Text = strText;
+					theTextBox.Text = theSpellingDialogForm.CheckPhrase.Text;
 					return 1;
 				}
 			}
