@@ -127,11 +127,14 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 //Copy new translations
                 m_dtCurrentLanguage.Rows.Clear();
                 DataRow dr;
-                // Each child element's tag name becomes the label ID. Two children with the same
-                // tag break the primary key and throw partway through the copy. Comments and text
-                // nodes are also read as children.
+                // Each child element's tag name becomes the label ID; other nodes are skipped and a
+                // repeated tag keeps its first occurrence.
                 foreach (XmlNode node in xmlDocLangLabels.DocumentElement.ChildNodes)
                 {
+                    if (node.NodeType != XmlNodeType.Element || m_dtCurrentLanguage.Rows.Find(node.Name) != null)
+                    {
+                        continue;
+                    }
                     dr = m_dtCurrentLanguage.NewRow();
                     dr[XML_LABEL_ID] = node.Name;
                     dr[XML_LABEL_STRING] = node.InnerText;
@@ -230,6 +233,10 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 DataRow dr;
                 foreach (XmlNode node in xmlDocLangLabels.DocumentElement.ChildNodes)
                 {
+                    if (node.NodeType != XmlNodeType.Element || m_dtBaseLanguage.Rows.Find(node.Name) != null)
+                    {
+                        continue;
+                    }
                     dr = m_dtBaseLanguage.NewRow();
                     dr[XML_LABEL_ID] = node.Name;
                     dr[XML_LABEL_STRING] = node.InnerText;

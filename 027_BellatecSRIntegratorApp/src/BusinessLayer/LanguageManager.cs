@@ -137,10 +137,14 @@ namespace Bellatec.SR.IntegratorApp.BusinessLayer
 
                 DataRow oRow;
                 m_dtBaseLanguage.Rows.Clear();
-                // Each child element becomes one row keyed by its element name; a repeated name
-                // breaks the primary key and makes Rows.Add throw.
+                // Each child element becomes one row keyed by its element name; other nodes are
+                // skipped and a repeated name keeps its first occurrence.
                 foreach (XmlNode oNode in xmlDoc.DocumentElement.ChildNodes)
                 {
+                    if (oNode.NodeType != XmlNodeType.Element || m_dtBaseLanguage.Rows.Find(oNode.Name) != null)
+                    {
+                        continue;
+                    }
                     oRow = m_dtBaseLanguage.NewRow();
                     oRow[XML_LABEL_ID] = oNode.Name;
                     oRow[XML_LABEL_STRING] = oNode.InnerText;
