@@ -22,7 +22,7 @@ namespace Bellatec.ServiceReportSearch
 			_resultArray = new ArrayList();	
 			// Progress 0 hands over the empty list up front so the receiver can clear old results
 			// before any matches arrive.
-			_bgWorker.ReportProgress(0, _resultArray);
+			_bgWorker.ReportProgress(0, _resultArray.Clone());
 			ScanFolder(searchCriteria.Path, true);
 			return _resultArray;
 		}
@@ -51,7 +51,7 @@ namespace Bellatec.ServiceReportSearch
 
 				// 50% => for some indication of progress.  Don't want to pass all the parameters by reference, classic threading issue.
 				if (_resultArray.Count > 0)
-					_bgWorker.ReportProgress(50, _resultArray);
+					_bgWorker.ReportProgress(50, _resultArray.Clone());
 
 				// Recursion depth follows folder depth; a folder that cannot be read ends that
 				// branch without stopping the scan.
@@ -175,9 +175,8 @@ namespace Bellatec.ServiceReportSearch
 
 			foreach (XmlNode xn in xnl)
 			{
-				// OuterXml includes tag names, so a search term like "MODEL" also matches the
-				// markup, not just the value.
-				field = xn.OuterXml;
+				// InnerText holds only the value, so tag names in the markup are not matched.
+				field = xn.InnerText;
 				field = field.ToUpper();
 				findWhat = findWhat.ToUpper();
 				// Substring match after upper-casing: "12" matches a work order of "A1234".
