@@ -40,6 +40,8 @@ namespace Bellatec.SR.SRIntegratorService
         /// </summary>
         private static List<ServiceReport> activeServiceReports;
         private static object syncObj = new object();
+        private static object roundSyncObj = new object();
+        private static List<ServiceReport> pingedServiceReports = new List<ServiceReport>();
         /// <summary>
         /// Registered reports with the handler of the session that registered them. Lookups by ID
         /// scan the keys instead of hashing.
@@ -313,8 +315,11 @@ namespace Bellatec.SR.SRIntegratorService
         {
             try
             {
-                activeServiceReports.Add(myServiceReport);
-                replyReceived++;
+                lock (syncObj)
+                {
+                    activeServiceReports.Add(myServiceReport);
+                    replyReceived++;
+                }
             }
             catch (Exception ex)
             {
@@ -511,28 +516,39 @@ namespace Bellatec.SR.SRIntegratorService
 
             ServiceReport[] list = null;
             SRIntegratorServiceEventArgs srserviceArgs = null;
-            // Fresh shared state for this round; replies from ServiceReportResponse land here.
-            activeServiceReports = new List<ServiceReport>();
-            replyReceived = 0;
 
             // to consider the delay after sending message
             int timeDelay = Convert.ToInt32(ConfigurationSettings.AppSettings["TimeDelay"]);
 
+            // One round at a time, since the list and counter are shared by all sessions.
+            Monitor.Enter(roundSyncObj);
             try
             {
+                // Fresh shared state for this round; replies from ServiceReportResponse land here.
+                lock (syncObj)
+                {
+                    activeServiceReports = new List<ServiceReport>();
+                    pingedServiceReports = new List<ServiceReport>();
+                    replyReceived = 0;
+                }
+
                 if (myServiceReports.Count > 0)
                 {
                     srserviceArgs = new SRIntegratorServiceEventArgs();
                     srserviceArgs.srType = SRIntegratorServiceType.PingServiceReport;
 
-                    foreach (ServiceReport report in myServiceReports.Keys)
+                    lock (syncObj)
                     {
-                        SRMainServiceEventHandler myhandler;
-                        myhandler = null;
-                        myServiceReports.TryGetValue(report, out myhandler);
+                        foreach (ServiceReport report in myServiceReports.Keys)
+                        {
+                            SRMainServiceEventHandler myhandler;
+                            myhandler = null;
+                            myServiceReports.TryGetValue(report, out myhandler);
 
-                        // All reports get the same args object, which handlers only read.
-                        myhandler.BeginInvoke(this, srserviceArgs, EndAsyncMainService, null);
+                            pingedServiceReports.Add(report);
+                            // All reports get the same args object, which handlers only read.
+                            myhandler.BeginInvoke(this, srserviceArgs, EndAsyncMainService, null);
+                        }
                     }
                 }
                 else
@@ -581,8 +597,12 @@ namespace Bellatec.SR.SRIntegratorService
             {
                 // Reset so a reply arriving after the round hits a null list in
                 // ServiceReportResponse and is not counted.
-                activeServiceReports = null;
+                lock (syncObj)
+                {
+                    activeServiceReports = null;
+                }
                 list = null;
+                Monitor.Exit(roundSyncObj);
             }
         }
         #endregion
@@ -660,7 +680,7 @@ namespace Bellatec.SR.SRIntegratorService
 
         /// <summary>
         /// RemoveAll strips the reports that replied from a copy of the keys, which leaves the
-        /// silent ones; those are then removed from the registry. Example: keys {A, B, C} and
+        /// silent ones; those pinged in this round are then removed from the registry. Example: keys {A, B, C} and
         /// replies {A}: the copy becomes {B, C}, and both are removed.
         /// </summary>
         private void CleanupTable()
@@ -670,16 +690,20 @@ namespace Bellatec.SR.SRIntegratorService
                 Logger.Write("CleanupTable() called", SRLoggingCategory.General, 
                                                 0, 0, System.Diagnostics.TraceEventType.Information);
 
-                ServiceReport[] currentSRList = new ServiceReport[myServiceReports.Count];
-                myServiceReports.Keys.CopyTo(currentSRList, 0);
-
-                List<ServiceReport> l = new List<ServiceReport>();
-                l.AddRange(currentSRList);
-                l.RemoveAll(RemoveSR);
-
-                foreach (ServiceReport srReport in l)
+                lock (syncObj)
                 {
-                    myServiceReports.Remove(srReport);
+                    ServiceReport[] currentSRList = new ServiceReport[myServiceReports.Count];
+                    myServiceReports.Keys.CopyTo(currentSRList, 0);
+
+                    List<ServiceReport> l = new List<ServiceReport>();
+                    l.AddRange(currentSRList);
+                    l.RemoveAll(RemoveSR);
+
+                    foreach (ServiceReport srReport in l)
+                    {
+                        if (pingedServiceReports.Contains(srReport))
+                            myServiceReports.Remove(srReport);
+                    }
                 }
             }
             catch (Exception ex)
