@@ -75,10 +75,10 @@ namespace DataGridCorrected
                     {
                         // NumberStyles.Any accepts signs, separators and currency symbols. With a
                         // US format provider, "$1,234.50" parses to 1234.50 and the box is
-                        // rewritten as "1234.50". ToString uses the current culture, not
-                        // FormatInfo.
+                        // rewritten as "1234.50". The text is rewritten with FormatInfo, so the
+                        // base Commit reparses it with the same provider.
                         result = localParseMethod.Invoke(null, new object[3]{result, NumberStyles.Any, FormatInfo});
-                        TextBox.Text = result.ToString();
+                        TextBox.Text = Convert.ToString(result, FormatInfo);
                     }
                 }
                 catch (Exception)
