@@ -33,8 +33,9 @@ namespace TechnicalAnalysis
                 }
             }
 
-            catch
+            catch (Exception ex)
             {
+                MessageBox.Show(ex.ToString(), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
         }
     }
