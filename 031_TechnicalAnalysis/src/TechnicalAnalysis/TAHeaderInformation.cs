@@ -792,8 +792,8 @@ namespace TechnicalAnalysis
         {
 
             // Writes header values from TAHeader and every inspection, system and test row of
-            // TACommon.dsTA to strXMLFilePath. Exceptions are only logged, so the caller gets no
-            // signal and blnIsDirtyFlag stays true.
+            // TACommon.dsTA to strXMLFilePath. Exceptions are logged and shown to the user, but the
+            // caller gets no signal and blnIsDirtyFlag stays true.
             try
             {
                 DataTable dtCurrentHeader = TACommon.dsTA.Tables[TACommonDBString.strTblAnalysis];
@@ -977,6 +977,7 @@ namespace TechnicalAnalysis
             catch (Exception ex)
             {
                 ExceptionWriter.WriteToLog(2001, 3005, MethodBase.GetCurrentMethod().Name, ex.Message + ex.Source);
+                MessageBox.Show(this, ex.Message + ": " + strXMLFilePath, oTALanguage.RetrieveCaption(TACommonLangString.strTA), MessageBoxButtons.OK);
             }
         }
         #endregion
@@ -990,7 +991,7 @@ namespace TechnicalAnalysis
             // Loads a saved inspection or template into the controls and the navigation control.
             // Assigning Text or a selection fires each control's change handler, and that is what
             // copies the loaded values into TAHeader. The first step that throws goes to the
-            // catch, which only logs. Fields loaded before it keep their new values and the rest
+            // catch, which logs and shows the error. Fields loaded before it keep their new values and the rest
             // keep the old ones.
             try
             {
@@ -1183,6 +1184,7 @@ namespace TechnicalAnalysis
             catch (Exception ex)
             {
                 ExceptionWriter.WriteToLog(2001, 3002, MethodBase.GetCurrentMethod().Name, ex.Message);
+                MessageBox.Show(this, ex.Message + ": " + strXMLpath, oTALanguage.RetrieveCaption(TACommonLangString.strTA), MessageBoxButtons.OK);
             }
         }
         #endregion
@@ -1192,7 +1194,7 @@ namespace TechnicalAnalysis
             // Writes the same layout as SaveFile, but as a template. The root literal carries the
             // template attribute, and only serial number, model, time, date and manufacturer keep
             // their values. SMU is written as "0" and the other header elements are empty.
-            // Failures are only logged.
+            // Failures are logged and shown to the user.
             try
             {
                 DataTable dtCurrentHeader = TACommon.dsTA.Tables[TACommonDBString.strTblAnalysis];
@@ -1350,6 +1352,7 @@ namespace TechnicalAnalysis
             catch (Exception ex)
             {
                 ExceptionWriter.WriteToLog(2001, 3005, MethodBase.GetCurrentMethod().Name, ex.Message + ex.Source);
+                MessageBox.Show(this, ex.Message + ": " + strXMLFilePath, oTALanguage.RetrieveCaption(TACommonLangString.strTA), MessageBoxButtons.OK);
             }
         }
         #endregion
