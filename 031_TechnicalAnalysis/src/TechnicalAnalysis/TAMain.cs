@@ -729,10 +729,11 @@ namespace TechnicalAnalysis
                             bool flag = true;
                             if (TACommon.strContentToServiceReport == TACommon.strSendAARSToServRpt)
                             {
-                                // Unlike the CreateServiceReportXMLDoc filter, this check tests
-                                // the status against Action only. A test with status Monitor and
-                                // no repair recommendation is dropped here.
+                                // As in the CreateServiceReportXMLDoc filter, this check keeps a
+                                // test whose status is Action or Monitor, or whose repair
+                                // recommendation is something other than strNone.
                                 if ((childRowTest[TACommonDBString.strFldStatus].ToString() != TACommon.strAction)
+                                    && (childRowTest[TACommonDBString.strFldStatus].ToString() != TACommon.strMonitor)
                                     && (childRowTest[TACommonDBString.strFldRR].ToString().Trim() == TACommon.strNone))
                                 {
                                     flag = false;
