@@ -56,6 +56,11 @@ namespace TrainerWrapper
         /// </summary>
         public void CloseTrainer()
         {
+            if (m_ECMs != null)
+            {
+                StopCurrentApplication();
+            }
+
             if (m_FactoryAppDomain != null)
             {
                 AppDomain.Unload(m_FactoryAppDomain);
