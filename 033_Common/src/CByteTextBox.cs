@@ -191,9 +191,9 @@ namespace Common
       //Round to nearest byte
       if (Value.Length % 2 == 1)
       {
-        // An odd digit count gets a zero inserted before its last digit, so "ABC" becomes "AB0C"
-        // and parses as 0xAB, 0x0C.
-        Value = Value.Insert(Value.Length - 1, "0");
+        // An odd digit count gets a zero inserted in front, so "ABC" becomes "0ABC"
+        // and parses as 0x0A, 0xBC.
+        Value = Value.Insert(0, "0");
       }
 
       for (int Index = 0, Len = Value.Length; Index < Len; Index += 2)
@@ -219,9 +219,9 @@ namespace Common
       }
       else if (Count > this.m_Length)
       {
-        // Long data keeps the first Length bytes and drops the trailing, least significant ones,
-        // so [0x12,0x34,0x56] at Length 2 becomes [0x12,0x34].
-        this.m_ByteData.RemoveRange(m_Length, (Count - m_Length));
+        // Long data keeps the last Length bytes and drops the leading, most significant ones,
+        // so [0x12,0x34,0x56] at Length 2 becomes [0x34,0x56].
+        this.m_ByteData.RemoveRange(0, (Count - m_Length));
       }
     }
 
