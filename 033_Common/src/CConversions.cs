@@ -192,7 +192,7 @@ namespace Common
             // With MSB, only the last two bytes are used, for example {1,2,3} gives 0x0203.
             // Without MSB, the start index is also shifted but the shift uses the raw index, so
             // results are only as expected for lists of two bytes or fewer.
-            for (int i = Math.Max(0, Value.Count - 2); (i < Value.Count) && (i < 2); i += 1)
+            for (int i = Math.Max(0, Value.Count - 2); i < Value.Count; i += 1)
             {
                 if (MSB)
                 {
@@ -213,7 +213,7 @@ namespace Common
             UInt32 Temp = 0;
 
             // With MSB, only the last four bytes count; an empty list gives 0.
-            for (int i = Math.Max(0, Value.Count - 4); (i < Value.Count) && (i < 4); i += 1)
+            for (int i = Math.Max(0, Value.Count - 4); i < Value.Count; i += 1)
             {
                 if (MSB)
                 {
@@ -234,7 +234,7 @@ namespace Common
             UInt64 Temp = 0;
 
             // With MSB, only the last eight bytes count; an empty list gives 0.
-            for (int i = Math.Max(0, Value.Count - 8); (i < Value.Count) && (i < 8); i += 1)
+            for (int i = Math.Max(0, Value.Count - 8); i < Value.Count; i += 1)
             {
                 if (MSB)
                 {
