@@ -29,9 +29,9 @@ namespace Common.DataType
             bool ContainsEncoding = false;
             EncodingCount = 0;
             // Both bounds are needed before GetRange: at least six header bytes from Start, and
-            // room for the declared substructure. The second test compares against the whole list
-            // rather than the part after Start.
-            if (((Encoding.Count - Start) >= 6) && ((Encoding[Start + 5] + 6) <= Encoding.Count))
+            // room for the declared substructure. The second test compares against the part of
+            // the list after Start.
+            if (((Encoding.Count - Start) >= 6) && ((Encoding[Start + 5] + 6) <= (Encoding.Count - Start)))
             {
                 CGIDEncoding TestEncoding = new CGIDEncoding();
                 TestEncoding.m_Encoding = Encoding.GetRange(Start, (Encoding[Start + 5] + 6));
@@ -93,8 +93,8 @@ namespace Common.DataType
                     Valid = false;
                 }
 
-                // The scale factor is looked up with UnitIndex rather than ScalingIndex.
-                if (Valid && !(EncodingToCheck.m_Database.GetScaleFactor(EncodingToCheck.UnitIndex, out EncodingToCheck.m_ScaleFactor)))
+                // The scale factor is looked up with ScalingIndex.
+                if (Valid && !(EncodingToCheck.m_Database.GetScaleFactor(EncodingToCheck.ScalingIndex, out EncodingToCheck.m_ScaleFactor)))
                 {
                     FailureReason = "Numeric GID contains a scale factor but it is not in the database.";
                     Valid = false;
@@ -457,7 +457,7 @@ namespace Common.DataType
                 }
 
                 // Sign extension uses only the byte count, not the exact bit length. For a signed
-                // value of three bytes, or of more than four, the result stays 0.
+                // value of more than four bytes, the result stays 0.
                 if (Signed)
                 {
                     switch(RequiredByteCount)
@@ -470,6 +470,11 @@ namespace Common.DataType
                         case 2:
                             {
                                 DecodedValue = (Int16)RawValue;
+                                break;
+                            }
+                        case 3:
+                            {
+                                DecodedValue = ((Int32)(RawValue << 8)) >> 8;
                                 break;
                             }
                         case 4:
