@@ -19,7 +19,7 @@ namespace Common.RuntimeUtility
         /// </summary>
         private static Dictionary<Type, MethodInfo> m_TypeConversions = null;
         /// <summary>
-        /// Setter cache keyed by the declaring type and member name.
+        /// Setter cache keyed by the object type and member name.
         /// </summary>
         private static Dictionary<KeyValuePair<Type, string>, Delegate> m_SetTypeDelegates = null;
         private static Dictionary<Type, ObjectCreator> m_ObjectCreationDelegates = null;
@@ -75,7 +75,7 @@ namespace Common.RuntimeUtility
         {
             try
             {
-                KeyValuePair<Type, string> MemberKey = new KeyValuePair<Type, string>(PropertyClass.DeclaringType, MemberName);
+                KeyValuePair<Type, string> MemberKey = new KeyValuePair<Type, string>(typeof(ObjectType), MemberName);
                 Delegate SetDelegate;
                 // The setter is generated on first use for each key; later calls reuse it.
                 if (!m_SetTypeDelegates.TryGetValue(MemberKey, out SetDelegate))
@@ -91,8 +91,8 @@ namespace Common.RuntimeUtility
                         il.EmitCall(OpCodes.Call, m_TypeConversions[PropertyClass.PropertyType], null);
                     il.EmitCall(OpCodes.Callvirt, SetMethod, null);
                     il.Emit(OpCodes.Ret);
-                    // The delegate first created for a key is reused, even when a later call uses
-                    // a different ObjectType, and the cast then fails.
+                    // The key holds ObjectType, so the cached delegate always matches the cast
+                    // below.
                     SetDelegate = method.CreateDelegate(typeof(SetPropertyDelegate<ObjectType>));
                     m_SetTypeDelegates.Add(MemberKey, SetDelegate);
                 }
