@@ -628,7 +628,8 @@ namespace Common.States
                         else
                             Match = m_ProgramItems[Item].IsMatch(ClonedData, ref Index);
 
-                        Item++;
+                        if (Match)
+                            Item++;
                     }
 
                     // If all message bytes processed successfully
