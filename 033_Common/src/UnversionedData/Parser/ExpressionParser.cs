@@ -259,7 +259,7 @@ namespace UnversionedData.Parser
         }
 
         /// <summary>
-        /// True only when the first "=" does not start a known operator; "a==b" gives false because
+        /// True only when the first "=" is not part of a known operator; "a==b" gives false because
         /// "==" matches, "a=b" gives true. Index holds the position of that first "=", or -1.
         /// </summary>
         public static bool ContainsAssignment(string Expression, out int Index)
@@ -271,6 +271,8 @@ namespace UnversionedData.Parser
             if ((Index = Expression.IndexOf(m_AssignmentOperator)) > -1)
             {
                 Matched = true;
+                if (Index > 0 && m_Operators.ContainsKey(Expression.Substring(Index - 1, 2)))
+                    Matched = false;
                 // Tries the longest candidate from the "=" down to one character; the loop stops
                 // as soon as a known operator is found.
                 for (int j = Index + m_MaxOperatorSize - 1; j >= Index && Matched != false; j--)
@@ -442,7 +444,7 @@ namespace UnversionedData.Parser
 
         /// <summary>
         /// A ")" reduces back to the nearest "(" and then removes it; any other operator first
-        /// reduces the top once if the waiting operator binds at least as tightly, which keeps
+        /// reduces the top while the waiting operator binds at least as tightly, which keeps
         /// same-rank operators left to right: "8-3-2" gives 3.
         /// </summary>
         private static void UpdateOperator(ExpressionStack Expressions, string CurOperator)
@@ -469,10 +471,10 @@ namespace UnversionedData.Parser
             }
             else
             {
-                if (Expressions.OperandCount >= 1 && Expressions.OperationCount >= 1)
+                while (Expressions.OperandCount >= 1 && Expressions.OperationCount >= 1)
                 {
-                    if (m_Operators[Expressions.PeekOperation()] <= m_Operators[CurOperator])
-                        DoOperation(Expressions);
+                    if (m_Operators[Expressions.PeekOperation()] > m_Operators[CurOperator] || !DoOperation(Expressions))
+                        break;
                 }
 
                 Expressions.PushOperator(CurOperator);
