@@ -568,8 +568,8 @@ namespace ECMPlugin.VersionedData
             /// <param name="ByteData"></param>
             public void AddByteData(CByteDataV1 ByteData, CByteDataV1 Parent, int Index, int Count)
             {
-                // Each CByteDataV1 may be registered only once, because it is the key in
-                // m_Indexing.
+                // Each CByteDataV1 has a single entry, because it is the key in m_Indexing. A
+                // variable registered again under the same parent has its window redefined.
                 if (ByteData == null)
                 {
                     throw new ArgumentNullException("AddByteData - ByteData cannot be null.");
@@ -577,7 +577,11 @@ namespace ECMPlugin.VersionedData
 
                 if (m_Indexing.ContainsKey(ByteData))
                 {
-                    throw new ArgumentException("CByteDatalist::AddByteData - Item already added to the list.");
+                    if (Parent == null || m_Indexing[ByteData].Parent != Parent)
+                    {
+                        throw new ArgumentException("CByteDatalist::AddByteData - Item already added to the list.");
+                    }
+                    m_Indexing.Remove(ByteData);
                 }
 
                 //Do some bounds checking
@@ -602,6 +606,10 @@ namespace ECMPlugin.VersionedData
 
                     //adjust the index
                     Index += PIndex;
+                    if (Index > (PIndex + PCount))
+                    {
+                        Index = PIndex + PCount;
+                    }
 
                     // The count is trimmed so the child ends no later than the parent. For
                     // example, a parent covering 4..9 with a child at 8 and Count 5 gives Count 2.
@@ -985,10 +993,10 @@ namespace ECMPlugin.VersionedData
                     {
                         m_Index += Count;
                     }
-                    else if (m_Index > Index && Index <= (m_Index + m_Count))
+                    else if (Index > m_Index && Index < (m_Index + m_Count))
                     {
                         //Now we have to adjust the count by the amount
-                        m_Count = Index - m_Index;
+                        m_Count += Count;
                     }
                 }
 
