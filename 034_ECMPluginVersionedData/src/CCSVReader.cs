@@ -50,9 +50,10 @@ namespace ECMPlugin.VersionedData
             StringBuilder s = new StringBuilder(100);
             Boolean Escaped = false;
             Boolean FirstCharInString = true;
+            Int32 Start = m_Iterator;
 
-            // Quote characters are kept in the output; only the comma after a closing quote is
-            // consumed.
+            // Quote characters are kept in the output, except a closing quote before a comma,
+            // which is consumed with that comma.
             while(m_Iterator < m_Count)
             {
                 if(FirstCharInString)
@@ -70,6 +71,10 @@ namespace ECMPlugin.VersionedData
                     || (Escaped && m_StringBuffer[m_Iterator] == m_ESCAPEDDELIMITER
                         && m_Iterator + 1 < m_Count && m_StringBuffer[m_Iterator + 1] == m_DELIMITER))
                 {
+                    if (Escaped && m_StringBuffer[m_Iterator] == m_ESCAPEDDELIMITER)
+                    {
+                        ++m_Iterator; // skip the closing quote
+                    }
                     ++m_Iterator; // skip the delimiter
                     break;
                 }
@@ -83,7 +88,7 @@ namespace ECMPlugin.VersionedData
             if(m_Iterator == m_Count)
             {
                 // sanity check the buffer while appending
-                if(m_StringBuffer.Length == 0 || m_StringBuffer[m_Iterator-1] != m_DELIMITER)
+                if(m_StringBuffer.Length == 0 || Start == m_Count || m_StringBuffer[m_Iterator-1] != m_DELIMITER)
                 {
                     ++m_Iterator;
                 }
