@@ -113,8 +113,8 @@ namespace ECMPlugin.VersionedData
         }
         // The byte count is ceil((floor(log16 v)+1)/2), the number of hex digits rounded up to
         // whole bytes: 1000 = 0x3E8 has 3 digits, so 2 bytes. For a value of 0, log is -infinity,
-        // so the count is not a usable positive size.
-        fData = new CByteDataV1(Common.CConversions.UInt64ToList(fVal, false, (int)Math.Ceiling((Math.Floor(Math.Log((double)fVal, 16)) + 1) / 2)));
+        // so a single byte is used instead.
+        fData = new CByteDataV1(Common.CConversions.UInt64ToList(fVal, false, fVal == 0 ? 1 : (int)Math.Ceiling((Math.Floor(Math.Log((double)fVal, 16)) + 1) / 2)));
         fTestCommands.Add(fCurCommand, fData);
       }
 
