@@ -523,7 +523,7 @@ namespace ECMPlugin.VersionedData
       if (Data >= 0)
         fTempByte = (ulong)(Data + 0.5);
       else
-        fTempByte = (ulong)(Data - 0.5);
+        fTempByte = (ulong)(long)(Data - 0.5);
 
       for (int i = 0; i < PIDAttribute.MaxDataLength && i < 8; i++)
       {
