@@ -211,10 +211,10 @@ namespace ECMPlugin.VersionedData
 			}
 		}
 		/// <summary>
-		/// hh is the 12-hour clock and the pattern has no AM/PM marker, so 14:30 and 02:30 both
-		/// format as "02:30:00". The month comes first, so 03/04 means March 4.
+		/// HH is the 24-hour clock, so 14:30 formats as "14:30:00" and 02:30 as "02:30:00".
+		/// The month comes first, so 03/04 means March 4.
 		/// </summary>
-		[DBField(false,"'{0:MM/dd/yyyy hh:mm:ss}'")]
+		[DBField(false,"'{0:MM/dd/yyyy HH:mm:ss}'")]
 		public DateTime RTCFirst
 		{
 			get
@@ -226,7 +226,7 @@ namespace ECMPlugin.VersionedData
 				m_RTCFirst = value;
 			}
 		}
-		[DBField(false,"'{0:MM/dd/yyyy hh:mm:ss}'")]
+		[DBField(false,"'{0:MM/dd/yyyy HH:mm:ss}'")]
 		public DateTime RTCLast
 		{
 			get
