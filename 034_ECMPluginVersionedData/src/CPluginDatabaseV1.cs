@@ -117,8 +117,11 @@ namespace ECMPlugin.VersionedData
             m_DeviceID = DeviceID;
 
             // Clear out all of the old PIDs for this instance
-            m_PIDValues.Remove(DataLink);
-            m_QualifiedValues.Remove(DataLink);
+            lock (this.PIDLocker)
+            {
+                m_PIDValues.Remove(DataLink);
+                m_QualifiedValues.Remove(DataLink);
+            }
         }
 
         /// <summary>
@@ -134,11 +137,17 @@ namespace ECMPlugin.VersionedData
             m_DeviceID = DeviceID;
 
             // Clear out all of the old PIDs for this instance
-            m_PIDValues.Remove(DataLink);
-            m_QualifiedValues.Remove(DataLink);
-            // Diagnostic codes must be removed before the Add further down, because Dictionary.Add
-            // throws on a key that is already present.
-            m_DiagnosticCodes.Remove(DataLink);
+            lock (this.PIDLocker)
+            {
+                m_PIDValues.Remove(DataLink);
+                m_QualifiedValues.Remove(DataLink);
+            }
+            // Diagnostic codes are removed here. The new list is stored further down with the
+            // indexer, which replaces any entry added in between.
+            lock (this.DiagCodesLocker)
+            {
+                m_DiagnosticCodes.Remove(DataLink);
+            }
 
             // Get the diagnostic codes for the application
             List<IDiagnosticCodesV1> DTCs;
@@ -156,7 +165,10 @@ namespace ECMPlugin.VersionedData
             m_BDTFiles = new List<IBDTFileV1>(m_Database.GetApplicationBDTFiles(ApplicationID, DeviceID));
 
             // Add the DTCs to the data member
-            m_DiagnosticCodes.Add(DataLink, DTCs);
+            lock (this.DiagCodesLocker)
+            {
+                m_DiagnosticCodes[DataLink] = DTCs;
+            }
         }
 
         /// <summary>
