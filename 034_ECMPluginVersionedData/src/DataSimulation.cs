@@ -85,6 +85,8 @@ namespace ECMPlugin.VersionedData
                 throw new ArgumentNullException("CDataSimulation::SetFunctions::List<string> Functions");
             }
 
+            lock (m_Simulations)
+            {
             ClearFunctions();
             // Stops the timer before the dictionary is rebuilt so a tick does not enumerate it
             // while it changes.
@@ -108,6 +110,7 @@ namespace ECMPlugin.VersionedData
             
             // reset the timer
             m_Timer.Change(250, 0);
+            }
         }
 
         /// <summary>
@@ -146,6 +149,8 @@ namespace ECMPlugin.VersionedData
         {
             // Simulated time advances a fixed 250 ms per tick, whatever the wall-clock time, so
             // periods are in effect rounded up to 250 ms steps.
+            lock (m_Simulations)
+            {
             m_CurrentTime += 250;
             foreach (CDataSimulationFunction Simulation in m_Simulations.Values)
             {
@@ -153,6 +158,7 @@ namespace ECMPlugin.VersionedData
             }
             // reset the timer
             m_Timer.Change(250, 0);
+            }
         }
     }
 
