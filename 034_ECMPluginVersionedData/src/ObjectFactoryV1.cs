@@ -515,8 +515,8 @@ namespace ECMPlugin.VersionedData
 
             // Look up Delegate to creation function
             Dictionary<Type[], System.Delegate> TypeListMapping;
-            // If the cached delegate has a different delegate type than the caller requested, the
-            // "as" cast yields null, and invoking it throws a NullReferenceException.
+            // Emitted delegates are cached under the type list plus the requested delegate type,
+            // so calls with different declared parameter types get separate entries.
             DelegateType Obj = default(DelegateType);
 
             // See if there is a mapping to the delegate and invoke the
@@ -532,7 +532,9 @@ namespace ECMPlugin.VersionedData
 
             // Get the delegate
             Delegate Creator;
-            if (TypeListMapping.TryGetValue(TypeList, out Creator) == false)
+            Type[] DelegateKey = TypeList.Concat(new Type[] { typeof(DelegateType) }).ToArray();
+            if ((TypeListMapping.TryGetValue(TypeList, out Creator) == false || (Creator is DelegateType) == false) &&
+                TypeListMapping.TryGetValue(DelegateKey, out Creator) == false)
             {
                 // The object mapping is consulted only on a cache miss. This means statically
                 // registered entries work without any interface-to-object mapping.
@@ -559,7 +561,7 @@ namespace ECMPlugin.VersionedData
                 }
 
                 // Add the delegate to the dictionaries
-                TypeListMapping.Add(TypeList, Creator);
+                TypeListMapping.Add(DelegateKey, Creator);
             }
             // The cache stores entries as System.Delegate. This cast restores the generic delegate
             // type the caller asked for.
@@ -591,7 +593,8 @@ namespace ECMPlugin.VersionedData
             }
 
             // Create the dynamic memory
-            DynamicMethod Method = new DynamicMethod("OBJECTCREATION_" + ObjectType.Name, typeof(Object), TypeList,
+            Type[] ParameterTypes = typeof(DelegateType).GetMethod("Invoke").GetParameters().Select(p => p.ParameterType).ToArray();
+            DynamicMethod Method = new DynamicMethod("OBJECTCREATION_" + ObjectType.Name, typeof(Object), ParameterTypes,
                                                     ObjectType);
 
             ILGenerator Code = Method.GetILGenerator();
@@ -618,6 +621,10 @@ namespace ECMPlugin.VersionedData
                 {
                     Code.Emit(OpCodes.Ldarg_S, (byte)Loop);
                 }
+                if (ParameterTypes[Loop] != Parameters[Loop].ParameterType && ParameterTypes[Loop].IsValueType == false)
+                {
+                    Code.Emit(OpCodes.Unbox_Any, Parameters[Loop].ParameterType);
+                }
             }
 
             // Emit Construct
@@ -626,8 +633,8 @@ namespace ECMPlugin.VersionedData
             // Emit return
             Code.Emit(OpCodes.Ret);
 
-            // Binding fails if the delegate's parameter types differ from TypeList. That can
-            // happen when a generic P differs from the runtime type of its argument.
+            // The method's parameter types come from DelegateType, and arguments whose declared
+            // type differs from the constructor's are cast above before construction.
             Creator = Method.CreateDelegate(typeof(DelegateType));
 
             return (Creator);
