@@ -73,7 +73,8 @@ public class BDTPluginTests : IDisposable
     public void TheDataTransportFileBuiltAtStartIsSentInPacketsOnClearToSend()
     {
         Ask(CDL, "80 24 F8 5E 0F 00 02 CF 80 00 00 00 01 00 00 00 00 00 00 00");
-        // Request to send after a second: 2 packets, 39 bytes (0x27).
+        // Request to send after a second: 2 packets, 39 bytes (0x27); a tool that missed it gets it again a second later.
+        Assert.Equal("24 80 92 08 01 00 00 02 00 00 27 0A", Next(CDL));
         Assert.Equal("24 80 92 08 01 00 00 02 00 00 27 0A", Next(CDL));
 
         Send(CDL, "80 24 92 05 02 02 00 00 00");
