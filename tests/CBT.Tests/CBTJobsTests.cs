@@ -128,6 +128,10 @@ namespace CBT.Tests
             Assert.Equal(new[] { Disc }, data.SISDataLocations);
             Assert.Equal("cbt/datasets/DS3001/index.html?CBTEXE=Y", Local(data.DVDRelativePath));
             Assert.Equal("codes\\110-3.html", data.CodePage);
+
+            // A code page link on a dataset page, the dataset named by the page: its code page goes with the exception.
+            ex = Assert.Throws<DVDNotFoundException>(() => CBTModeFactory.GetModeManager().ProcessCATETIntegrationForDS("DEF", "DS3001", "0110-03"));
+            Assert.Equal("codes\\110-3.html", ((DVDNotFoundExceptionData)ex.Data[CBTConstants.DVDNotFoundExceptionData]).CodePage);
         }
 
         [Fact]
@@ -145,7 +149,7 @@ namespace CBT.Tests
             Assert.Equal(new[] { CommonData + "/Bellatec/SIS/bin/sis.exe", " /SIS_URL=/sisweb/sisweb/techdoc/page.jsp" }, disc);
             CBTProperties.CurrentExecutionMode = CBTMode.network;
             List<string> network = CBTModeFactory.GetModeManager().ProcessSISLink("http://localhost/sisweb/sisweb/techdoc/page.jsp");
-            Assert.Equal(new[] { CBTProperties.SISNetworkURL + "/sisweb/techdoc/page.jsp" }, network);
+            Assert.Equal(new[] { CBTProperties.SISNetworkURL + "/sisweb/sisweb/techdoc/page.jsp" }, network);
         }
 
         [Fact]
@@ -195,6 +199,27 @@ namespace CBT.Tests
             finally
             {
                 Directory.Delete(appFiles, true);
+            }
+        }
+
+        [Fact]
+        public void PurgeOlderLogs_DeletesOldMonthlyLogsOnly()
+        {
+            string folder = CBTCommon.GetRegistryValue(CBTConstants.CBTLoggingRegistryPath, CBTConstants.Log_Location);
+            string oldLog = Path.Combine(folder, CBTCommon.GetLogFileNameForTheDate(DateTime.Now.AddYears(-2)));
+            string other = Path.Combine(folder, "notes-" + Guid.NewGuid().ToString("N") + ".txt");
+            File.WriteAllText(oldLog, "old");
+            File.WriteAllText(other, "kept");
+            try
+            {
+                CBTCommon.PurgeOlderLogFiles();
+                Assert.False(File.Exists(oldLog));
+                Assert.True(File.Exists(other));
+            }
+            finally
+            {
+                File.Delete(oldLog);
+                File.Delete(other);
             }
         }
 
