@@ -161,6 +161,10 @@ public class DiagnosticCodesManagerTests : IDisposable
         Assert.Equal("24 80 FA 0C 06 01 01 01 01 02 05", Ask(CDL, "80 24 60 FA 0C"));
         Assert.Equal("24 80 FA 12 0E 00 5B 08 02 02 00 30 2A 00 00 90 7E 00 00", Ask(CDL, "80 24 B2 00 FA 11 06 80 00 5B 08 02 05"));
         Assert.Equal("24 80 FA 12 08 00 5B 08 05 40 38 00 00", Next(CDL, A => A[1] == 0x80));
+        // Group 1 is the code's description, at most 21 characters (as the database layer fills it, empty here).
+        string Description = Ask(CDL, "80 24 B2 00 FA 11 05 80 00 5B 08 01");
+        Assert.StartsWith("24 80 FA 12 ", Description);
+        Assert.Contains(" 00 5B 08 01", Description);
         // J1939: the groups (for diagnostics, 0), then groups 2 and 3 of event 190-4 in one frame, each with its length (group 3 unsupported).
         Assert.Equal("00 EF 00 06 02 F9 F0 31 00 03 01 02 05 FF", Ask(J1939, "00 EF 00 06 F9 02 80 F0 31"));
         Assert.Equal("00 EF 00 06 02 F9 83 F0 2F 00 00 BE 80 02 0A 01 00 50 46 00 00 60 54 00 00 03 00",
