@@ -300,4 +300,47 @@ public class SimulatorDatabaseTests
         Assert.Equal(2, CEDbSimulatorDatabase.GetDatabaseDatalink(DATALINK.ATA));
         Assert.Throws<ArgumentOutOfRangeException>(() => CEDbSimulatorDatabase.GetDatabaseDatalink(DATALINK.NONE));
     }
+
+    [Fact]
+    public void ReadsEachFieldOfAResultLineOnce()
+    {
+        CCSVReader Reader = new CCSVReader();
+        List<string> Fields = new List<string>();
+        string Field;
+
+        // A quoted field with a comma in it, then a number, then an empty last field.
+        Reader.SetCSV("\"Engine, rear\",12,");
+        for (int i = 0; i < 10 && Reader.GetNextString(out Field); i++)
+        {
+            Fields.Add(Field);
+        }
+        Assert.Equal(3, Fields.Count);
+        Assert.Equal("12", Fields[1]);
+        Assert.Equal("", Fields[2]);
+    }
+
+    [Fact]
+    public void VariablesFollowRedefinitionAndInsertedBytes()
+    {
+        CByteDataV1 Packet = new CByteDataV1(new byte[] { 1, 2, 3, 4, 5, 6 });
+        IByteDataV1 Variable = Packet.AddVariable("Value", 1, 2);
+
+        Packet.AddVariable("Value", 3, 2);
+        Assert.Equal(new byte[] { 4, 5 }, Variable.GetAllData());
+        // A byte inserted inside the variable becomes part of it.
+        Packet.Insert(4, 9);
+        Assert.Equal(new byte[] { 4, 9, 5 }, Variable.GetAllData());
+        // A variable past the end of an empty packet is empty.
+        Assert.Equal(0, new CByteDataV1().AddVariable("Tail", 2, 1).Count);
+    }
+
+    [Fact]
+    public void CreatesObjectsForArgumentsDeclaredAsABaseType()
+    {
+        CObjectFactoryV1 Factory = new CObjectFactoryV1();
+
+        Assert.Equal(new byte[] { 1, 2 }, Factory.CreateObject<IByteDataV1, IEnumerable<byte>>(new List<byte> { 1, 2 }).GetAllData());
+        Assert.Equal(new byte[] { 3 }, Factory.CreateObject<IByteDataV1, List<byte>>(new List<byte> { 3 }).GetAllData());
+        Assert.Equal(new byte[] { 4 }, Factory.CreateObject<IByteDataV1, IEnumerable<byte>>(new List<byte> { 4 }).GetAllData());
+    }
 }
