@@ -3,6 +3,7 @@ using System.Collections.Concurrent;
 using System.Diagnostics;
 using System.Linq;
 using System.ServiceModel;
+using System.Threading.Tasks;
 using Bellatec.SR.IntegratorDLL;
 using Bellatec.SR.ServiceReportDataStructures;
 using Xunit;
@@ -68,6 +69,38 @@ namespace IntegratorDLL.Tests
                 // The silent report was dropped from the service's registry: a new Join of its ID is accepted.
                 using (var again = new OtherReport(null, true))
                     Assert.True(again.Client.Join(Wait.Report("silent-1")));
+            }
+        }
+
+        [Fact]
+        public void TwoAppsListingAtOnceBothGetTheAnsweringReport()
+        {
+            var clients = new SRIntegratorAppClient[2];
+            var ids = new string[2];
+            for (int i = 0; i < 2; i++)
+            {
+                clients[i] = new SRIntegratorAppClient(new InstanceContext(new AppCallback(new ConcurrentQueue<string>())));
+                ids[i] = Guid.NewGuid().ToString();
+                clients[i].IntegratorAppEnter(ids[i]);
+                clients[i].GetServiceReports();
+            }
+            try
+            {
+                using (new OtherReport(Wait.Report("answers-2"), true))
+                {
+                    var lists = clients.Select(c => Task.Run(() => c.GetServiceReports())).ToArray();
+                    foreach (var list in lists)
+                        Assert.Contains(list.Result, r => r.SRUniqueID == Wait.Id("answers-2"));
+
+                    // The report is still registered: a second Join of its ID is refused.
+                    using (var again = new OtherReport(null, true))
+                        Assert.False(again.Client.Join(Wait.Report("answers-2")));
+                }
+            }
+            finally
+            {
+                for (int i = 0; i < 2; i++)
+                    clients[i].IntegratorAppExit(ids[i]);
             }
         }
 
