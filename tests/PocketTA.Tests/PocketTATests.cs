@@ -241,11 +241,16 @@ public class PocketTATests : IDisposable
                 F<ComboBox>(f, "cboStatus").Text = "Normal";
                 F<TextBox>(f, "txtDescription").Text = "Coolant level";
                 Tap(F<Button>(f, "cmdSave"));
+                // A second save of the added test updates that test, not another one.
+                F<TextBox>(f, "txtComments").Text = "Topped up";
+                Tap(F<Button>(f, "cmdSave"));
             });
             Assert.Equal(new[] { "Oil leaks", "Belts and hoses", "Coolant level" }, Grid(app).Rows.Cast<DataRow>().Select(r => r["description"]).ToArray());
             var engine = app.Get(() => int.Parse(Node(app, "TA1", "Engine").Tag.ToString()));
             Assert.Equal(engine, Convert.ToInt32(TestRow("Coolant level")["system_Id"]));
             Assert.Equal("Normal", TestRow("Coolant level")["status"]);
+            Assert.Equal("Topped up", TestRow("Coolant level")["comments"]);
+            Assert.Equal("", TestRow("Oil leaks")["comments"]);
         }
     }
 
