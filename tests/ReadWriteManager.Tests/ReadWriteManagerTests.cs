@@ -231,6 +231,9 @@ public class ReadWriteManagerTests : IDisposable
         Assert.Equal("00 EF 00 06 02 F9 F0 03 40 01 00 81 01 00 44 01 00 45 01 00 80 0C " + Hex("J19390001003") + " 82 0A " +
                      Hex("3456789-01") + " 84 0D 02 " + Hex("123456789-00"), Ask(J1939, "00 EF 00 06 F9 02 80 F0 03"));
         Assert.Equal("00 EF 00 06 02 F9 97 05 96 FF FF FF FF FF", Ask(J1939, "00 EF 00 06 F9 02 96 05 03 00 00 00 6E 03"));
+        // A write of the flash information that also carries a read-only entry (serial number, 3 bytes) stores the
+        // writable ECM location (0x40) that follows it; the answer is the stored flash information.
+        Assert.StartsWith("00 EF 00 06 02 F9 83 F0 03 40 01 07 81 ", Ask(J1939, "00 EF 00 06 F9 02 81 F0 03 80 03 41 42 43 40 01 07"));
     }
 
     [Fact]
