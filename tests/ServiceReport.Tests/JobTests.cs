@@ -284,6 +284,56 @@ namespace ServiceReport.Tests
         }
 
         [Fact]
+        public void StwMode_OpeningAReportAgainReplacesTheStoredRowsOfTheSession()
+        {
+            string file = Path.Combine(fx.Dir, "session.stw"), att = Path.Combine(fx.Dir, "session-notes.txt");
+            File.WriteAllText(att, "session notes");
+            // A session of this run (the report database keeps the sessions of earlier runs).
+            int session = new Random().Next(100000, 999999);
+            try
+            {
+                fx.Ui(() =>
+                {
+                    Assert.True(fx.Editor.SetExecutionMode(0, StwFile(session)));
+                    Section<Button>(fx.Editor, "mLaborUC", "btnNew").PerformClick();
+                    Type(Field("mRepairBackgroundUC", "txtCustomerComplaint"), "Noisy pump");
+                    Assert.True(fx.Editor.AddAttachmentFile(att));
+                    fx.Editor.CurrentSaveFileName = file;
+                    Assert.True(fx.Main.SaveReport(false));
+                });
+                long stored = Db("SELECT MAX(ID) FROM WorkOrder WHERE SessionID = @wo", session.ToString());
+                Assert.True(fx.Ui(() => fx.Editor.OpenReport(file)));
+                // The report is stored once for the session, and the rows of its earlier copy are gone.
+                Assert.Equal(1, Db("SELECT COUNT(*) FROM WorkOrder WHERE SessionID = @wo", session.ToString()));
+                foreach (string table in new[] { "Labor", "RepairBackground", "Attachments", "Truck" })
+                    Assert.Equal(0, Db("SELECT COUNT(*) FROM " + table + " WHERE WOID = @wo", stored.ToString()));
+                Assert.Single(SavedReport("session-again.stw").SelectNodes("//LABORDETAILS/LABORDETAILSREC"));
+            }
+            finally
+            {
+                fx.Ui(() => { fx.Editor.ExecutionMode = 1; fx.Editor.CreateReport(); });
+            }
+        }
+
+        [Fact]
+        public void LanguageChange_KeepsTheWorkOrderClosingAnswers()
+        {
+            fx.Ui(() =>
+            {
+                NewReport(WorkOrder("WO-LANG"));
+                Control closing = Find<Control>(fx.Editor, "mWorkOrderClosingUC");
+                ComboBox jobCompleted = Find<ComboBox>(closing, "cboIsJobCompleted");
+                jobCompleted.SelectedValue = "Yes";
+                jobCompleted.DataBindings["SelectedValue"].WriteValue();
+                // What the editor does to every section when the report language is set.
+                var language = closing.GetType().GetProperty("CurrentLanguage");
+                language.SetValue(closing, language.GetValue(closing));
+                Assert.Equal("Yes", jobCompleted.SelectedValue);
+            });
+            Assert.Equal("Yes", SavedReport("lang.stw").SelectSingleNode("//WORKORDERCLOSING/JOBCOMPLETED").InnerText);
+        }
+
+        [Fact]
         public void SisImport_TakesThePartsOrderedForTheSession()
         {
             string sis = RegHelper.GetSISFileName();
