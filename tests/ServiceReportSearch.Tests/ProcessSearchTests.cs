@@ -57,6 +57,10 @@ namespace ServiceReportSearch.Tests
             criteria.Customer = "ACME";
             Assert.Equal(new[] { "a.stw", "b.stw" }, Search(criteria));
 
+            // The field's tag name is not its value.
+            criteria.Customer = "CUSTOMER";
+            Assert.Empty(Search(criteria));
+
             criteria.FileTypeXML = true;
             criteria.Customer = "";
             criteria.WorkOrder = "1234";
