@@ -53,6 +53,14 @@ namespace TABusinessLayer.Tests
         }
 
         [Fact]
+        public void AnUnknownPrefixHasNoProductAndNoSegments()
+        {
+            // Not the checklists of every product of the maker.
+            Assert.Empty(manager.FetchInspection(Maker, "ZZZ", 1, ""));
+            Assert.Empty(Column(manager.FetchInspectionSegmentDS(Maker, "ZZZ", 1), "SEGMENT_NAME"));
+        }
+
+        [Fact]
         public void CategoriesOfASegmentFollowTheUnitForPM()
         {
             Assert.Equal(new[] { "Engine", "Hydraulics" }, Column(manager.FetchInspectionCategoryDS(Maker, "1LW", 123, "Daily", ""), "CATEGORY_NAME"));
