@@ -155,4 +155,17 @@ public class TrainerTests : IDisposable
         Assert.Equal(1, Next.GetApplications().Count);
         Next.CloseTrainer();
     }
+
+    [Fact]
+    public void CloseTrainerStopsTheRunningApplication()
+    {
+        Trainer.StartApplication(1);
+        Assert.Equal(CDLAnswer, Ask(T_DATALINK.T_DATALINK_CDL, CDLRead));
+
+        Trainer.CloseTrainer();
+        Closed = true;
+
+        Assert.Empty(ECMs);
+        Assert.False(CommunicationAdapterLoopback.Write(T_DATALINK.T_DATALINK_CDL, CDLRead, 100));
+    }
 }
