@@ -48,7 +48,7 @@ namespace Bellatec.ServiceReportServer.Utility
         public static string GenerateDisplayVersion()
         {
             StringBuilder version = new StringBuilder("", 5);
-            string strVersionYear;
+            string strVersionLetter;
             // The product major part holds the year; a two-digit value such as 24 is lifted to
             // 2024, while 2024 stays as it is.
             int iVersionYear = FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly().Location).ProductMajorPart;
@@ -65,14 +65,14 @@ namespace Bellatec.ServiceReportServer.Utility
             // 24.1 shows as "2024A" and 24.3 as "2024B".
             if (System.Diagnostics.FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly().Location).ProductMinorPart == 1)
             {
-                strVersionYear = "A";
+                strVersionLetter = "A";
             }
             else
             {
-                strVersionYear = "B";
+                strVersionLetter = "B";
             }
 
-            return version.Append(strVersionYear).ToString();
+            return version.Append(strVersionLetter).ToString();
         }
 
         /// <summary>
