@@ -2117,7 +2117,7 @@ namespace Bellatec.ServiceReport.UserControls
                 case "2007B":
                 case "2007A":
                 case "2006B":
-                    strConvertTempPath = RegHelper.GetProgramFilesRptXMLFolder() + "Convert2006B.xsl";
+                    strConvertTempPath = RegHelper.GetProgramFilesRptXMLFolder() + XML_CONVERT_2006B;
                     XMLHelper.ConvertXMLFromString(oldRepDoc.InnerXml, strConvertTempPath, TemporaryFileName);
                     blnResult = true;
                     break;
