@@ -432,7 +432,7 @@ namespace Bellatec.ServiceReport.UserControls
                     ComboBox cb = e.Control as ComboBox;
                     TextBox tb = e.Control as TextBox;
 
-                    //Bug #67305: to eliminate duplicate methods of validating code in column: gccChargeCode
+                    //to eliminate duplicate methods of validating code in column: gccChargeCode
                     e.Control.KeyPress -= new KeyPressEventHandler(textboxInteger_KeyPress);
                     e.Control.Validating -= new System.ComponentModel.CancelEventHandler(this.textboxInteger_Validating);
 
