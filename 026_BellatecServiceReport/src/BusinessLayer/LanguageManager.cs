@@ -19,11 +19,11 @@ namespace Bellatec.ServiceReport.BusinessLayer
         public string FileSuffix;
         public bool   IsBaseLanguage;
 
-        public Language(string name, string code, string fileSufix, bool isBaseLanguage)
+        public Language(string name, string code, string fileSuffix, bool isBaseLanguage)
         {
             this.Name           = name;
             this.Code           = code;
-            this.FileSuffix     = fileSufix;
+            this.FileSuffix     = fileSuffix;
             this.IsBaseLanguage = isBaseLanguage;
         }
     }
@@ -101,11 +101,11 @@ namespace Bellatec.ServiceReport.BusinessLayer
         /// <summary>
         /// Defualt langauge to address the user
         /// </summary>
-        /// <param name="FileSufix"></param>
-        static public void SetCurrentLanguage(string FileSufix)
+        /// <param name="FileSuffix"></param>
+        static public void SetCurrentLanguage(string FileSuffix)
         {
             //Only if we are changing the language, update the language
-            if (m_langCurrentLanguage.FileSuffix != FileSufix)
+            if (m_langCurrentLanguage.FileSuffix != FileSuffix)
             {
                 CreateCurrentLanguageTable();
 
@@ -115,13 +115,13 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 xmlDocLangLabels.XmlResolver = null;
 
                 {
-                    xmlDocLangLabels.Load(GetLabelFileName(FileSufix));
+                    xmlDocLangLabels.Load(GetLabelFileName(FileSuffix));
                 }
 
                 //Copy the language information
                 m_langCurrentLanguage.Name = xmlDocLangLabels.DocumentElement.Attributes[XML_ROOT_ELEM_ATTRIB_LANG].Value;
                 m_langCurrentLanguage.Code = xmlDocLangLabels.DocumentElement.Attributes[XML_ROOT_ELEM_ATTRIB_CODE].Value;
-                m_langCurrentLanguage.FileSuffix = FileSufix;
+                m_langCurrentLanguage.FileSuffix = FileSuffix;
                 // Set to true for the current language as well, not only for the base language.
                 m_langCurrentLanguage.IsBaseLanguage = true;
                 //Copy new translations
@@ -248,16 +248,16 @@ namespace Bellatec.ServiceReport.BusinessLayer
         /// <summary>
         /// Get the string for the base language
         /// </summary>
-        /// <param name="LableID"></param>
+        /// <param name="LabelID"></param>
         /// <returns></returns>
-        static public string GetBaseLanguageLabel(string LableID)
+        static public string GetBaseLanguageLabel(string LabelID)
         {
             if (m_langBaseLanguage.Name == null)
-                return LableID;
+                return LabelID;
 
             try
             {
-                DataRow dr = m_dtBaseLanguage.Rows.Find(LableID);
+                DataRow dr = m_dtBaseLanguage.Rows.Find(LabelID);
 
                 if (dr != null)
                 {
@@ -265,7 +265,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 }
                 else
                 {
-                    throw new Exception("Label string not found: " + LableID);
+                    throw new Exception("Label string not found: " + LabelID);
                 }
             }
             catch (Exception ex)
@@ -275,7 +275,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                     ErrorLevel.ERROR,
                     System.Reflection.MethodBase.GetCurrentMethod().Name, 
                     ex.Message);
-                return LableID;
+                return LabelID;
             }
         }
         #endregion

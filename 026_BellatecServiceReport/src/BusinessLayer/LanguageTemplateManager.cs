@@ -277,15 +277,15 @@ namespace Bellatec.ServiceReport.BusinessLayer
 		/// <summary>
 		/// Throws, after logging, when the label ID is not in the table.
 		/// </summary>
-		string GetLanguageLabel(string LableID,bool IsBaseLangugeLabel)
+		string GetLanguageLabel(string LabelID,bool IsBaseLanguageLabel)
 		{
 			try
 			{
-				DataRow aRow = m_dtLanguage.Rows.Find(LableID);
+				DataRow aRow = m_dtLanguage.Rows.Find(LabelID);
                 
 				if(aRow != null)
 				{
-					if(IsBaseLangugeLabel)
+					if(IsBaseLanguageLabel)
 					{
 						return aRow[XML_BASE_LANG_STRING].ToString();
 					}
@@ -296,7 +296,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 				
 				}
                 
-				throw new Exception("Label string not found: " + LableID + " Module" + this.ToString());
+				throw new Exception("Label string not found: " + LabelID + " Module" + this.ToString());
 			}
 			catch(Exception e)
 			{

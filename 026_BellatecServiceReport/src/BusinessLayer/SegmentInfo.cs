@@ -580,16 +580,16 @@ namespace Bellatec.ServiceReport.BusinessLayer
                         XMLHelper.AddElement2XmlDocumentElement(ref xmlDoc, "COMPONENTCODE", row["ComponentCode"].ToString());
                         dataTable = preferences.GetComponentCodeTable();
                         dataTable.PrimaryKey = new DataColumn[] { dataTable.Columns["ComponentCode"] };
-                        String strCopmonentDesc = "";
+                        String strComponentDesc = "";
                         if (dataTable.Rows.Find(row["ComponentCode"].ToString()) != null)
                         {
                             DataRow savedRow = dataTable.Rows.Find(row["ComponentCode"].ToString());
-                            strCopmonentDesc = "" + savedRow["ComponentDesc"];
+                            strComponentDesc = "" + savedRow["ComponentDesc"];
                         }
                         if (row["ComponentDesc"].ToString() != "")
                             XMLHelper.AddElement2XmlDocumentElement(ref xmlDoc, "COMPONENTDESC", row["ComponentDesc"].ToString());
                         else
-                            XMLHelper.AddElement2XmlDocumentElement(ref xmlDoc, "COMPONENTDESC", strCopmonentDesc);
+                            XMLHelper.AddElement2XmlDocumentElement(ref xmlDoc, "COMPONENTDESC", strComponentDesc);
 
                         // Empty dates are filled with today on the row itself, not only in the
                         // output.

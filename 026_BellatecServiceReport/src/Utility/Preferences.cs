@@ -49,7 +49,7 @@ namespace Bellatec.ServiceReport.Utility
 		string					m_strReportLanguage = "";
 		string					m_strSTWLanguage = "";//Shop Talk Window language
 		string					m_strPrintLanguage = "";//PrintForm language
-		string					m_strCutomerReportTitle = LanguageManager.GetCurrentLanguageLabel("str-CUSTOMERREPORT");
+		string					m_strCustomerReportTitle = LanguageManager.GetCurrentLanguageLabel("str-CUSTOMERREPORT");
 		string					m_strDefaultSegmentNumber = "01";
 		string					m_strDefaultSegmentName = "";
 		string					defaultSaveLocation = String.Empty;
@@ -158,11 +158,11 @@ namespace Bellatec.ServiceReport.Utility
 		{
 			get
 			{
-				return m_strCutomerReportTitle;
+				return m_strCustomerReportTitle;
 			}
 			set
 			{
-				m_strCutomerReportTitle = value;
+				m_strCustomerReportTitle = value;
 			}
 		}
 
@@ -547,7 +547,7 @@ namespace Bellatec.ServiceReport.Utility
 			if (!File.Exists(labelFileName))
 				m_strPrintLanguage = "0009";
 
-			m_strCutomerReportTitle = root1.SelectSingleNode("TitleName").InnerText;
+			m_strCustomerReportTitle = root1.SelectSingleNode("TitleName").InnerText;
 
 			// A missing segment number is stored as empty. The DefaultSegmentNumber getter then
 			// turns it into "01".

@@ -12,13 +12,13 @@ namespace Bellatec.ServiceReport.Utility
         /// Only the first character of each culture symbol is kept, read once per process; a
         /// culture change after startup is not seen.
         /// </summary>
-        private static char decimalSeperator;
+        private static char decimalSeparator;
         private static char negativeSign;
         private static char groupSeparator;
 
         static ValidationHelper()
         {
-            decimalSeperator = Application.CurrentCulture.NumberFormat.NumberDecimalSeparator.ToCharArray()[0];
+            decimalSeparator = Application.CurrentCulture.NumberFormat.NumberDecimalSeparator.ToCharArray()[0];
             negativeSign = Application.CurrentCulture.NumberFormat.NegativeSign.ToCharArray()[0];
             // The group separator comes from the currency format, while decimal and sign come from
             // the number format.
@@ -72,11 +72,11 @@ namespace Bellatec.ServiceReport.Utility
             {
                 return;
             }
-            else if (allowDecimal && e.KeyChar == decimalSeperator)
+            else if (allowDecimal && e.KeyChar == decimalSeparator)
             {
                 // Rejects a second decimal separator; currentText is the text before this key is
                 // applied.
-                int indexOfDecimal = currentText.IndexOf(decimalSeperator);
+                int indexOfDecimal = currentText.IndexOf(decimalSeparator);
                 
                 if (indexOfDecimal < 0)
                 {
@@ -119,7 +119,7 @@ namespace Bellatec.ServiceReport.Utility
                 for (int j = 0; j < alphaSentence.Length; j++)
                 {
                     if ( (!Char.IsNumber(alphaSentence[j])) && 
-                        alphaSentence[j] != decimalSeperator &&
+                        alphaSentence[j] != decimalSeparator &&
                         alphaSentence[j] != negativeSign && 
                         alphaSentence[j] != groupSeparator)
                     {
@@ -172,7 +172,7 @@ namespace Bellatec.ServiceReport.Utility
             // Group separators and the sign count toward the left-side limit, so "1,000" uses 5 of
             // the 15. Example: "123.4567" gives 3 left and 4 right and passes; "1.23456" fails
             // with 5 right.
-            int indexOfDecimal = currencyString.IndexOf(decimalSeperator);
+            int indexOfDecimal = currencyString.IndexOf(decimalSeparator);
             
             if (indexOfDecimal == -1)
             {
