@@ -13,8 +13,8 @@ namespace Bellatec.SR.SRIntegratorService
     public class ProjectInstaller : System.Configuration.Install.Installer
     {
         private IContainer components;
-        private System.ServiceProcess.ServiceProcessInstaller SRIntegratorServiceInstaller;
-        private System.ServiceProcess.ServiceInstaller SRIntegratorServcieInstaller1;
+        private System.ServiceProcess.ServiceProcessInstaller SRIntegratorServiceProcessInstaller;
+        private System.ServiceProcess.ServiceInstaller SRIntegratorServiceInstaller;
 
         public ProjectInstaller()
         {
@@ -35,17 +35,17 @@ namespace Bellatec.SR.SRIntegratorService
         /// </summary>
         private void InitializeComponent()
         {
-            this.SRIntegratorServiceInstaller = new System.ServiceProcess.ServiceProcessInstaller();
-            this.SRIntegratorServcieInstaller1 = new System.ServiceProcess.ServiceInstaller();
-            this.SRIntegratorServiceInstaller.Account = System.ServiceProcess.ServiceAccount.LocalSystem;
-            this.SRIntegratorServiceInstaller.Password = null;
-            this.SRIntegratorServiceInstaller.Username = null;
-            this.SRIntegratorServcieInstaller1.Description = "Provides the service to STW applications to integrate with STW Service Report";
-            this.SRIntegratorServcieInstaller1.ServiceName = "SRIntegratorService";
-            this.SRIntegratorServcieInstaller1.StartType = System.ServiceProcess.ServiceStartMode.Automatic;
+            this.SRIntegratorServiceProcessInstaller = new System.ServiceProcess.ServiceProcessInstaller();
+            this.SRIntegratorServiceInstaller = new System.ServiceProcess.ServiceInstaller();
+            this.SRIntegratorServiceProcessInstaller.Account = System.ServiceProcess.ServiceAccount.LocalSystem;
+            this.SRIntegratorServiceProcessInstaller.Password = null;
+            this.SRIntegratorServiceProcessInstaller.Username = null;
+            this.SRIntegratorServiceInstaller.Description = "Provides the service to STW applications to integrate with STW Service Report";
+            this.SRIntegratorServiceInstaller.ServiceName = "SRIntegratorService";
+            this.SRIntegratorServiceInstaller.StartType = System.ServiceProcess.ServiceStartMode.Automatic;
             this.Installers.AddRange(new System.Configuration.Install.Installer[] {
-                                                                                      this.SRIntegratorServiceInstaller,
-                                                                                      this.SRIntegratorServcieInstaller1});
+                                                                                      this.SRIntegratorServiceProcessInstaller,
+                                                                                      this.SRIntegratorServiceInstaller});
         }
     }
 }

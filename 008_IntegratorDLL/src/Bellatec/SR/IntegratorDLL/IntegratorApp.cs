@@ -32,7 +32,7 @@ namespace Bellatec.SR.IntegratorDLL
         #endregion
 
         #region Private data members
-        private const string SRIntergratorServiceCons = "SRIntegratorService";
+        private const string SRIntegratorServiceCons = "SRIntegratorService";
         private static IntegratorAppProxy integratorAppProxysingleton = null;
         private static readonly object integratorAppProxySingletonLock = new object();
         private SRIntegratorAppClient srintegratorAppClient;
@@ -48,7 +48,7 @@ namespace Bellatec.SR.IntegratorDLL
         #region Constructor
         public IntegratorAppProxy()
         {
-            serviceController = new ServiceController(SRIntergratorServiceCons);
+            serviceController = new ServiceController(SRIntegratorServiceCons);
             ServiceControllerStatus status = serviceController.Status;
             if (status == ServiceControllerStatus.Stopped || status == ServiceControllerStatus.StartPending)
             {
