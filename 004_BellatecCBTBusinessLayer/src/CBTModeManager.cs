@@ -230,7 +230,7 @@ namespace Bellatec.CBT.BusinessLayer
         protected bool IsSplitEffectivityPresent(string strSNPrefix)
         {
             List<string> lstDatasetIDs = CBTDAO.GetDatasetIDs(strSNPrefix);
-            if (lstDatasetIDs.Count >= 2)
+            if (lstDatasetIDs.Count >= CBTConstants.SplitEffectivityNumber)
             {
                 m_blnIsSplit = true;
                 return true;

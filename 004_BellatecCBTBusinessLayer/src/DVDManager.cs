@@ -96,10 +96,10 @@ namespace Bellatec.CBT.BusinessLayer
         //Construct the tag file name
             string strTagFileName = string.Empty;
             string strTempFileName = string.Empty;
-            strTagFileName = strDVDVolumeLabel.Substring(0, 8);
-            for (int intIndex = 8; intIndex < strDVDVolumeLabel.Length; intIndex++)
+            strTagFileName = strDVDVolumeLabel.Substring(0, CBTConstants.DVDLabelLengthWORevisionNo);
+            for (int intIndex = CBTConstants.DVDLabelLengthWORevisionNo; intIndex < strDVDVolumeLabel.Length; intIndex++)
             {
-                if (strDVDVolumeLabel.Substring(8, 1) != "0")
+                if (strDVDVolumeLabel.Substring(CBTConstants.DVDLabelLengthWORevisionNo, 1) != "0")
                 {
                     strTempFileName = strTempFileName + strDVDVolumeLabel.Substring(intIndex, 1);
                 }
@@ -121,8 +121,8 @@ namespace Bellatec.CBT.BusinessLayer
             //Construct the DVD Descriptive label
             string strDVDLabelDesc;
 
-            strDVDLabelDesc = strDVDVolumeLabel.Substring(0, 8);
-            strDVDLabelDesc = strDVDLabelDesc + "-" + strDVDVolumeLabel.Substring(8);
+            strDVDLabelDesc = strDVDVolumeLabel.Substring(0, CBTConstants.DVDLabelLengthWORevisionNo);
+            strDVDLabelDesc = strDVDLabelDesc + "-" + strDVDVolumeLabel.Substring(CBTConstants.DVDLabelLengthWORevisionNo);
 
             return strDVDLabelDesc;
         }

@@ -25,7 +25,7 @@ namespace Bellatec.CBT.BusinessLayer
 
 
             //1. strip the version portion of volume label 
-            strVolumeLbl = CBTDAO.GetDVDVolumeLabel(GetAppFilesPath(), strSNPrefix).Substring(0, 8);
+            strVolumeLbl = CBTDAO.GetDVDVolumeLabel(GetAppFilesPath(), strSNPrefix).Substring(0, CBTConstants.DVDLabelLengthWORevisionNo);
 
             //2. get the relative path to datasynopsis html with ds version appended as dataset name          
             strDSHomePageRelPath = GetDSHomePageRelativePath(strDatasetID);

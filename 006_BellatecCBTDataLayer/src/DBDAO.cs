@@ -74,9 +74,9 @@ namespace Bellatec.CBT.DataLayer
         {
             // A full serial number is checked by its prefix (first three characters), as
             // GetDatasetIDs splits it.
-            if (strSNPrefix.Length > 3)
+            if (strSNPrefix.Length > CBTConstants.SNPLength_WO_Range)
             {
-                strSNPrefix = strSNPrefix.Substring(0, 3);
+                strSNPrefix = strSNPrefix.Substring(0, CBTConstants.SNPLength_WO_Range);
             }
 
             StringBuilder sbSelect = new StringBuilder();
@@ -116,11 +116,11 @@ namespace Bellatec.CBT.DataLayer
             // The first three characters are the prefix and any remainder is a serial number, e.g.
             // "ABC01234" gives prefix "ABC" and serial 1234. The serial must then fall within
             // SNLow..SNHigh.
-            if (strSNPrefix.Length > 3)
+            if (strSNPrefix.Length > CBTConstants.SNPLength_WO_Range)
             {
                 isSNRangePresent = true;
-                strSN = strSNPrefix.Substring(3);
-                strSNPrefix = strSNPrefix.Substring(0, 3);
+                strSN = strSNPrefix.Substring(CBTConstants.SNPLength_WO_Range);
+                strSNPrefix = strSNPrefix.Substring(0, CBTConstants.SNPLength_WO_Range);
             }
 
             StringBuilder sbSelect = new StringBuilder();
@@ -176,11 +176,11 @@ namespace Bellatec.CBT.DataLayer
             Boolean isSNRangePresent = false;
             String strSN = String.Empty;
 
-            if (strSNPrefix.Length > 3)
+            if (strSNPrefix.Length > CBTConstants.SNPLength_WO_Range)
             {
                 isSNRangePresent = true;
-                strSN = strSNPrefix.Substring(3);
-                strSNPrefix = strSNPrefix.Substring(0, 3);
+                strSN = strSNPrefix.Substring(CBTConstants.SNPLength_WO_Range);
+                strSNPrefix = strSNPrefix.Substring(0, CBTConstants.SNPLength_WO_Range);
             }
 
             StringBuilder sbSelect = new StringBuilder();
