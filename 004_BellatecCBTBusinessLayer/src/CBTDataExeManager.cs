@@ -65,22 +65,22 @@ namespace Bellatec.CBT.BusinessLayer
 
                     // Passes the cluster size in bytes, for example 8 sectors × 512 bytes = 4096,
                     // to the space-required calculation.
-                    uint unSpareSpace = (unSectorsPerCluster * unBytesPerSector);
-                    lnSpaceReqd = CBTDAO.GetSpaceReqdForCBTData(unSpareSpace);
+                    uint unBytesPerCluster = (unSectorsPerCluster * unBytesPerSector);
+                    lnSpaceReqd = CBTDAO.GetSpaceReqdForCBTData(unBytesPerCluster);
                     // Widened to long before multiplying so large disks do not overflow uint.
                     // Example: 1,000,000 clusters × 512 × 8 = 4,096,000,000 bytes.
                     lnFreeSpaceAvailable = (long)unNumberOfFreeClusters * (long)unBytesPerSector * (long)unSectorsPerCluster;
                     if (lnFreeSpaceAvailable > lnSpaceReqd)
                     {
-                        Process process1 = new Process();
+                        Process process = new Process();
                         try
                         {
-                            process1.StartInfo.FileName = strCBTDataExePath;
-                            process1.StartInfo.WorkingDirectory = CBTCommon.GetSISDVDAppFilesUNCPath() + "\\" + "cbt";
-                            process1.Start();
+                            process.StartInfo.FileName = strCBTDataExePath;
+                            process.StartInfo.WorkingDirectory = CBTCommon.GetSISDVDAppFilesUNCPath() + "\\" + "cbt";
+                            process.Start();
                             // Blocks until the extractor exits. Its exit code is not checked, and
                             // the archive is deleted afterwards either way.
-                            process1.WaitForExit();
+                            process.WaitForExit();
                             
                             // Delete the cbtdata.exe after extraction.
                             File.SetAttributes(strCBTDataExePath, FileAttributes.Normal);

@@ -9,9 +9,9 @@ namespace Bellatec.CBT.BusinessLayer
     {
         public void LoadCommonSettings()
         {
-            Dictionary<CBTSettings, string> dictCigSettings = CBTDAO.GetSettings();
+            Dictionary<CBTSettings, string> dictSettings = CBTDAO.GetSettings();
             
-            SetCBTProperties(dictCigSettings);
+            SetCBTProperties(dictSettings);
         }
 
         public void WriteCommonSettings(Dictionary<CBTSettings, string> dictSettings)

@@ -25,7 +25,7 @@ namespace Bellatec.CBT.Common
         /// as EXE integrated. This will indicate that CBT.exe is the entry point
         /// for CBT App.
         /// </summary>
-        public const string CBTEXEInegratedParameter = "?CBTEXE=Y";
+        public const string CBTEXEIntegratedParameter = "?CBTEXE=Y";
 
         /// <summary>
         /// Constant used to check for CATET Integration

@@ -130,12 +130,12 @@ namespace Bellatec.CBT.DataLayer
         /// <summary>
         /// Method that returns the space required for CBT data
         /// </summary>
-        /// <param name="strBytesrPerCluster"></param>
+        /// <param name="lngBytesPerCluster"></param>
         /// <returns></returns>
-        public static Int64 GetSpaceReqdForCBTData(long strBytesrPerCluster)
+        public static Int64 GetSpaceReqdForCBTData(long lngBytesPerCluster)
         {
             INIDAO inidao = new INIDAO();
-            return inidao.GetSpaceReqdForCBTData(strBytesrPerCluster);
+            return inidao.GetSpaceReqdForCBTData(lngBytesPerCluster);
         }
 
         /// <summary>

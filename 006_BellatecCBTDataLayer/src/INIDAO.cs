@@ -108,14 +108,14 @@ namespace Bellatec.CBT.DataLayer
         /// <summary>
         /// Method that returns the space required for CBT data
         /// </summary>
-        /// <param name="strBytesPerCluster"></param>
+        /// <param name="lngBytesPerCluster"></param>
         /// <returns></returns>
-        public Int64 GetSpaceReqdForCBTData(long strBytesPerCluster)
+        public Int64 GetSpaceReqdForCBTData(long lngBytesPerCluster)
         {
             String sectionValue = String.Empty;
             // The key is the cluster size written as a decimal string, e.g. 4096 looks up "4096="
             // under [spacereq].
-            sectionValue = GetValueFromINIFile(m_OpeningBracket + m_spacereq + m_ClosingBracket, strBytesPerCluster.ToString(), GetCBTDataFilePath());
+            sectionValue = GetValueFromINIFile(m_OpeningBracket + m_spacereq + m_ClosingBracket, lngBytesPerCluster.ToString(), GetCBTDataFilePath());
 
             // A missing key gives 0 rather than an error. A non-numeric value makes
             // Convert.ToInt64 throw FormatException.

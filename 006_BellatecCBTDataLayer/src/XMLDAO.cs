@@ -67,7 +67,7 @@ namespace Bellatec.CBT.DataLayer
 			// string literal. A null prefix becomes an empty string and matches only rows whose
 			// prefix is empty.
 			// A full serial number is looked up by its three-character prefix.
-			strSNPrefix = strSNPrefix != null && strSNPrefix.Length > 3 ? strSNPrefix.Substring(0, 3) : strSNPrefix;
+			strSNPrefix = strSNPrefix != null && strSNPrefix.Length > CBTConstants.SNPLength_WO_Range ? strSNPrefix.Substring(0, CBTConstants.SNPLength_WO_Range) : strSNPrefix;
 			drVolumeLabel = dtLibVolum.Select(" prefix = '" + (strSNPrefix ?? string.Empty).Replace("'", "''") + "'");
 			// When several rows share a prefix, the first row in file order supplies the label.
 			if (drVolumeLabel.Length > 0)
@@ -293,26 +293,26 @@ namespace Bellatec.CBT.DataLayer
 			}
 
 			//Create the XML doc object
-			XmlDocument xmldocSTWSettings = new XmlDocument();
+			XmlDocument xmldocCBTSettings = new XmlDocument();
 
 			//Add the XmlDeclaration node
-			XmlNode xmldecl = xmldocSTWSettings.CreateNode(XmlNodeType.XmlDeclaration, string.Empty, string.Empty);
-			xmldocSTWSettings.AppendChild(xmldecl);
+			XmlNode xmldecl = xmldocCBTSettings.CreateNode(XmlNodeType.XmlDeclaration, string.Empty, string.Empty);
+			xmldocCBTSettings.AppendChild(xmldecl);
 
 			//Create root
-			XmlElement STWSettingsNode = xmldocSTWSettings.CreateElement(m_CBTSettings);
+			XmlElement CBTSettingsNode = xmldocCBTSettings.CreateElement(m_CBTSettings);
 
 			//Append Settings
-			AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.InstalLocation.ToString(), string.Empty);
-			AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.FlashDrive.ToString(), string.Empty);
-			AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.FlashDriveIndex.ToString(), string.Empty);
-			AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.ETInstalLocation.ToString(), string.Empty);
-			AddSettingsNode(xmldocSTWSettings, STWSettingsNode, CBTSettings.ETFDLocation.ToString(), string.Empty);
+			AddSettingsNode(xmldocCBTSettings, CBTSettingsNode, CBTSettings.InstalLocation.ToString(), string.Empty);
+			AddSettingsNode(xmldocCBTSettings, CBTSettingsNode, CBTSettings.FlashDrive.ToString(), string.Empty);
+			AddSettingsNode(xmldocCBTSettings, CBTSettingsNode, CBTSettings.FlashDriveIndex.ToString(), string.Empty);
+			AddSettingsNode(xmldocCBTSettings, CBTSettingsNode, CBTSettings.ETInstalLocation.ToString(), string.Empty);
+			AddSettingsNode(xmldocCBTSettings, CBTSettingsNode, CBTSettings.ETFDLocation.ToString(), string.Empty);
 
 			//Add Settings to the main document
-			xmldocSTWSettings.AppendChild(STWSettingsNode);
+			xmldocCBTSettings.AppendChild(CBTSettingsNode);
 
-			xmldocSTWSettings.Save(strCBTSettingsXMLPath);
+			xmldocCBTSettings.Save(strCBTSettingsXMLPath);
 		}
 
 		/// <summary>
@@ -333,17 +333,17 @@ namespace Bellatec.CBT.DataLayer
 			xmldocCBTSettings.Load(strCBTSettingsXMLPath);
 			// An XPath without a slash is evaluated from the document node, so this matches only a
 			// root element named CBTSettings.
-			XmlElement STWSettingsNode = xmldocCBTSettings.SelectSingleNode(m_CBTSettings) as XmlElement;
-			if (STWSettingsNode == null)
+			XmlElement CBTSettingsNode = xmldocCBTSettings.SelectSingleNode(m_CBTSettings) as XmlElement;
+			if (CBTSettingsNode == null)
 			{
 				//However we want to return as an XmlElement,
 				//so we cast it when appending
-				STWSettingsNode = (XmlElement)xmldocCBTSettings.CreateNode(XmlNodeType.Element, m_CBTSettings, null);
+				CBTSettingsNode = (XmlElement)xmldocCBTSettings.CreateNode(XmlNodeType.Element, m_CBTSettings, null);
 				// When the root has another name, a new CBTSettings element is placed under that
 				// root. Keys are then checked only inside the new element.
-				xmldocCBTSettings.DocumentElement.AppendChild(STWSettingsNode);
+				xmldocCBTSettings.DocumentElement.AppendChild(CBTSettingsNode);
 			}
-			foreach (System.Xml.XmlNode currNode in STWSettingsNode.ChildNodes)
+			foreach (System.Xml.XmlNode currNode in CBTSettingsNode.ChildNodes)
 			{
 				// Only Setting elements count. Comments and other child nodes are skipped.
 				if (currNode.Name == m_Setting)
@@ -385,23 +385,23 @@ namespace Bellatec.CBT.DataLayer
 					//Append Settings
 					if (!bDriveAvail)
 					{
-						AddSettingsNode(xmldocCBTSettings, STWSettingsNode, CBTSettings.InstalLocation.ToString(), string.Empty);
+						AddSettingsNode(xmldocCBTSettings, CBTSettingsNode, CBTSettings.InstalLocation.ToString(), string.Empty);
 					}
 					if (!bDriveIndex)
 					{
-						AddSettingsNode(xmldocCBTSettings, STWSettingsNode, CBTSettings.FlashDrive.ToString(), string.Empty);
+						AddSettingsNode(xmldocCBTSettings, CBTSettingsNode, CBTSettings.FlashDrive.ToString(), string.Empty);
 					}
 					if (!bFlashDriveIndex)
 					{
-						AddSettingsNode(xmldocCBTSettings, STWSettingsNode, CBTSettings.FlashDriveIndex.ToString(), string.Empty);
+						AddSettingsNode(xmldocCBTSettings, CBTSettingsNode, CBTSettings.FlashDriveIndex.ToString(), string.Empty);
 					}
 					if (!bAvailETLoc)
 					{
-						AddSettingsNode(xmldocCBTSettings, STWSettingsNode, CBTSettings.ETInstalLocation.ToString(), string.Empty);
+						AddSettingsNode(xmldocCBTSettings, CBTSettingsNode, CBTSettings.ETInstalLocation.ToString(), string.Empty);
 					}
 					if (!bAvailETFD)
 					{
-						AddSettingsNode(xmldocCBTSettings, STWSettingsNode, CBTSettings.ETFDLocation.ToString(), string.Empty);
+						AddSettingsNode(xmldocCBTSettings, CBTSettingsNode, CBTSettings.ETFDLocation.ToString(), string.Empty);
 					}
 					xmldocCBTSettings.Save(strCBTSettingsXMLPath);
 				}
