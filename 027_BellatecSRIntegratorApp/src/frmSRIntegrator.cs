@@ -92,7 +92,7 @@ namespace Bellatec.SR.IntegratorApp
 
         static string IntegratorAppId;
         private bool GetServiceReportsCalled;
-        private bool Option1Selected;
+        private bool OpenReportSelected;
         private bool AsynchMethodCalled;
         frmStatus formStatus;
         #endregion End of Private Variables
@@ -373,7 +373,7 @@ namespace Bellatec.SR.IntegratorApp
                 {
                     // The grid is usable only while this option is checked. Unchecking it clears
                     // the selection, which disables OK through SelectionChanged.
-                    Option1Selected = true;
+                    OpenReportSelected = true;
                     dgv_SRRunning.Enabled = true;
                 }
                 else
@@ -618,10 +618,10 @@ namespace Bellatec.SR.IntegratorApp
                     }
                     else
                     {
-                        // Option1Selected is set only when the open-report option gets checked and
+                        // OpenReportSelected is set only when the open-report option gets checked and
                         // is never cleared. An empty list therefore defaults to the saved-file
                         // option only if open-report was never chosen.
-                        if (Option1Selected == false)
+                        if (OpenReportSelected == false)
                         {
                             rdb_Existingreport.Checked = true;
                             dgv_SRRunning.Enabled = false;

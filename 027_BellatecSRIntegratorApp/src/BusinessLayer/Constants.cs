@@ -25,7 +25,7 @@ namespace Bellatec.SR.IntegratorApp.BusinessLayer {
         /// Path under the registry hive where the "Location" value for RptServer.exe is read.
         /// </summary>
         public const string RegistryKey = @"SOFTWARE\BELLATEC INC.\SERVICE REPORT";
-        public const string TwoBackSlash = @"\";
+        public const string BackSlash = @"\";
         public const string Null = "";
         /// <summary>
         /// These prefixes open quotes, so the caller must supply the closing quote after each

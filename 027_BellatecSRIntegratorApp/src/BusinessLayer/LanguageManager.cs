@@ -21,11 +21,11 @@ namespace Bellatec.SR.IntegratorApp.BusinessLayer
 		public bool IsBaseLanguage;
 
 		//----------------------------------------------------------------------
-		public Language( string name, string code, string fileSufix, bool isBaseLanguage )
+		public Language( string name, string code, string fileSuffix, bool isBaseLanguage )
 		{
 			Name = name;
 			Code = code;
-			FileSuffix = fileSufix;
+			FileSuffix = fileSuffix;
 			IsBaseLanguage = isBaseLanguage;
 		}
 	}
@@ -112,12 +112,12 @@ namespace Bellatec.SR.IntegratorApp.BusinessLayer
 			// Check that the language is not already base
 			if ( m_langBaseLanguage.FileSuffix != FileSuffix )
 			{
-                string languageFilenName = GetLanguageFileName(FileSuffix);
+                string languageFileName = GetLanguageFileName(FileSuffix);
                 // A missing file falls back to English, but FileSuffix below still records the
                 // requested suffix, so asking again for that suffix will not retry the load.
-                if (!File.Exists(languageFilenName))
+                if (!File.Exists(languageFileName))
 			    {
-                    languageFilenName = GetLanguageFileName(LANGUAGE_ID_ENG_04);
+                    languageFileName = GetLanguageFileName(LANGUAGE_ID_ENG_04);
 			    }
 
 				// Create a new table in memory
@@ -126,7 +126,7 @@ namespace Bellatec.SR.IntegratorApp.BusinessLayer
                 XmlDocument xmlDoc = new XmlDocument();
                 // With no resolver, no external DTDs or entities are fetched while the file loads.
                 xmlDoc.XmlResolver = null;
-                xmlDoc.Load(languageFilenName);
+                xmlDoc.Load(languageFileName);
 
                 // The root element must carry both "language" and "code" attributes, otherwise
                 // these lines throw and leave the state partly updated.
@@ -154,29 +154,29 @@ namespace Bellatec.SR.IntegratorApp.BusinessLayer
 		}
 
 		//----------------------------------------------------------------------
-		public static string GetBaseLanguageLabel( string LableID )
+		public static string GetBaseLanguageLabel( string LabelID )
 		{
 			// Name is set only by a completed SetBaseLanguage, so a null here means no file has
 			// loaded yet.
 			if ( m_langBaseLanguage.Name == null )
 			{
-				// A language has not ben selected yet! So, just return the LableID
+				// A language has not ben selected yet! So, just return the LabelID
 				// as itself
-				return LableID;
+				return LabelID;
 			}
 
             //Returned when any exception occurs.
-		    string errText = LableID;
+		    string errText = LabelID;
 			try
 			{
-				DataRow oRow = m_dtBaseLanguage.Rows.Find( LableID );
+				DataRow oRow = m_dtBaseLanguage.Rows.Find( LabelID );
 				if ( oRow != null )
 				{
 					return oRow[ XML_LABEL_STRING ].ToString();
 				}
 				// Thrown only so that a missing label passes through the exception policy; the
 				// caller still gets the LabelID back.
-				throw new Exception ( "Label string not found: " + LableID );
+				throw new Exception ( "Label string not found: " + LabelID );
 			}
 			catch ( Exception ex )
 			{
