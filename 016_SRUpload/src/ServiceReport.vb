@@ -530,7 +530,7 @@ Public Class ServiceReport
             Dim newRoot As XmlElement
             Dim newNode As XmlNode
             Dim newGrandChildNode As XmlNode
-            Dim newspaper As System.Reflection.Assembly
+            Dim oAssembly As System.Reflection.Assembly
             Dim xmlstrm As Stream
             Dim GrandChildNode As XmlNode
             Dim ChildNode As XmlNode
@@ -539,10 +539,10 @@ Public Class ServiceReport
             Dim bAtleastOnceFound As Boolean
 
             'Init objects
-            newspaper = System.Reflection.Assembly.GetExecutingAssembly()
+            oAssembly = System.Reflection.Assembly.GetExecutingAssembly()
             ' The template is an embedded resource. If the name does not match, no stream is
             ' returned and Load throws, so SaveFile returns False.
-            xmlstrm = newspaper.GetManifestResourceStream("SRUpload.ServiceReport.xml")
+            xmlstrm = oAssembly.GetManifestResourceStream("SRUpload.ServiceReport.xml")
             newDoc = New XmlDocument()
             newDoc.Load(xmlstrm)
             newRoot = newDoc.DocumentElement()

@@ -133,7 +133,7 @@ Public Class UploadOptions
     'DBS Labor Upload Setting
     Private m_LaborSetting As DBSLaborUpload
     'DBS Micellaneous Upload Setting
-    Private m_MicellaneousUpload As DBSMiscUpload
+    Private m_MiscellaneousUpload As DBSMiscUpload
     'DBS Milegae Upload Setting
     Private m_MileageUpload As DBSMileageUpload
     'Error log object
@@ -261,10 +261,10 @@ Public Class UploadOptions
 
     Public Property MiscellaneousUpload() As DBSMiscUpload
         Get
-            Return m_MicellaneousUpload
+            Return m_MiscellaneousUpload
         End Get
         Set(ByVal Value As DBSMiscUpload)
-            m_MicellaneousUpload = Value
+            m_MiscellaneousUpload = Value
         End Set
     End Property
 
@@ -483,7 +483,7 @@ Public Class UploadOptions
         m_NotesLocation = DBSNotesLocation.DBSNotesWorkOrder
         m_SMUSetting = DBSSMUUpload.DBSNoSMU
         m_LaborSetting = DBSLaborUpload.DBSNoLabor
-        m_MicellaneousUpload = DBSMiscUpload.DBSNoMisc
+        m_MiscellaneousUpload = DBSMiscUpload.DBSNoMisc
         m_MileageUpload = DBSMileageUpload.DBSNoMileage
         m_MoveServiceReport = False
         m_MoveServiceReportLocation = String.Empty
@@ -606,7 +606,7 @@ Public Class UploadOptions
             If (nodeValue.Length <> 0) Then Me.m_MileageUpload = CType(Convert.ToInt16(nodeValue), DBSMileageUpload)
             'Setting - Misc
             nodeValue = document.SelectSingleNode("//UPLOADMISC").InnerText.Trim
-            If (nodeValue.Length <> 0) Then Me.m_MicellaneousUpload = CType(Convert.ToInt16(nodeValue), DBSMiscUpload)
+            If (nodeValue.Length <> 0) Then Me.m_MiscellaneousUpload = CType(Convert.ToInt16(nodeValue), DBSMiscUpload)
             'Setting - SIMS
             nodeValue = document.SelectSingleNode("//UPLOADSIMS").InnerText.Trim
             If (nodeValue.Length <> 0) Then Me.m_SIMSSetting = CType(Convert.ToInt16(nodeValue), DBSSIMSUpload)
@@ -714,7 +714,7 @@ Public Class UploadOptions
             .WriteElementString("LABOR", CType(Me.m_LaborSetting, Integer).ToString)
             .WriteElementString("SMU", CType(Me.m_SMUSetting, Integer).ToString)
             .WriteElementString("UPLOADMILEAGE", CType(Me.m_MileageUpload, Integer).ToString)
-            .WriteElementString("UPLOADMISC", CType(Me.m_MicellaneousUpload, Integer).ToString)
+            .WriteElementString("UPLOADMISC", CType(Me.m_MiscellaneousUpload, Integer).ToString)
             .WriteElementString("UPLOADSIMS", CType(Me.m_SIMSSetting, Integer).ToString)
             .WriteElementString("NOTES", CType(Me.m_NotesSetting, Integer).ToString)
             .WriteElementString("NOTESAPPLY", CType(Me.m_NotesLocation, Integer).ToString)
