@@ -27,7 +27,7 @@ namespace BDTManager
         private Common.DataType.CGID m_BaseGID;
 
         // Reference Data
-        private CIndependentVarBlock m_InddependentVar;
+        private CIndependentVarBlock m_IndependentVar;
         
         #endregion Private Data
 
@@ -38,17 +38,17 @@ namespace BDTManager
             this.InitializeComponent();
             // Placeholder fixed-width block with no data points, so the controls show a consistent
             // state before a caller supplies a real block.
-            m_InddependentVar = new CIndependentVarBlock(1, 0, new System.Collections.Generic.List<byte>(), DimensionType.FixedWidth, 0);
+            m_IndependentVar = new CIndependentVarBlock(1, 0, new System.Collections.Generic.List<byte>(), DimensionType.FixedWidth, 0);
 
             this.m_BlockID = new Common.CByteTextBox(this.txtHeaderID, true, 2);
             this.m_IndependentID = new Common.CByteTextBox(this.txtIndID, true, 1);
             this.m_BucketCount = new Common.CByteTextBox(this.txtBucketCount, true, 1);
-            this.m_DimType = new Common.ByteComboBox(this.cmbDimtype, m_InddependentVar.Type, 1);
-            this.m_OverUnderFlow = new Common.ByteComboBox(this.cmbOverUnder, m_InddependentVar.OverUnder, 1);
+            this.m_DimType = new Common.ByteComboBox(this.cmbDimtype, m_IndependentVar.Type, 1);
+            this.m_OverUnderFlow = new Common.ByteComboBox(this.cmbOverUnder, m_IndependentVar.OverUnder, 1);
             this.m_BaseGID = new Common.DataType.CGID(0, new List<byte>(), Manager<IPluginDatabaseInterfaceV1, CBDTPluginManager>.ManagedObject);
             // Loads the placeholder through the same path a caller uses, so both start from
             // identical control state.
-            SetIndependentBlock(m_InddependentVar);
+            SetIndependentBlock(m_IndependentVar);
         }
         #endregion Constructor
 
@@ -75,7 +75,7 @@ namespace BDTManager
 
         public CIndependentVarBlock IndependentVar
         {
-            get { return m_InddependentVar; }
+            get { return m_IndependentVar; }
             set { SetIndependentBlock(value); }
         }       
 
@@ -87,27 +87,27 @@ namespace BDTManager
         /// </summary>
         public void SetIndependentBlock(CIndependentVarBlock IndepBlock)
         {
-            m_InddependentVar = IndepBlock;
+            m_IndependentVar = IndepBlock;
 
-            m_BlockID.SetValue(m_InddependentVar.BlockID);
-            m_IndependentID.SetValue(m_InddependentVar.DimensionID);
-            m_DimType.SetValue(m_InddependentVar.Type);
-            m_BucketCount.SetValue(m_InddependentVar.BucketCount);
-            this.m_OverUnderFlow.SetValue(m_InddependentVar.OverUnder);
+            m_BlockID.SetValue(m_IndependentVar.BlockID);
+            m_IndependentID.SetValue(m_IndependentVar.DimensionID);
+            m_DimType.SetValue(m_IndependentVar.Type);
+            m_BucketCount.SetValue(m_IndependentVar.BucketCount);
+            this.m_OverUnderFlow.SetValue(m_IndependentVar.OverUnder);
             // NumericUpDown throws ArgumentOutOfRangeException for values outside its range, which
             // the designer sets to 0 through 10,000,000 for both fields; the minimum field's lower
             // bound is lowered to take a negative minimum.
-            decimal MinimumValue = Convert.ToDecimal(m_InddependentVar.MinimumValue);
+            decimal MinimumValue = Convert.ToDecimal(m_IndependentVar.MinimumValue);
             this.nmcMinimum.Minimum = Math.Min(this.nmcMinimum.Minimum, MinimumValue);
             this.nmcMinimum.Value = MinimumValue;
-            this.nmcWidth.Value = Convert.ToDecimal(m_InddependentVar.BucketWidth);
+            this.nmcWidth.Value = Convert.ToDecimal(m_IndependentVar.BucketWidth);
             lstValues.Items.Clear();
-            for(int i = 0; i < m_InddependentVar.DataPoints.Count;i++)
+            for(int i = 0; i < m_IndependentVar.DataPoints.Count;i++)
             {
-                this.lstValues.Items.Add(m_InddependentVar.DataPoints[i]);
+                this.lstValues.Items.Add(m_IndependentVar.DataPoints[i]);
             }
 
-            this.m_BaseGID = new Common.DataType.CGID(m_InddependentVar.BaseGID);
+            this.m_BaseGID = new Common.DataType.CGID(m_IndependentVar.BaseGID);
         }
 
         #region Events
@@ -183,7 +183,7 @@ namespace BDTManager
         private void btnGID_Click(object sender, EventArgs e)
         {
             frmGIDForm GIDForm = new frmGIDForm();
-            GIDForm.BaseGID = this.m_InddependentVar.BaseGID;
+            GIDForm.BaseGID = this.m_IndependentVar.BaseGID;
             if (GIDForm.ShowDialog() == System.Windows.Forms.DialogResult.OK)
             {
                 this.m_BaseGID = new Common.DataType.CGID(GIDForm.BaseGID);
@@ -211,24 +211,24 @@ namespace BDTManager
                     {
                         // Fixed-width axes ignore the list and keep only minimum, width and the
                         // typed bucket count.
-                        this.m_InddependentVar = new CIndependentVarBlock(CConversions.ListToByte(this.m_IndependentID.ByteData), this.m_BaseGID.GIDID, ((Common.DataType.CGIDEncoding)this.m_BaseGID).Encoding, (DimensionType)this.cmbDimtype.SelectedItem, CConversions.ListToByte(this.m_BucketCount.ByteData));
-                        this.m_InddependentVar.OverUnder = (OverUnderFlow)this.cmbOverUnder.SelectedItem;
-                        this.m_InddependentVar.MinimumValue = Convert.ToDouble(this.nmcMinimum.Value);
-                        this.m_InddependentVar.BucketWidth = Convert.ToDouble(this.nmcWidth.Value);
+                        this.m_IndependentVar = new CIndependentVarBlock(CConversions.ListToByte(this.m_IndependentID.ByteData), this.m_BaseGID.GIDID, ((Common.DataType.CGIDEncoding)this.m_BaseGID).Encoding, (DimensionType)this.cmbDimtype.SelectedItem, CConversions.ListToByte(this.m_BucketCount.ByteData));
+                        this.m_IndependentVar.OverUnder = (OverUnderFlow)this.cmbOverUnder.SelectedItem;
+                        this.m_IndependentVar.MinimumValue = Convert.ToDouble(this.nmcMinimum.Value);
+                        this.m_IndependentVar.BucketWidth = Convert.ToDouble(this.nmcWidth.Value);
                     }
                     break;
                 case DimensionType.VariableWidth:
                     {
-                        this.m_InddependentVar = new CIndependentVarBlock(CConversions.ListToByte(this.m_IndependentID.ByteData), this.m_BaseGID.GIDID, ((Common.DataType.CGIDEncoding)this.m_BaseGID).Encoding, (DimensionType)this.cmbDimtype.SelectedItem, CConversions.ListToByte(this.m_BucketCount.ByteData));
-                        this.m_InddependentVar.OverUnder = (OverUnderFlow)this.cmbOverUnder.SelectedItem;
-                        this.m_InddependentVar.SetDecodedData(DataPoints);
+                        this.m_IndependentVar = new CIndependentVarBlock(CConversions.ListToByte(this.m_IndependentID.ByteData), this.m_BaseGID.GIDID, ((Common.DataType.CGIDEncoding)this.m_BaseGID).Encoding, (DimensionType)this.cmbDimtype.SelectedItem, CConversions.ListToByte(this.m_BucketCount.ByteData));
+                        this.m_IndependentVar.OverUnder = (OverUnderFlow)this.cmbOverUnder.SelectedItem;
+                        this.m_IndependentVar.SetDecodedData(DataPoints);
                     }
                     break;
                 // This type has no under/overflow setting, matching the hidden combo box for it in
                 // cmbDimtype_SelectedIndexChanged.
                 case DimensionType.VariablePoint:
-                    this.m_InddependentVar = new CIndependentVarBlock(CConversions.ListToByte(this.m_IndependentID.ByteData), this.m_BaseGID.GIDID, ((Common.DataType.CGIDEncoding)this.m_BaseGID).Encoding, (DimensionType)this.cmbDimtype.SelectedItem, CConversions.ListToByte(this.m_BucketCount.ByteData));
-                    this.m_InddependentVar.SetDecodedData(DataPoints);
+                    this.m_IndependentVar = new CIndependentVarBlock(CConversions.ListToByte(this.m_IndependentID.ByteData), this.m_BaseGID.GIDID, ((Common.DataType.CGIDEncoding)this.m_BaseGID).Encoding, (DimensionType)this.cmbDimtype.SelectedItem, CConversions.ListToByte(this.m_BucketCount.ByteData));
+                    this.m_IndependentVar.SetDecodedData(DataPoints);
                     break;
                 // Any other type leaves the current block untouched.
                 default:
