@@ -2054,18 +2054,18 @@ namespace UnversionedData.BDT
 			public override bool ParseBDTDatalinkFile(List<byte> BDTFile, ref int CurIndex)
 			{
 				CBDTNode Child = m_ChildNode;
-				bool SuccessfullParse = true;
+				bool SuccessfulParse = true;
 
-				SuccessfullParse = PerformTest();
+				SuccessfulParse = PerformTest();
 
-				if ( SuccessfullParse )
+				if ( SuccessfulParse )
 				{
 					if ( Child != null )
 					{
-						SuccessfullParse = Child.ParseBDTDatalinkFileFromFirstNode( BDTFile, ref CurIndex );
+						SuccessfulParse = Child.ParseBDTDatalinkFileFromFirstNode( BDTFile, ref CurIndex );
 					}
 
-					if ( SuccessfullParse )
+					if ( SuccessfulParse )
 					{
 						// Once a branch has matched, the ElseIf and Else siblings that follow are
 						// unlinked from the chain, so they are neither parsed nor written for this
@@ -2089,10 +2089,10 @@ namespace UnversionedData.BDT
 					// A branch whose test fails drops its children and still reports success, so
 					// the next ElseIf or Else is tried as the following sibling.
 					m_ChildNode = null;
-					SuccessfullParse = true;
+					SuccessfulParse = true;
 				}
 
-				return SuccessfullParse;
+				return SuccessfulParse;
 			}
 
 
