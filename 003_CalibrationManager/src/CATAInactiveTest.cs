@@ -38,7 +38,7 @@ namespace CalibrationManager
         protected CState ProcessInitializeCalibration(CQuickProgramMessageData MessageData)
         {
             CState ReturnValue = this;
-            IByteDataV1 CalibrationIdentifer = (IByteDataV1)MessageData.PIDData["CalibrationIdentifier"];
+            IByteDataV1 CalibrationIdentifier = MessageData.PIDData["CalibrationIdentifier"];
             CActiveCalibration Test;
             // 0xFE96 starts a calibration; every other PID bound here, which is 0xFEA8, starts a
             // diagnostic.
@@ -46,7 +46,7 @@ namespace CalibrationManager
 
             
 
-            if (TryGetTest(Type, CalibrationIdentifer.GetWORD(0), DATALINK.ATA, MessageData.Message, out Test) == true)
+            if (TryGetTest(Type, CalibrationIdentifier.GetWORD(0), DATALINK.ATA, MessageData.Message, out Test) == true)
             {
                 // The new state sends its own first response from Start, so nothing is sent here.
                 Manager.StartNewState(Test);
@@ -55,7 +55,7 @@ namespace CalibrationManager
             {
                 // With no matching feature the reply is still sent, with handshake 0 and no
                 // errors, so the requester gets an answer.
-                BuildResponseMessage(MessageData.PIDData, CalibrationIdentifer.GetWORD(0), 0x00);
+                BuildResponseMessage(MessageData.PIDData, CalibrationIdentifier.GetWORD(0), 0x00);
                 MessageData.Message.PID = GetResponsePID(MessageData.Message.PID);
                 Manager<IPluginHostV1, CalibrationPluginManager>.ManagedObject.Response(MessageData.Message);
             }

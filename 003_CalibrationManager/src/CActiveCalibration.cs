@@ -70,7 +70,7 @@ namespace CalibrationManager
             if (IsMessageForThisTest(MessageData.Message) == true)
             {
                 ResetKillTimer();
-                IByteDataV1 CalibrationIdentifier = MessageData.PIDData["CalibrationIdentifier"] as IByteDataV1;
+                IByteDataV1 CalibrationIdentifier = MessageData.PIDData["CalibrationIdentifier"];
                 IByteDataV1 HandshakeNumber = MessageData.PIDData["HandshakeNumber"] as IByteDataV1;
                 IByteDataV1 ControlBits = MessageData.PIDData["ControlBits"] as IByteDataV1;
                 // Status is set to Unsuccessful only while it is still NotCompleted; after a
@@ -134,7 +134,7 @@ namespace CalibrationManager
             if (IsMessageForThisTest(MessageData.Message) == true)
             {
                 ResetKillTimer();
-                IByteDataV1 CalibrationIdentifer = MessageData.PIDData["CalibrationIdentifier"] as IByteDataV1;
+                IByteDataV1 CalibrationIdentifier = MessageData.PIDData["CalibrationIdentifier"];
                 IByteDataV1 HandshakeNumber = MessageData.PIDData["HandshakeNumber"] as IByteDataV1;
 
                 if (m_Executing == false)
@@ -149,12 +149,12 @@ namespace CalibrationManager
                         IncrementTestStep();
                     }
 
-                    BuildResponseMessage(MessageData.PIDData, CalibrationIdentifer.GetWORD(0), HandshakeNumber.GetByte(0));
+                    BuildResponseMessage(MessageData.PIDData, CalibrationIdentifier.GetWORD(0), HandshakeNumber.GetByte(0));
                 }
                 else
                 {
                     m_Idle = false;
-                    BuildResponseMessage(MessageData.PIDData, CalibrationIdentifer.GetWORD(0), HandshakeNumber.GetByte(0));
+                    BuildResponseMessage(MessageData.PIDData, CalibrationIdentifier.GetWORD(0), HandshakeNumber.GetByte(0));
                     m_Idle = PreviousIdleState;
                 }
 
@@ -264,9 +264,9 @@ namespace CalibrationManager
             if (IsMessageForThisTest(MessageData.Message) == true)
             {
                 ResetKillTimer();
-                IByteDataV1 CalibrationIdentifer = MessageData.PIDData["CalibrationIdentifier"] as IByteDataV1;
+                IByteDataV1 CalibrationIdentifier = MessageData.PIDData["CalibrationIdentifier"];
                 IByteDataV1 HandshakeNumber = MessageData.PIDData["HandshakeNumber"] as IByteDataV1;
-                BuildResponseMessage(MessageData.PIDData, CalibrationIdentifer.GetWORD(0), HandshakeNumber.GetByte(0), Errors);
+                BuildResponseMessage(MessageData.PIDData, CalibrationIdentifier.GetWORD(0), HandshakeNumber.GetByte(0), Errors);
 
                 MessageData.Message.PID = GetResponsePID(MessageData.Message.PID);
                 Manager<IPluginHostV1, CalibrationPluginManager>.ManagedObject.Response(MessageData.Message);
@@ -288,9 +288,9 @@ namespace CalibrationManager
             if (IsMessageForThisTest(MessageData) == true)
             {
                 ResetKillTimer();
-                IByteDataV1 CalibrationIdentifer = MessageData.PIDData.PIDData["CalibrationIdentifier"] as IByteDataV1;
+                IByteDataV1 CalibrationIdentifier = MessageData.PIDData.PIDData["CalibrationIdentifier"];
                 IByteDataV1 HandshakeNumber = MessageData.PIDData.PIDData["HandshakeNumber"] as IByteDataV1;
-                BuildResponseMessage(MessageData.PIDData.PIDData, CalibrationIdentifer.GetWORD(0), HandshakeNumber.GetByte(0), Errors);
+                BuildResponseMessage(MessageData.PIDData.PIDData, CalibrationIdentifier.GetWORD(0), HandshakeNumber.GetByte(0), Errors);
 
                 MessageData.PID = GetResponsePID(MessageData.PID);
                 Manager<IPluginHostV1, CalibrationPluginManager>.ManagedObject.Response(MessageData);
@@ -325,9 +325,9 @@ namespace CalibrationManager
             {
                 throw new ArgumentException("CActiveCalibration::IsMessageForThisTest - CalibrationIdentifier variable required in the message to use this function.");
             }
-            IByteDataV1 CalibrationIdentifer = (IByteDataV1)Message.PIDData.PIDData["CalibrationIdentifier"];
+            IByteDataV1 CalibrationIdentifier = Message.PIDData.PIDData["CalibrationIdentifier"];
 
-            if (CalibrationIdentifer.GetWORD(0) == m_CalDiagID)
+            if (CalibrationIdentifier.GetWORD(0) == m_CalDiagID)
             {
                 ReturnValue = true;
             }

@@ -110,7 +110,7 @@ namespace CalibrationManager
                 else if (EndOfData[0] == 1)
                 {
                     m_TestActive = true;
-                    m_PressureValue = 6000;
+                    m_PressureValue = m_MINPRESSURE;
                 }
                 UpdateValues();
             }
