@@ -16,7 +16,7 @@ namespace DiagnosticCodesManager
     /// </summary>
     public class ATAPublicDiagnostic : CState
     {
-        private const int m_REFRESH_INTERNAL = 1000;
+        private const int m_REFRESH_INTERVAL = 1000;
         private const int m_REFRESH_TIMERID = 1;
 
         private IDataLinkMessageV1 m_DLMessage;
@@ -46,7 +46,7 @@ namespace DiagnosticCodesManager
                 m_PIDData = m_DLMessage.GetPIDDataList()[0];
             }
 
-            base.SetupTimer(m_REFRESH_TIMERID, m_REFRESH_INTERNAL);
+            base.SetupTimer(m_REFRESH_TIMERID, m_REFRESH_INTERVAL);
 
             if (m_PIDData != null)
             {
