@@ -64,9 +64,9 @@ namespace FlashManager
             byte Byte = 65;
 
             int length = 0;
-            // 64163 and 64162 are 0xFAA3 and 0xFAA2, so those two get fixed lengths of 10 and 12
+            // The programmer serial and the internal part number get fixed lengths of 10 and 12
             // without an attribute lookup.
-            ushort[] ExpectedID = { (ushort)64163, (ushort)64273, (ushort)64162, (ushort)64336 };
+            ushort[] ExpectedID = { PIDDefinitions.ATA_PID_ECM_PROGRAMMER_SERIAL, PIDDefinitions.ATA_PID_FILE_PART_NUMBER, PIDDefinitions.ATA_PID_INTERNAL_PART_NUMBER, PIDDefinitions.ATA_PID_ECM_SERIAL_NUMBER };
             byte[] NACKValue = { 0x0E, 0x0E, 0x0F, 0x08 };
 
             for (int I = 0; I < ExpectedID.Length; I++)
@@ -78,15 +78,15 @@ namespace FlashManager
                     if (CurrentPID.DefaultData == true &&
                         CurrentPID.DefaultData == true)
                     {
-                        if (ExpectedID[I] == 0xFAA3 ||
-                            ExpectedID[I] == 0xFAA2 ||
+                        if (ExpectedID[I] == PIDDefinitions.ATA_PID_ECM_PROGRAMMER_SERIAL ||
+                            ExpectedID[I] == PIDDefinitions.ATA_PID_INTERNAL_PART_NUMBER ||
                             Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDAttributes(DATALINK.ATA, ExpectedID[I], out Attributes))
                         {
-                            if(ExpectedID[I] == 0xFAA3)
+                            if(ExpectedID[I] == PIDDefinitions.ATA_PID_ECM_PROGRAMMER_SERIAL)
                             {
                                 length = 10;
                             }
-                            else if(ExpectedID[I] == 0xFAA2)
+                            else if(ExpectedID[I] == PIDDefinitions.ATA_PID_INTERNAL_PART_NUMBER)
                             {
                                 length = 0x0C;
                             }
@@ -108,7 +108,7 @@ namespace FlashManager
                     // identifier's reply, because the clear below is skipped for it.
                     ToFillOut.AddRange(CurrentPID.GetAllData());
 
-                    if (ExpectedID[I] != 0xFAA3)
+                    if (ExpectedID[I] != PIDDefinitions.ATA_PID_ECM_PROGRAMMER_SERIAL)
                     {
                         // Each reply uses the status byte at the same index in NACKValue, and the
                         // shared buffer is cleared afterwards so replies do not add up.
@@ -198,8 +198,8 @@ namespace FlashManager
             IByteDataV1 SerialNumber = PIDData["ServiceToolSN"];
             IByteDataV1 FilePartNo = PIDData["FilePartNo"];
 
-            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.ATA, (ulong)64163, SerialNumber, false);
-            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.ATA, (ulong)64273, FilePartNo, false);
+            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.ATA, PIDDefinitions.ATA_PID_ECM_PROGRAMMER_SERIAL, SerialNumber, false);
+            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.ATA, PIDDefinitions.ATA_PID_FILE_PART_NUMBER, FilePartNo, false);
 
             RespondWithOK(MessageToProcess, PIDData);
 
@@ -212,7 +212,7 @@ namespace FlashManager
         {
             IByteDataV1 InternalFileID = PIDData["InternalFileID"];
 
-            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.ATA, (ulong)64162, InternalFileID, false);
+            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.ATA, PIDDefinitions.ATA_PID_INTERNAL_PART_NUMBER, InternalFileID, false);
 
             RespondWithOK(MessageToProcess, PIDData);
 
@@ -240,7 +240,7 @@ namespace FlashManager
             FlashSide.Clear();
 
             IByteDataV1 FileIDCode;
-            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.ATA, (ulong)64162, out FileIDCode);
+            Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.ATA, PIDDefinitions.ATA_PID_INTERNAL_PART_NUMBER, out FileIDCode);
 
             // The two flash side bytes are bytes 5 and 6 of the stored internal file ID. A shorter
             // ID gives an empty FlashSide.

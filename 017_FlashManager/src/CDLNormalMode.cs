@@ -27,7 +27,7 @@ namespace FlashManager
             LoadQuickProgramStates();
         }
 
-        [PIDDataQuickProgram(new ulong[] { 63501 }, 
+        [PIDDataQuickProgram(new ulong[] { PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE }, 
                              "COPY(ByteCount, 1) {0:X2} COPY(SerialNumber)", new object[] { (byte)0x11 } )]
         public CState EnterFlashMode(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         { 
@@ -35,7 +35,7 @@ namespace FlashManager
             IByteDataV1 Data = PIDData["SerialNumber"];
             CState Return = this;
 
-            if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.CDL, (ulong)63505, out CurrentPID))
+            if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.CDL, PIDDefinitions.CDL_PID_ECM_SERIAL_NUMBER, out CurrentPID))
             {
                 // A flash session starts only when the sent serial number matches the stored PID
                 // 63505.
@@ -111,7 +111,7 @@ namespace FlashManager
             NewMessage.SourceAddress = 0x00;
             // The destination comes from the bits above bit 40 of the device ID, cut to one byte.
             NewMessage.DestinationAddress = (byte)(Manager<ISettingsV1, CFlashPluginManager>.ManagedObject.DeviceID >> 40);
-            NewMessage.PID = 0xF42F;
+            NewMessage.PID = PIDDefinitions.CDL_PID_FLASH_SLEEP_MODE;
             NewMessage.PIDData.Add((byte)0x02);
             NewMessage.PIDData.Add((byte)0x05);
 
@@ -120,7 +120,7 @@ namespace FlashManager
             Manager<IPluginHostV1, CFlashPluginManager>.ManagedObject.Response(NewMessage);
         }
 
-        [PIDDataQuickProgram(new ulong[] { 63501 }, 
+        [PIDDataQuickProgram(new ulong[] { PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE }, 
                              "COPY(ByteCount, 1) {0:X2}", new object[] { (byte)0x01 })]
         CState RespondWithOK(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         {
@@ -128,9 +128,9 @@ namespace FlashManager
 
             // When called from another handler with a different PID, the reply is moved to PID
             // 63501 and writes go to that message's own data.
-            if (MessageToProcess.PID != (ulong)63501)
+            if (MessageToProcess.PID != PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE)
             {
-                MessageToProcess.PID = (ulong)63501;
+                MessageToProcess.PID = PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE;
                 PIDData = MessageToProcess.PIDData.PIDData;
             }
             PIDData.Add((byte)0x00);
@@ -141,7 +141,7 @@ namespace FlashManager
             return this;
         }
 
-        [PIDDataQuickProgram(new ulong[] { 63501 }, 
+        [PIDDataQuickProgram(new ulong[] { PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE }, 
                              "COPY(ByteCount, 1) {0:X2}", new object[] { (byte)0x11 })]
         CState SetFlashMode(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         {
@@ -152,7 +152,7 @@ namespace FlashManager
             return this;
         }
 
-        [PIDDataQuickProgram(new ulong[] { 63501 }, 
+        [PIDDataQuickProgram(new ulong[] { PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE }, 
                              "COPY(ByteCount, 1) {0:X2}", new object[] { (byte)0x0E })]
         CState ExchangeCurrentSoftInfo(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         { 
@@ -160,8 +160,8 @@ namespace FlashManager
             IPIDAttributeV1 Attributes;
             byte Byte = 65;
 
-            ushort[] ExpectedID = { (ushort)63505, (ushort)63508, 
-                                        (ushort)63502, (ushort)63503 };
+            ushort[] ExpectedID = { PIDDefinitions.CDL_PID_ECM_SERIAL_NUMBER, PIDDefinitions.CDL_PID_ECM_SOFTWARE_PART, 
+                                        PIDDefinitions.CDL_PID_ECM_SOFTWARE_FILEID, PIDDefinitions.CDL_PID_ECM_PROGRAMMER_SERIAL };
 
             for (int I = 0; I < ExpectedID.Length; I++)
             {
@@ -191,14 +191,14 @@ namespace FlashManager
             return this;
         }
 
-        [PIDDataQuickProgram(new ulong[] { 63501 }, 
+        [PIDDataQuickProgram(new ulong[] { PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE }, 
                              "COPY(ByteCount, 1) {0:X2} COPY(FileIDCode)", new object[] { (byte)0x09 })]
         CState SetFileIdentificationCode(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         {
             IByteDataV1 FileIDCode = PIDData["FileIDCode"];
 
             IPIDBaseV1 CurrentPID;
-            if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.CDL, (ulong)63502, out CurrentPID))
+            if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.CDL, PIDDefinitions.CDL_PID_ECM_SOFTWARE_FILEID, out CurrentPID))
             {
                 CurrentPID.UpdateData(FileIDCode.GetAllData(), false);
                 Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.SetPIDValue(DATALINK.CDL, CurrentPID.PID, CurrentPID, false); 
@@ -209,7 +209,7 @@ namespace FlashManager
             return this;
         }
 
-        [PIDDataQuickProgram(new ulong[] { 63501 }, 
+        [PIDDataQuickProgram(new ulong[] { PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE }, 
                              "COPY(ByteCount, 1) {0:X2}", new object[] { (byte)0x02 })]
         CState HighOrderAddress(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         {
@@ -221,15 +221,15 @@ namespace FlashManager
             return this;
         }
 
-        [PIDDataQuickProgram(new ulong[] { 63501 }, 
+        [PIDDataQuickProgram(new ulong[] { PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE }, 
                              "COPY(ByteCount, 1) {0:X2}", new object[] { (byte)0x06 })]
         CState EndOfBlock(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         { 
             // The reply has to go out under PID 63501 even when this is called from DataDownload
             // on PID 0x85.
-            if(MessageToProcess.PID != (ulong)63501)
+            if(MessageToProcess.PID != PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE)
             {
-                MessageToProcess.PID = (ulong)63501;
+                MessageToProcess.PID = PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE;
                 PIDData = MessageToProcess.PIDData.PIDData;
             }
 
@@ -244,7 +244,7 @@ namespace FlashManager
             return this;
         }
 
-        [PIDDataQuickProgram(new ulong[] { 63501 }, 
+        [PIDDataQuickProgram(new ulong[] { PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE }, 
                              "COPY(ByteCount, 1) {0:X2} COPY(BlockNumber, 1) COPY(CheckSum)", new object[] { (byte)0x0C })]
         CState ExchangeChecksum(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         { 
@@ -261,7 +261,7 @@ namespace FlashManager
             return this;
         }
 
-        [PIDDataQuickProgram(new ulong[] { 63501 }, 
+        [PIDDataQuickProgram(new ulong[] { PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE }, 
                              "COPY(ByteCount, 1) LIST({0:X2}, {1:X2})", new object[] { (byte)0x14, (byte)0x0F })]
         CState EndFlash(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         { 
@@ -270,7 +270,7 @@ namespace FlashManager
             return Manager.EndState(StateID);
         }
 
-        [PIDDataQuickProgram(new ulong[] { 63501 }, 
+        [PIDDataQuickProgram(new ulong[] { PIDDefinitions.CDL_PID_FLASH_COMMAND_RESPONSE }, 
                              "COPY(ByteCount, 1) {0:X2} COPY(Location)", new object[] { (byte)0x13 })]
         CState LocationRequest(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         { 
@@ -285,10 +285,10 @@ namespace FlashManager
             // 0xFF comes before the serial number in the location reply.
             Location.Add((byte)0xFF);
 
-            if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.CDL, 63505, out SerialNumber))
+            if (Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDValue(DATALINK.CDL, PIDDefinitions.CDL_PID_ECM_SERIAL_NUMBER, out SerialNumber))
             {
                 if (SerialNumber.DefaultData == true &&
-                    Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDAttributes(DATALINK.CDL, 63505, out Attribute))
+                    Manager<IPluginDatabaseInterfaceV1, CFlashPluginManager>.ManagedObject.GetPIDAttributes(DATALINK.CDL, PIDDefinitions.CDL_PID_ECM_SERIAL_NUMBER, out Attribute))
                 {
 
                     SerialNumber.ClearData();
@@ -307,23 +307,23 @@ namespace FlashManager
             return this;
         }
 
-        [PIDDataQuickProgram(new ulong[] { 63508, 63503 }, 
+        [PIDDataQuickProgram(new ulong[] { PIDDefinitions.CDL_PID_ECM_SOFTWARE_PART, PIDDefinitions.CDL_PID_ECM_PROGRAMMER_SERIAL }, 
                              "COPY(ByteCount, 1) COPY(Data)", new object[] { })]
         CState SetNewID(IDataLinkMessageV1 MessageToProcess, IByteDataV1 PIDData)
         { 
             ulong CurrentPID = MessageToProcess.PID;
             // The payload may hold both IDs: 63508 data, then the WORD 63503 followed by its data.
             // The split happens at that WORD.
-            ulong NextPID = 63508;
+            ulong NextPID = PIDDefinitions.CDL_PID_ECM_SOFTWARE_PART;
             IByteDataV1 ByteCount = PIDData["ByteCount"];
             ByteCount.Clear();
             IByteDataV1 Data;
             PIDData.Copy(out Data);
             Data.Clear();
 
-            if(CurrentPID == 63508)
+            if(CurrentPID == PIDDefinitions.CDL_PID_ECM_SOFTWARE_PART)
             {
-                NextPID = 63503;
+                NextPID = PIDDefinitions.CDL_PID_ECM_PROGRAMMER_SERIAL;
             }
 
             for (int I = 0; I < PIDData.Count; I++)
