@@ -161,12 +161,12 @@ namespace ReadWriteManager
         /// </summary>
         public override bool CanProcessMessage(IDataLinkMessageV1 MessageToProcess)
         {
-            bool ccanProcess = false;
+            bool canProcess = false;
             if (!MessageToProcess.IsProprietary)
             {
-                ccanProcess = true;
+                canProcess = true;
             }
-            return ccanProcess;
+            return canProcess;
         }
 
         /// <summary>
