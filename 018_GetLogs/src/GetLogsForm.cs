@@ -190,13 +190,13 @@ namespace GetLogs
                     }
                 }
 
-                //TA (transfer assist)
+                //TA (Technical Analysis)
                 if (checkBoxTA.Checked)
                 {
                     AddDirectory(zip, commonAppData + "\\Bellatec\\TA\\log");
                 }
 
-                //CBT (batch tool)
+                //CBT (Component Based Troubleshooting)
                 if (checkBoxCBT.Checked)
                 {
                     AddDirectory(zip, commonAppData + "\\Bellatec\\CBT\\Log");

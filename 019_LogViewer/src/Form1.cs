@@ -26,7 +26,7 @@ namespace LogViewer
             string strTALogsPath = strCatRootPath + @"TA\log";
             string strSTWLaunchpadLogsPath = strCatRootPath + @"STW\STWLaunchpadLog";
             string strDBSUploadLogsPath = strCatRootPath + @"SIMS DBS Upload Utility\Logs";
-            string strServiceToolboxLogsPath = strCatRootPath + @"CBT\Log";
+            string strCBTLogsPath = strCatRootPath + @"CBT\Log";
             string strInstallerLogsPath = strCatRootPath + @"\Installer";
 
             ArrayList arrLogSets = new ArrayList();
@@ -39,7 +39,7 @@ namespace LogViewer
             arrLogSets.Add(new LogSet("STW Launchpad", strSTWLaunchpadLogsPath, "*.*"));
             arrLogSets.Add(new LogSet("Upload Utility", strDBSUploadLogsPath, "*.*"));
             arrLogSets.Add(new LogSet("SR Integrator", strServiceReportLogsPath, "integratorapp*.*"));
-            arrLogSets.Add(new LogSet("CBT DVD/Network", strServiceToolboxLogsPath, "*.*"));
+            arrLogSets.Add(new LogSet("CBT DVD/Network", strCBTLogsPath, "*.*"));
 
             arrLogSets.Add(new LogSet("Master Installer", strInstallerLogsPath, "Installer.log"));
             arrLogSets.Add(new LogSet("Data Tech Installer", strInstallerLogsPath, "Cat Data Technician*.log"));

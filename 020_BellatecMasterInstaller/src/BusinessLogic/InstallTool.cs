@@ -463,7 +463,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic
             }
 
 
-            // Troubleshooting Advisor
+            // Technical Analysis
             app = new TAInstaller();
 
             if (app.Init() == 0)
@@ -479,7 +479,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic
                 apps.Add(app);
             }
             
-            // Upload Industrial
+            // DBS Upload Utility
             app = new UploadInstaller();
 
             if (app.Init() == 0)
