@@ -1056,21 +1056,21 @@ namespace TechnicalAnalysis
 
 		private void txtObservation_Validating(object sender, System.ComponentModel.CancelEventArgs e)
 		{
-			decimal strCopmareFinal1;
+			decimal decRounded;
 
 			try
 			{
 				// Rounds to two places, so 3.456 becomes 3.46. Text that does not parse, including
 				// several dots, is logged and reset to zero.
-				strCopmareFinal1 = System.Math.Round(Convert.ToDecimal(this.txtObservation.Text),2);
+				decRounded = System.Math.Round(Convert.ToDecimal(this.txtObservation.Text),2);
 
-				this.txtObservation.Text = strCopmareFinal1.ToString();
+				this.txtObservation.Text = decRounded.ToString();
 			}
 			catch(Exception ex)
 			{
 				ExceptionWriter.WriteToLog(2002,Constants.EM_Error_3006_SystemTest_TestEdit_Load,String.Empty,ex.Message);
-				strCopmareFinal1 = Convert.ToDecimal(Constants.ZEROSTRING);
-				this.txtObservation.Text = strCopmareFinal1.ToString();
+				decRounded = Convert.ToDecimal(Constants.ZEROSTRING);
+				this.txtObservation.Text = decRounded.ToString();
 				
 			}
 			
@@ -1078,19 +1078,19 @@ namespace TechnicalAnalysis
 
 		private void txtSpecification_Validating(object sender, System.ComponentModel.CancelEventArgs e)
 		{
-			decimal strCopmareFinal1;
+			decimal decRounded;
 
 			try
 			{
-				strCopmareFinal1 = System.Math.Round(Convert.ToDecimal(this.txtSpecification.Text),2);
+				decRounded = System.Math.Round(Convert.ToDecimal(this.txtSpecification.Text),2);
 
-				this.txtSpecification.Text = strCopmareFinal1.ToString();
+				this.txtSpecification.Text = decRounded.ToString();
 			}
 			catch(Exception ex)
 			{
 				ExceptionWriter.WriteToLog(2002,Constants.EM_Error_3006_SystemTest_TestEdit_Load,String.Empty,ex.Message);
-				strCopmareFinal1 = Convert.ToDecimal(Constants.ZEROSTRING);
-				this.txtSpecification.Text = strCopmareFinal1.ToString();
+				decRounded = Convert.ToDecimal(Constants.ZEROSTRING);
+				this.txtSpecification.Text = decRounded.ToString();
 				
 			}
 						
@@ -1098,19 +1098,19 @@ namespace TechnicalAnalysis
 
 		private void txtPositiveTolerance_Validating(object sender, System.ComponentModel.CancelEventArgs e)
 		{
-			decimal strCopmareFinal1;
+			decimal decRounded;
 
 			try
 			{
-				strCopmareFinal1 = System.Math.Round(Convert.ToDecimal(this.txtPositiveTolerance.Text),2);
+				decRounded = System.Math.Round(Convert.ToDecimal(this.txtPositiveTolerance.Text),2);
 
-				this.txtPositiveTolerance.Text = strCopmareFinal1.ToString();
+				this.txtPositiveTolerance.Text = decRounded.ToString();
 			}
 			catch(Exception ex)
 			{
 				ExceptionWriter.WriteToLog(2002,Constants.EM_Error_3006_SystemTest_TestEdit_Load,String.Empty,ex.Message);
-				strCopmareFinal1 = Convert.ToDecimal(Constants.ZEROSTRING);
-				this.txtPositiveTolerance.Text = strCopmareFinal1.ToString();
+				decRounded = Convert.ToDecimal(Constants.ZEROSTRING);
+				this.txtPositiveTolerance.Text = decRounded.ToString();
 				
 			}
 			
@@ -1118,19 +1118,19 @@ namespace TechnicalAnalysis
 
 		private void txtNegativeTolerance_Validating(object sender, System.ComponentModel.CancelEventArgs e)
 		{
-			decimal strCopmareFinal1;
+			decimal decRounded;
 
 			try
 			{
-				strCopmareFinal1 = System.Math.Round(Convert.ToDecimal(this.txtNegativeTolerance.Text),2);
+				decRounded = System.Math.Round(Convert.ToDecimal(this.txtNegativeTolerance.Text),2);
 
-				this.txtNegativeTolerance.Text = strCopmareFinal1.ToString();
+				this.txtNegativeTolerance.Text = decRounded.ToString();
 			}
 			catch(Exception ex)
 			{
 				ExceptionWriter.WriteToLog(2002,Constants.EM_Error_3006_SystemTest_TestEdit_Load,String.Empty,ex.Message);
-				strCopmareFinal1 = Convert.ToDecimal(Constants.ZEROSTRING);
-				this.txtNegativeTolerance.Text = strCopmareFinal1.ToString();
+				decRounded = Convert.ToDecimal(Constants.ZEROSTRING);
+				this.txtNegativeTolerance.Text = decRounded.ToString();
 				
 			}
 			

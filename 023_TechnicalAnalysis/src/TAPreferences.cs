@@ -105,9 +105,9 @@ namespace TechnicalAnalysis
 			// read without a null check.
 			if (cboLanguagePreference.SelectedItem.ToString() != dsRegistryXML.Tables[1].Rows[0][0].ToString())
 			{
-				TALanguage objlangugage = new TALanguage();
+				TALanguage objLanguage = new TALanguage();
 
-				objlangugage.ShowMessage("TA:TA-027"); //Your change will take effect the next time you start the application.
+				objLanguage.ShowMessage("TA:TA-027"); //Your change will take effect the next time you start the application.
 			}
 			if (cboLanguagePreference.SelectedItem.ToString() == "English" && dsRegistryXML.Tables[1].Rows[0][0].ToString() != "English")
 			{
