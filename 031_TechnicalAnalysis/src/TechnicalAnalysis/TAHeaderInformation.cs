@@ -916,7 +916,7 @@ namespace TechnicalAnalysis
                             int intColNo = 0;
                             foreach (DataRow drCol in drInspType)
                             {
-                                string strColName = (string)drCol[0].ToString();
+                                string strColName = drCol[0].ToString();
                                 // The converted name is both the element name and the column
                                 // looked up in the test row, so test rows must carry their columns
                                 // under the converted name. A name that is not a valid XML name
@@ -1297,7 +1297,7 @@ namespace TechnicalAnalysis
                             int intColNo = 0;
                             foreach (DataRow drCol in drInspType)
                             {
-                                string strColName = (string)drCol[0].ToString();
+                                string strColName = drCol[0].ToString();
                                 strColName = TACommon.XMLColumnName(strColName);
                                 XmlElement eCol = xmlDoc.CreateElement(strColName.ToString());
 
@@ -1520,7 +1520,7 @@ namespace TechnicalAnalysis
             // basis in frmSelectProdCatDlg, and the choice is then read from
             // TACommon.strTemplateProdCat. Inspections always use the serial number. Any other
             // choice, or "Family" with no product family selected, returns null.
-            string strTempFilemame = null;
+            string strTempFilename = null;
             string strDefaultFileName = null;
             frmSelectProdCatDlg dlgFileConfigOption;
             if (blnIsTemplate == true)
@@ -1540,7 +1540,7 @@ namespace TechnicalAnalysis
 
                     if (!IsProductFamilyEmpty())
                     {
-                        strTempFilemame = TANavigationInspection.cboProductTypes.SelectedItem.ToString() + "_" +
+                        strTempFilename = TANavigationInspection.cboProductTypes.SelectedItem.ToString() + "_" +
                             TAHeader.dtInspectionDate.ToString("MMddyyyy");
                     }
                    
@@ -1550,25 +1550,25 @@ namespace TechnicalAnalysis
                     // an empty model. A blank model falls back to the serial number.
                     if (TAHeader.strModel.ToString().Trim() != "")
                     {
-                        strTempFilemame = TAHeader.strModel + "_" + TAHeader.dtInspectionDate.ToString("MMddyyyy");
+                        strTempFilename = TAHeader.strModel + "_" + TAHeader.dtInspectionDate.ToString("MMddyyyy");
                     }
                     else
                     {
-                        strTempFilemame = TAHeader.strSerialNo + "_" + TAHeader.dtInspectionDate.ToString("MMddyyyy");
+                        strTempFilename = TAHeader.strSerialNo + "_" + TAHeader.dtInspectionDate.ToString("MMddyyyy");
                     }
                     break;
                 case "SerialNo":
                     // MMddyyyy gives, e.g., serial 1LW00123 on 6 August 2008 →
                     // "1LW00123_08062008". The date is TAHeader.dtInspectionDate, which the date
                     // picker keeps current.
-                    strTempFilemame = TAHeader.strSerialNo + "_" + TAHeader.dtInspectionDate.ToString("MMddyyyy");
+                    strTempFilename = TAHeader.strSerialNo + "_" + TAHeader.dtInspectionDate.ToString("MMddyyyy");
                     break;
                 default:
-                    strTempFilemame = null;
+                    strTempFilename = null;
                     break;
             }
 
-            return strTempFilemame;
+            return strTempFilename;
 
         }
         #endregion

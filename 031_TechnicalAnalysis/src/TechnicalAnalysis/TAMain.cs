@@ -386,7 +386,7 @@ namespace TechnicalAnalysis
                                         {
                                             string strSeperator = ":\t";
                                             char[] cSeperator = strSeperator.ToCharArray();
-                                            char cNodeSprerator = '\n';
+                                            char cNodeSeparator = '\n';
                                             XmlElement eleParts = xmlDoc.CreateElement(TACommon.strNodeParts);
                                             // Each line is split on either ':' or tab, not on the
                                             // two-character pair, and only the odd-index fields
@@ -394,7 +394,7 @@ namespace TechnicalAnalysis
                                             // gives fields 1, 3, 5 and 7, which are 123, 2, Filter
                                             // and x. A line with too few fields throws. The outer
                                             // catch then logs the error and the file is not saved.
-                                            string[] tempArray = strPara.Split(cNodeSprerator);
+                                            string[] tempArray = strPara.Split(cNodeSeparator);
                                             for (int n = 0; n < tempArray.Length; n++)
                                             {
                                                 String strTemp;
