@@ -26,7 +26,7 @@ namespace Common
 
       // Length of zero or less forces the text box to be read-only regardless of the ReadOnly
       // argument.
-      this.SetContolProperties();
+      this.SetControlProperties();
       this.SetEventHandlers(true);
     }
 
@@ -38,7 +38,7 @@ namespace Common
       m_ReadOnly = ReadOnly;
       m_Length = Length;
 
-      this.SetContolProperties();
+      this.SetControlProperties();
       this.SetEventHandlers(true);
     }
 
@@ -48,7 +48,7 @@ namespace Common
       set
       {
         m_ReadOnly = value;
-        this.SetContolProperties();
+        this.SetControlProperties();
       }
     }
 
@@ -58,7 +58,7 @@ namespace Common
       set
       {
         m_Length = value;
-        this.SetContolProperties();
+        this.SetControlProperties();
       }
     }
 
@@ -126,7 +126,7 @@ namespace Common
       this.SizeToLength();
       this.SendChangeEvent();
     }
-    protected void SetContolProperties()
+    protected void SetControlProperties()
     {
       m_BDTTextBox.ReadOnly = m_ReadOnly;
       if (m_Length <= 0)
@@ -201,7 +201,7 @@ namespace Common
         // Throws FormatException on any non-hex pair; KeyPress filters typing but not pasted text.
         this.m_ByteData.Add(Convert.ToByte(Value.Substring(Index, 2), 16));
       }
-      this.SetContolProperties();
+      this.SetControlProperties();
       this.SizeToLength();
     }
 

@@ -227,7 +227,7 @@ namespace Common
             
             m_Length = Length;
 
-            SetContolProperties();
+            SetControlProperties();
 
             SetEventHandlers(true);
         }
@@ -272,7 +272,7 @@ namespace Common
 
 
 
-       protected void SetContolProperties()
+       protected void SetControlProperties()
        {
            m_BDTTextBox.ReadOnly = m_ReadOnly;
 

@@ -53,7 +53,7 @@ namespace ECMPlugin.VersionedData
             m_UserDatabaseVersion = new DatabaseVersion();
             m_RunTimeQueries = new Dictionary<DatabaseQueries, string>();
             m_UserDBRunTimeQueries = new Dictionary<UserDatabaseQueries, string>();
-            m_CDIDescriptions = new Hashtable();
+            m_CIDDescriptions = new Hashtable();
             m_MIDDescriptions = new Hashtable();
             m_DiagnosticCodeExceptions = new Hashtable();
             m_ItemNodeToItemMap = new Dictionary<int, Dictionary<ushort, Dictionary<uint, ushort>>>();
@@ -410,7 +410,7 @@ namespace ECMPlugin.VersionedData
                 {
                     // Cached by database datalink. The language is fixed at construction, so a
                     // datalink key is enough.
-                    if (m_CDIDescriptions.Contains(DatabaseDatalink) == false)
+                    if (m_CIDDescriptions.Contains(DatabaseDatalink) == false)
                     {
                         List<CCIDDescriptionsBuffer> CIDDescriptions = SelectRows<CCIDDescriptionsBuffer>(DatabaseQueries.CIDDescriptions,
                             DatabaseDatalink.ToString(), DatabaseLanguage.ToString());
@@ -424,11 +424,11 @@ namespace ECMPlugin.VersionedData
                             CIDDescriptionList.Add(CIDDescriptionItem);
                         }
 
-                        m_CDIDescriptions.Add(DatabaseDatalink, CIDDescriptionList);
+                        m_CIDDescriptions.Add(DatabaseDatalink, CIDDescriptionList);
                     }
                     else
                     {
-                        CIDDescriptionList = (List<ICIDDescriptionsV1>)m_CDIDescriptions[DatabaseDatalink];
+                        CIDDescriptionList = (List<ICIDDescriptionsV1>)m_CIDDescriptions[DatabaseDatalink];
                     }
                 }
                 finally
@@ -2056,7 +2056,7 @@ namespace ECMPlugin.VersionedData
         #region Qualified Data Wrappers
 
         public void FillQualifiedData(int Instance, DATALINK DataLink, UInt64 ECMTag,
-            out Dictionary<UInt64, Dictionary<QualifiedDataType, IQualifiedDataV1>> QualfifiedValues)
+            out Dictionary<UInt64, Dictionary<QualifiedDataType, IQualifiedDataV1>> QualifiedValues)
         {
             int DBDatalink = GetDatabaseDatalink(DataLink);
             UInt64 PIDTag;
@@ -2064,7 +2064,7 @@ namespace ECMPlugin.VersionedData
             List<CQualifiedDataBuffer> QualBuffers = null;
             Dictionary<QualifiedDataType, IQualifiedDataV1> QualifiedObjects;
 
-            QualfifiedValues = new Dictionary<ulong, Dictionary<QualifiedDataType, IQualifiedDataV1>>();
+            QualifiedValues = new Dictionary<ulong, Dictionary<QualifiedDataType, IQualifiedDataV1>>();
 
             if (m_DBMutex.WaitOne())
             {
@@ -2093,10 +2093,10 @@ namespace ECMPlugin.VersionedData
                             // Only the low 32 bits of the PID tag are used as the key.
                             PIDTag = (UInt32)QualBuffers[PIDLoop].PIDTag;
 
-                            if (QualfifiedValues.TryGetValue(PIDTag, out QualifiedObjects) == false)
+                            if (QualifiedValues.TryGetValue(PIDTag, out QualifiedObjects) == false)
                             {
                                 QualifiedObjects = new Dictionary<QualifiedDataType, IQualifiedDataV1>();
-                                QualfifiedValues.Add(PIDTag, QualifiedObjects);
+                                QualifiedValues.Add(PIDTag, QualifiedObjects);
                             }
 
                             try
@@ -3301,7 +3301,7 @@ namespace ECMPlugin.VersionedData
         private Dictionary<int, ScaleFactorBuffer> m_ScaleFactors;
         private List<IFMIDescriptionsV1> m_FMIDescriptions;
 
-        private Hashtable m_CDIDescriptions;
+        private Hashtable m_CIDDescriptions;
         private Hashtable m_MIDDescriptions;
         private Hashtable m_DiagnosticCodeExceptions;
         private List<ISPNDescriptionsV1> m_SPNDescriptions;

@@ -27,7 +27,7 @@ namespace Common.Logging
         /// <summary>
         /// Mutually exclusive access to the logger listener collection
         /// </summary>
-        static private Mutex m_ListenserMutex;
+        static private Mutex m_ListenerMutex;
 
         /// <summary>
         /// Constructor
@@ -52,7 +52,7 @@ namespace Common.Logging
             // The listener table and the mutex are shared by all instances and initialised once
             // per AppDomain.
             m_LoggerListeners = new Hashtable();
-            m_ListenserMutex = new Mutex();
+            m_ListenerMutex = new Mutex();
         }
 
         #region IDisposable Members
@@ -173,7 +173,7 @@ namespace Common.Logging
             {
                 // WaitOne sits inside the try. If it throws, the finally still calls ReleaseMutex
                 // on a mutex the thread does not own.
-                m_ListenserMutex.WaitOne();
+                m_ListenerMutex.WaitOne();
 
                 // Just in case, double check that the listenter does
                 // not already exists.  If it does, don't add it again.
@@ -187,7 +187,7 @@ namespace Common.Logging
             }
             finally
             {
-                m_ListenserMutex.ReleaseMutex();
+                m_ListenerMutex.ReleaseMutex();
             }
         }
 
@@ -199,7 +199,7 @@ namespace Common.Logging
         {
             try
             {
-                m_ListenserMutex.WaitOne();
+                m_ListenerMutex.WaitOne();
 
                 // Removing an absent listener does nothing.
                 if (m_LoggerListeners.Contains(LoggerListener) == true)
@@ -212,7 +212,7 @@ namespace Common.Logging
             }
             finally
             {
-                m_ListenserMutex.ReleaseMutex();
+                m_ListenerMutex.ReleaseMutex();
             }
         }
 
@@ -229,7 +229,7 @@ namespace Common.Logging
                 // The mutex is held while listeners run, so a listener that adds or removes a
                 // listener re-enters it on the same thread. Mutex allows re-entry by the owning
                 // thread.
-                m_ListenserMutex.WaitOne();
+                m_ListenerMutex.WaitOne();
 
                 LoggerMessage NewMessage = new LoggerMessage(m_Context, Message, MessageType);
 
@@ -243,7 +243,7 @@ namespace Common.Logging
 
             finally
             {
-                m_ListenserMutex.ReleaseMutex();
+                m_ListenerMutex.ReleaseMutex();
             }
         }
 
