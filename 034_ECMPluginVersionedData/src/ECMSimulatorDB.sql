@@ -228,7 +228,7 @@ INSERT INTO ParameterInfo VALUES (0xBE, 61444, 24, 16, 0, 190);
 
 CREATE TABLE BDTDefinitions (BDTID Char(255), Definition LongVarChar);
 CREATE TABLE BDTFiles (ApplicationID integer, ECMTag numeric(15, 0), BlockID integer, Index integer, File LongVarChar);
--- ==== 002 BDTManager: BDT definitions and the BDT files the simulated ECMs serve (begin) ====
+-- ==== BDTManager: BDT definitions and the BDT files the simulated ECMs serve (begin) ====
 -- Data transport file (block 0xCF80): block ID, version, record ID, total length, reserved, file count, then one
 -- 13-byte dependency entry (0xCF90, block ID, highest version, reserved) per block ID; the plug-in builds it at start.
 INSERT INTO BDTDefinitions VALUES ('DataTransport', '<BDTFile ID="DataTransport" xmlns:bdt="http://www.bdt.example">
@@ -247,9 +247,9 @@ INSERT INTO BDTFiles VALUES (1, 1001, 0xC100, 1, 'C100000100000001000411223344')
 INSERT INTO BDTFiles VALUES (1, 1001, 0xC100, 2, 'C10000030000000200025566');
 INSERT INTO BDTFiles VALUES (1, 1002, 0xC100, 1, 'C100000100000001000411223344');
 INSERT INTO BDTFiles VALUES (1, 1003, 0xC100, 1, 'C100000100000001000411223344');
--- ==== 002 BDTManager (end) ====
+-- ==== BDTManager (end) ====
 
--- ==== 024 ReadWriteManager: rows its PID read/write jobs read (begin) ====
+-- ==== ReadWriteManager: rows its PID read/write jobs read (begin) ====
 -- Customer passwords (ATA 0xFB45/0xFB46, CDL 0xF829/0xF82A, J1939 0xFFFFFFA8/0xFFFFFFA7), one 8-byte pair per ECM.
 INSERT INTO PIDValues VALUES (2, 1002, 0xFB45, '4355535450573031');
 INSERT INTO PIDValues VALUES (2, 1002, 0xFB46, '4355535450573032');
@@ -296,9 +296,9 @@ INSERT INTO PIDValues VALUES (1, 1003, 586, '4D414B45');
 INSERT INTO PIDValues VALUES (1, 1003, 587, '4D4F44454C');
 INSERT INTO PIDValues VALUES (1, 1003, 588, '53455249414C');
 INSERT INTO QualifiedData VALUES (1, 1003, 110, 3, '96');
--- ==== 024 ReadWriteManager (end) ====
+-- ==== ReadWriteManager (end) ====
 
--- ==== 003 CalibrationManager: rows its calibration sessions read (begin) ====
+-- ==== CalibrationManager: rows its calibration sessions read (begin) ====
 -- Slider 1 of the ATA calibration (feature group item at step -1) moves item 201, the injection actuation pressure trim 0xFBA0.
 INSERT INTO FeatureGroupItems VALUES (2, 'CAL:Injection Actuation Pressure', 1, -1, 201, 0, 1);
 INSERT INTO Items VALUES (2, 2, 201, 1);
@@ -306,9 +306,9 @@ INSERT INTO ItemAttributes VALUES (2, 0, 201, 1, 0xFBA0, 'Injection Actuation Pr
 INSERT INTO PIDAttributes VALUES (2, 0, 0xFBA0, 2, 'Y', 'Y', 0, 0, 1, 0, 1, 'N', 'N', -100, 100, -100, 100, -100, 100, 'N', 'N', 0, 'N');
 INSERT INTO PIDDescriptions VALUES (2, 0, 0xFBA0, 'Injection Actuation Pressure Trim');
 INSERT INTO PIDValues VALUES (2, 1002, 0xFBA0, '0000');
--- ==== 003 CalibrationManager (end) ====
+-- ==== CalibrationManager (end) ====
 
--- ==== 013 DiagnosticCodesManager: more fault codes for its lists, clears and event protocol (begin) ====
+-- ==== DiagnosticCodesManager: more fault codes for its lists, clears and event protocol (begin) ====
 -- CDL ECM 1001: a logged code, an active event and a previously active code (Status 11); ATA ECM 1002: an active code.
 INSERT INTO DiagnosticCodes VALUES (3, 1301, 91, 8, 2, 2, 3, 9, 0, '', '', 4, '<Histogram/>');
 INSERT INTO DiagnosticCodes VALUES (3, 1302, 111, 2, 4, 1, 1, 1, 0, '', '', 0, '<Histogram/>');
@@ -323,4 +323,4 @@ INSERT INTO CIDDescriptions VALUES (3, 0, 0, 100, 'Engine Oil Pressure Sensor');
 INSERT INTO CIDDescriptions VALUES (3, 0, 0, 111, 'Engine Coolant Level');
 INSERT INTO CIDDescriptions VALUES (2, 0, 0, 91, 'Throttle Position Sensor');
 INSERT INTO FMIDescriptions VALUES (0, 0, 8, 'Abnormal Frequency');
--- ==== 013 DiagnosticCodesManager (end) ====
+-- ==== DiagnosticCodesManager (end) ====

@@ -160,7 +160,7 @@ namespace ECMPlugin.Views.J1939Codes
   }
 
   /// <summary>
-  /// J1939 event-diagnostic PIDs (033 PIDDefinitions J1939_PID_EVENT_DIAG_*).
+  /// J1939 event-diagnostic PIDs (Common.PIDDefinitions J1939_PID_EVENT_DIAG_*).
   /// </summary>
   public enum J1939PIDs : ushort
   {
@@ -176,7 +176,7 @@ namespace ECMPlugin.Views.J1939Codes
 namespace ECMPlugin.Views.CDLCodes
 {
   /// <summary>
-  /// CDL event-diagnostic PIDs (033 PIDDefinitions CDL_PID_EVENT_DIAG_*).
+  /// CDL event-diagnostic PIDs (Common.PIDDefinitions CDL_PID_EVENT_DIAG_*).
   /// </summary>
   public enum DMPIDs : ushort
   {
