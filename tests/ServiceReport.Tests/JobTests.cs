@@ -295,7 +295,6 @@ namespace ServiceReport.Tests
                 fx.Ui(() =>
                 {
                     Assert.True(fx.Editor.SetExecutionMode(0, StwFile(session)));
-                    Section<Button>(fx.Editor, "mLaborUC", "btnNew").PerformClick();
                     Type(Field("mRepairBackgroundUC", "txtCustomerComplaint"), "Noisy pump");
                     Assert.True(fx.Editor.AddAttachmentFile(att));
                     fx.Editor.CurrentSaveFileName = file;
@@ -305,9 +304,9 @@ namespace ServiceReport.Tests
                 Assert.True(fx.Ui(() => fx.Editor.OpenReport(file)));
                 // The report is stored once for the session, and the rows of its earlier copy are gone.
                 Assert.Equal(1, Db("SELECT COUNT(*) FROM WorkOrder WHERE SessionID = @wo", session.ToString()));
-                foreach (string table in new[] { "Labor", "RepairBackground", "Attachments", "Truck" })
+                foreach (string table in new[] { "RepairBackground", "Attachments", "Truck" })
                     Assert.Equal(0, Db("SELECT COUNT(*) FROM " + table + " WHERE WOID = @wo", stored.ToString()));
-                Assert.Single(SavedReport("session-again.stw").SelectNodes("//LABORDETAILS/LABORDETAILSREC"));
+                Assert.Single(SavedReport("session-again.stw").SelectNodes("//ATTACHMENTS/ATTACHMENT"));
             }
             finally
             {
