@@ -249,7 +249,9 @@ Public Class frmMain
 
 
                 Catch ex As Exception
-
+                    frmRS.WriteLine(ur.reportPath & ": " & ex.Message, frmResults.MessageType.Failed)
+                    ' The report is recorded as failed and the inner loop ends.
+                    bUploadSucceeded = True
                 End Try
 
             End While
