@@ -181,7 +181,7 @@ Module modMain
   Public Function RptUtilityLoc() As String
 
     Dim RptKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine
-    Dim Rpt4Key As Microsoft.Win32.RegistryKey
+    Dim Rpt4Key As Microsoft.Win32.RegistryKey = Nothing
 
     Try
       Rpt4Key = RptKey.OpenSubKey(REG_SRUTIL_KEY, False)
@@ -198,6 +198,8 @@ Module modMain
       End If
     Catch ex As Exception
       Return String.Empty
+    Finally
+      If Rpt4Key IsNot Nothing Then Rpt4Key.Close()
     End Try
 
   End Function
@@ -307,7 +309,7 @@ Module modMain
       Const buffersize As Integer = 256
       ' A bound of 256 gives 257 elements, but each Read fills at most 256 bytes.
       Dim buffer(buffersize) As Byte
-      Dim fstream As New IO.FileStream(FileName, IO.FileMode.Create, IO.FileAccess.Write)
+      Using fstream As New IO.FileStream(FileName, IO.FileMode.Create, IO.FileAccess.Write)
       Dim bytesread As Integer = ReadStream.Read(buffer, 0, buffersize)
       ' Read returns 0 at end of stream, which ends the loop.
       Do Until bytesread <= 0
@@ -316,7 +318,7 @@ Module modMain
       Loop
       ' This method closes the stream it is given, so the caller must not reuse it.
       ReadStream.Close()
-      fstream.Close()
+      End Using
     Catch ex As Exception
       Throw ex
     End Try
