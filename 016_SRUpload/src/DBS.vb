@@ -696,6 +696,7 @@ Friend Class DBS
             m_UploadOptions.ErrorLog.WriteInformationMessage(My.Resources.RES_DBS_CONNECTION_SUCCESS)
 
             'Validate the work order.
+            Dim woReader As OdbcDataReader = Nothing
             Try
 
                 RaiseEvent DBSUploadEvent(Me, New DBSUploadEventArgs(My.Resources.RES_WO_VALIDATING, 1))
@@ -703,10 +704,10 @@ Friend Class DBS
 
                 Command.Parameters("@WONO").Value = SR.WorkOrderNumber
 
-                Dim woReader As OdbcDataReader = Command.ExecuteReader
+                woReader = Command.ExecuteReader
 
                 'see if anything was returned
-                If woReader.HasRows = False Then
+                If woReader.Read = False Then
                     woReader.Close()
                     m_UploadOptions.ErrorLog.WriteValidateMessage(My.Resources.RES_WO_NOT_FOUND, My.Resources.modConstants_HC_WORKORDER, SR.WorkOrderNumber)
                     m_UploadOptions.ErrorLog.WriteInformationMessage(My.Resources.RES_DBS_VERIFY_SR)
@@ -724,6 +725,7 @@ Friend Class DBS
                 ' Only work orders whose ACTI is 'O' are accepted. Any other status stops the
                 ' upload before anything is written.
                 If woReader.Item("ACTI").ToString.Trim <> "O" Then
+                    woReader.Close()
                     m_UploadOptions.ErrorLog.WriteValidateMessage(My.Resources.RES_WO_INVOICED, My.Resources.modConstants_HC_WORKORDER, SR.WorkOrderNumber)
                     m_UploadOptions.ErrorLog.WriteInformationMessage(My.Resources.RES_DBS_VERIFY_SR)
                     Upload = False
@@ -733,7 +735,8 @@ Friend Class DBS
                 'Pad out the store num with a "0"
                 m_StoreNum = woReader.Item("STNO").ToString.Trim.PadLeft(2, "0")
 
-                If m_StoreNum = "" Then
+                If woReader.Item("STNO").ToString.Trim = "" Then
+                    woReader.Close()
                     m_UploadOptions.ErrorLog.WriteValidateMessage(My.Resources.RES_WO_BRANCH_NOT_ASSIGNED & Space(1) & _
                         My.Resources.RES_WO_BRANCH_SHOULDBE_ASSIGNED, String.Empty, String.Empty)
 
@@ -827,6 +830,9 @@ Friend Class DBS
                 Next
 
             Catch ex As Exception
+                If Not woReader Is Nothing AndAlso woReader.IsClosed = False Then
+                    woReader.Close()
+                End If
                 m_UploadOptions.ErrorLog.WriteErrorMessage(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.StackTrace)
                 Upload = False
                 GoTo ExitFunction
@@ -1312,7 +1318,7 @@ ExitFunction:
                 If IsCancelled() = True Then
                     Throw New UploadCancelException(My.Resources.RES_UPLOAD_USER_CANCELLED)
                 Else
-                    If uReader.HasRows = False Then
+                    If uReader.Read = False Then
                         uReader.Close()
                         m_UploadOptions.ErrorLog.WriteWarningMessage(My.Resources.RES_SMU_REC_NOT_FOUND_IN_PMP)
                         m_UploadOptions.ErrorLog.WriteWarningMessage(My.Resources.RES_SMU_RESUME)
@@ -2204,7 +2210,8 @@ Continue_uploadSMU:
                 woReader = woCommand.ExecuteReader(CommandBehavior.SingleRow)
 
                 'see if anything was returned
-                If woReader.HasRows = False Then
+                If woReader.Read = False Then
+                    woReader.Close()
                     m_UploadOptions.ErrorLog.WriteValidateMessage(My.Resources.RES_WO_NOT_FOUND_DBS, My.Resources.modConstants_HC_WORKORDER, sWorkOrderNumber)
                     m_UploadOptions.ErrorLog.WriteInformationMessage(My.Resources.RES_SR_CHECK_DBS)
                     m_UploadOptions.ErrorLog.WriteInformationMessage(My.Resources.RES_DBS_INCORRECT_ODBC)
@@ -2215,6 +2222,7 @@ Continue_uploadSMU:
                 m_UploadOptions.ErrorLog.WriteInformationMessage(My.Resources.RES_WO_VALIDATED)
                 ' Only open work orders ('O') can be downloaded, the same rule as in Upload.
                 If Convert.ToString(woReader("ACTI")) <> "O" Then
+                    woReader.Close()
                     m_UploadOptions.ErrorLog.WriteValidateMessage(My.Resources.RES_WO_DOWNLOAD_INVOICED, String.Empty, String.Empty)
                     m_UploadOptions.ErrorLog.WriteWarningMessage(My.Resources.RES_SR_CHECK_DBS)
 
@@ -2223,7 +2231,8 @@ Continue_uploadSMU:
 
                 m_StoreNum = Convert.ToString(woReader("STNO")).PadLeft(2, "0")
 
-                If m_StoreNum = String.Empty Then
+                If Convert.ToString(woReader("STNO")).Trim = String.Empty Then
+                    woReader.Close()
                     m_UploadOptions.ErrorLog.WriteValidateMessage(My.Resources.RES_WO_BRANCH_NOT_ASSIGNED & Space(1) & _
                         My.Resources.RES_WO_BRANCH_SHOULDBE_ASSIGNED, String.Empty, String.Empty)
 
@@ -2255,7 +2264,7 @@ Continue_uploadSMU:
                 'Strip the leading zeros from the serial number
                 If sSerialTemp.Length > 0 Then
                     For i = 0 To SR.SerialNo.Length
-                        If sSerialTemp.Substring(0, 1) = "0" Then
+                        If sSerialTemp.Length > 0 AndAlso sSerialTemp.Substring(0, 1) = "0" Then
                             sSerialTemp = sSerialTemp.Substring(1, sSerialTemp.Length - 1)
                         Else
                             i = SR.SerialNo.Length
@@ -2386,12 +2395,6 @@ Continue_uploadSMU:
 
 ExitPartCreate:
 
-                                If bOrderIDFound = False Then
-                                    'Need to add a new part to the part collection
-                                    newpartrec = SR.Segments(iorderdisp).PartRecords.Add("")
-
-                                End If
-
                                 'Add new part to the part collection
                                 newpartrec = SR.Segments(iorderdisp).PartRecords.Add("")
                                 'Transfer data into the part collection
@@ -2414,7 +2417,7 @@ ExitPartCreate:
             Return True
 
         Catch ex As Exception
-            If oReader.IsClosed = False Then
+            If oReader IsNot Nothing AndAlso oReader.IsClosed = False Then
                 oReader.Close()
             End If
             m_UploadOptions.ErrorLog.WriteErrorMessage(My.Resources.RES_PARTS_DOWNLOAD_ERROR, System.Reflection.MethodBase.GetCurrentMethod.Name, String.Empty)
@@ -2444,6 +2447,7 @@ ExitPartCreate:
 
             oSReader = Oscommand.ExecuteReader
             If oSReader.HasRows = False Then
+                oSReader.Close()
                 Return False
             Else
                 Do While oSReader.Read() = True
@@ -2493,9 +2497,9 @@ ExitPartCreate:
 
                                 End If
                             Loop
-                            oReader.Close()
                             m_UploadOptions.ErrorLog.WriteDebugMessage(My.Resources.RES_OP_DOWNLOAD_SUCCESS, System.Reflection.MethodBase.GetCurrentMethod.Name)
                         End If
+                        oReader.Close()
                     End If
                 Loop
             End If
@@ -2505,7 +2509,7 @@ ExitPartCreate:
             m_UploadOptions.ErrorLog.WriteDebugMessage(My.Resources.RES_SEG_DOWNLOAD_SUCCESS, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return True
         Catch ex As Exception
-            If oSReader.IsClosed = False Then
+            If oSReader IsNot Nothing AndAlso oSReader.IsClosed = False Then
                 oSReader.Close()
             End If
             m_UploadOptions.ErrorLog.WriteErrorMessage(My.Resources.RES_SEG_DOWNLOAD_ERROR, System.Reflection.MethodBase.GetCurrentMethod.Name, String.Empty)
@@ -2570,6 +2574,7 @@ ExitPartCreate:
                     Loop
                 End If
                 oSeg.Instruction = sIns
+                oReader.Close()
             Next
             If oReader.IsClosed = False Then
                 oReader.Close()
@@ -2618,7 +2623,7 @@ ExitPartCreate:
             m_UploadOptions.ErrorLog.WriteDebugMessage(My.Resources.RES_DLR_RETRIEVEEND, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return True
         Catch ex As Exception
-            If oReader.IsClosed = False Then
+            If oReader IsNot Nothing AndAlso oReader.IsClosed = False Then
                 oReader.Close()
             End If
             m_UploadOptions.ErrorLog.WriteDebugMessage(My.Resources.RES_DLR_RETRIEVEERROR, System.Reflection.MethodBase.GetCurrentMethod.Name)
