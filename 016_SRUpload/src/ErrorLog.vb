@@ -179,10 +179,10 @@ Public Class ErrorLog
         Try
             With m_XmlLogWriter
                 .WriteStartElement("Information")
-                ' "hh" is the 12-hour clock with no AM/PM marker, so 13:05 and 01:05 both read
-                ' 01:05. ":" is the current culture's time separator, and ffff gives four
+                ' "HH" is the 24-hour clock, so 13:05 and 01:05 stay distinct.
+                ' ":" is the current culture's time separator, and ffff gives four
                 ' fractional digits.
-                .WriteAttributeString("Time", DateAndTime.Now.ToString("hh:mm:ss:ffff"))
+                .WriteAttributeString("Time", DateAndTime.Now.ToString("HH:mm:ss:ffff"))
                 .WriteElementString("Message", sMessage)
                 .WriteEndElement()
             End With
@@ -199,7 +199,7 @@ Public Class ErrorLog
         Try
             With m_XmlLogWriter
                 .WriteStartElement("Warning")
-                .WriteAttributeString("Time", DateAndTime.Now.ToString("hh:mm:ss:ffff"))
+                .WriteAttributeString("Time", DateAndTime.Now.ToString("HH:mm:ss:ffff"))
                 .WriteElementString("Message", sMessage)
                 .WriteEndElement()
             End With
@@ -215,7 +215,7 @@ Public Class ErrorLog
         Try
             With m_XmlLogWriter
                 .WriteStartElement("Validation")
-                .WriteAttributeString("Time", DateAndTime.Now.ToString("hh:mm:ss:ffff"))
+                .WriteAttributeString("Time", DateAndTime.Now.ToString("HH:mm:ss:ffff"))
                 .WriteElementString("Field", sField)
                 .WriteElementString("Value", sValue)
                 .WriteElementString("Message", sMessage)
@@ -233,7 +233,7 @@ Public Class ErrorLog
         Try
             With m_XmlLogWriter
                 .WriteStartElement("Error")
-                .WriteAttributeString("Time", DateAndTime.Now.ToString("hh:mm:ss:ffff"))
+                .WriteAttributeString("Time", DateAndTime.Now.ToString("HH:mm:ss:ffff"))
                 .WriteElementString("Function", sFunctionName)
                 .WriteElementString("Message", sMessage)
                 .WriteElementString("StackTrace", sStackTrace)
@@ -251,7 +251,7 @@ Public Class ErrorLog
         Try
             With m_XmlLogWriter
                 .WriteStartElement("Debug")
-                .WriteAttributeString("Time", DateAndTime.Now.ToString("hh:mm:ss:ffff"))
+                .WriteAttributeString("Time", DateAndTime.Now.ToString("HH:mm:ss:ffff"))
                 .WriteElementString("Function", sFunctionName)
                 .WriteElementString("Message", sMessage)
                 .WriteEndElement()
