@@ -125,15 +125,15 @@ Public Class LaborRecord
             Dim ci As New System.Globalization.CultureInfo("en-US", False)
             m_EmpID = UCase(Trim(oNode.Item("EMPLOYEEID").InnerText))
             If Not IsNothing(UCase(Trim(oNode.Item("DATE").InnerText))) Then
-                m_Date = CDate(UCase(Trim(oNode.Item("DATE").InnerText)))
+                m_Date = Convert.ToDateTime(UCase(Trim(oNode.Item("DATE").InnerText)), ci)
             End If
             m_OT = UCase(Trim(oNode.Item("OVERTIMEINDICATOR").InnerText))
             ' An overtime indicator of "0" is stored as empty, so it is treated the same as a
             ' blank indicator.
             If m_OT = "0" Then m_OT = ""
             m_Code = UCase(Trim(oNode.Item("LABORCODE").InnerText))
-            ' Dates and times parse with the current culture, while MANHOURS below always parses
-            ' as en-US.
+            ' Times parse with the current culture, while DATE above and MANHOURS below always
+            ' parse as en-US.
             m_Start = CDate(UCase(Trim(oNode.Item("STARTTIME").InnerText)))
             m_End = CDate(UCase(Trim(oNode.Item("ENDTIME").InnerText)))
             m_Manhours = Convert.ToDecimal(Trim(oNode.Item("MANHOURS").InnerText), ci)

@@ -61,10 +61,11 @@ Public Class MileageRecord
     ''' </summary>
     Friend Function setRecord(ByRef oNode As XmlNode) As Boolean
         Try
+            Dim ci As New System.Globalization.CultureInfo("en-US", False)
             m_EmpId = oNode.Item("EMPLOYEEID").InnerText.Trim.ToUpper()
             If Not IsNothing(oNode.Item("DATE").InnerText.Trim.ToUpper) Then
-                ' CDate parses with the current culture.
-                m_Date = CDate(oNode.Item("DATE").InnerText.Trim.ToUpper)
+                ' DATE is parsed as en-US (month/day) whatever the machine culture.
+                m_Date = Convert.ToDateTime(oNode.Item("DATE").InnerText.Trim.ToUpper, ci)
             End If
             m_ChargeCode = oNode.Item("CHARGECODE").InnerText.Trim.ToUpper()
             ' An empty QTY leaves distance at its previous value, zero on a new record, and zero

@@ -89,9 +89,9 @@ Public Class MiscRecord
 
             m_EmpId = UCase(Trim(oNode.Item("EMPLOYEEID").InnerText))
             If Not IsNothing(UCase(Trim(oNode.Item("DATE").InnerText))) Then
-                ' CDate parses with the current culture, so the same text can give different dates
-                ' under different regional settings.
-                m_Date = CDate(UCase(Trim(oNode.Item("DATE").InnerText)))
+                ' DATE is parsed as en-US (month/day) whatever the machine culture, so the same
+                ' text gives the same date under any regional settings.
+                m_Date = Convert.ToDateTime(UCase(Trim(oNode.Item("DATE").InnerText)), ci)
             End If
             m_ChargeCode = (oNode.Item("CHARGECODE").InnerText.Trim.ToUpper)
             ' QTY must be a whole number in Integer range. Unlike a part quantity, an empty value

@@ -92,6 +92,7 @@ Public Class ServiceReport
             Dim XmlOperations As System.Xml.XmlNodeList
             Dim fso As Scripting.FileSystemObject
             Dim fstrm As IO.FileStream
+            Dim ci As New System.Globalization.CultureInfo("en-US", False)
             Call Clear() ' Always start new
 
             fso = New Scripting.FileSystemObject
@@ -160,9 +161,9 @@ Public Class ServiceReport
             If Not XMLNode Is Nothing Then
                 sValue = XMLNode.InnerText.Trim
                 If sValue.Length <> 0 Then
-                    ' The text is parsed in the current culture. Unparsable text throws and fails
-                    ' the whole open through the general catch.
-                    m_ServiceDate = CType(sValue, Date)
+                    ' The text is parsed as en-US whatever the machine culture. Unparsable text
+                    ' throws and fails the whole open through the general catch.
+                    m_ServiceDate = Convert.ToDateTime(sValue, ci)
                 End If
             End If
 
@@ -171,7 +172,7 @@ Public Class ServiceReport
             If Not XMLNode Is Nothing Then
                 sValue = XMLNode.InnerText.Trim
                 If sValue.Length <> 0 Then
-                    m_InDate = CType(sValue, Date)
+                    m_InDate = Convert.ToDateTime(sValue, ci)
                 End If
             End If
 
@@ -180,7 +181,7 @@ Public Class ServiceReport
             If Not XMLNode Is Nothing Then
                 sValue = XMLNode.InnerText.Trim
                 If sValue.Length <> 0 Then
-                    m_OutDate = CType(sValue, Date)
+                    m_OutDate = Convert.ToDateTime(sValue, ci)
                 End If
             End If
 
@@ -189,7 +190,7 @@ Public Class ServiceReport
             If Not XMLNode Is Nothing Then
                 sValue = XMLNode.InnerText.Trim
                 If sValue.Length <> 0 Then
-                    m_PromiseDate = CType(sValue, Date)
+                    m_PromiseDate = Convert.ToDateTime(sValue, ci)
                 End If
             End If
 
