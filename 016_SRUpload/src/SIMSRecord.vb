@@ -175,7 +175,12 @@ Public Class SIMSRecords
                 End If
 
                 ' QTY, Required, numeric, must be integer
-                iVal = Convert.ToInt32(.Quantity)
+                Try
+                    iVal = Convert.ToInt32(.Quantity)
+                Catch ex As OverflowException
+                    ' Out of the integer range; 0 never equals such a quantity, so it is rejected below.
+                    iVal = 0
+                End Try
                 sVal = .Quantity.ToString
                 Select Case sVal
                     Case ""
