@@ -407,7 +407,7 @@ Public Class ServiceReport
             'Additional Validations
 
             'There should be on segment if the report is updated in work order note section 
-            If objOptions.NotesLocation = UploadOptions.DBSNotesLocation.DBSNotesWorkOrder And m_colSegs.Count > 1 Then
+            If objOptions.NotesLocation = UploadOptions.DBSNotesLocation.DBSNotesWorkOrder And SegmentEntryCount() > 1 Then
                 objOptions.ErrorLog.WriteValidateMessage(My.Resources.RES_SR_NEED_ONE_SEG + Space(1) + My.Resources.RES_SR_CHANGE_REPORT, String.Empty, String.Empty)
                 Return False
             End If
@@ -502,8 +502,11 @@ Public Class ServiceReport
             ' another program has the file open.
             fstrm = IO.File.Open(XMLFileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             doc.XmlResolver = Nothing
-            doc.Load(fstrm)
-            fstrm.Close()
+            Try
+                doc.Load(fstrm)
+            Finally
+                fstrm.Close()
+            End Try
             ' The root name comparison is case-sensitive.
             If Not doc.DocumentElement.Name = "STWSERVICEREPORT" Then
                 If Not m_ErrorLog Is Nothing Then
@@ -899,6 +902,17 @@ Public Class ServiceReport
 #End Region
 
 #Region "PRIVATE FUNCTIONS"
+    ''' <summary>
+    ''' Counts only segment entries in m_colSegs, skipping operation entries.
+    ''' </summary>
+    Private Function SegmentEntryCount() As Integer
+        Dim nCount As Integer = 0
+        Dim objEntry As Segment
+        For Each objEntry In m_colSegs
+            If objEntry.OperationNumber = String.Empty Then nCount += 1
+        Next
+        Return nCount
+    End Function
     ''' <summary>
     ''' Converts between one-letter unit codes and full names in either direction, ignoring case.
     ''' For example "h" gives "Hours" and "KILOMETERS" gives "K". Unknown text comes back unchanged,
