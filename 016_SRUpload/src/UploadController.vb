@@ -206,6 +206,8 @@ Public Class UploadController
                            & sStoreNumber & "&version=" & sVersion
 
             objReader = objWebClient.OpenRead(sRequest)
+            objReader.Close()
+            objWebClient.Dispose()
         Catch exp As System.Exception
 
             ' Failures are written only as debug messages; the caller never sees them.
@@ -274,6 +276,8 @@ Public Class UploadController
                            & sDealerCode & "&storeNumber=" _
                            & sStoreNumber & "&segmentCount=" & sSegmentCount & "&version=" & sVersion
             objReader = objWebClient.OpenRead(sRequest)
+            objReader.Close()
+            objWebClient.Dispose()
         Catch exp As System.Exception
             If Debugger.IsAttached Then
                 MessageBox.Show(exp.Message, "Upload Statistics", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -295,6 +299,7 @@ Public Class UploadController
             pathKey = regKey.OpenSubKey(REG_KEY_ODBC_PATH & "\" & m_UploadOptions.DSN, False)
             If Not (pathKey Is Nothing) Then
                 sServerName = CStr(pathKey.GetValue(DSN_SERVER_NAME, String.Empty))
+                pathKey.Close()
             End If
         End If
         Return sServerName
