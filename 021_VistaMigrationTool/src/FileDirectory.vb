@@ -82,6 +82,7 @@ Public Class FileDirectory
                         SourceFolder = SourceFolder.Replace("_DEBRAND_REG_DIR_PATH_", registryPathOnly)
                     End If
 
+                    subDirRegistryKey.Close()
                 End If
 
             ElseIf (SourceFolder.StartsWith("_DEFAULT_COMET_DATA_PATH_", System.StringComparison.CurrentCultureIgnoreCase)) Then
@@ -107,6 +108,7 @@ Public Class FileDirectory
                         SourceFolder = SourceFolder.Replace("_DEFAULT_COMET_DATA_PATH_", registryPath)
                     End If
 
+                    comet_data_key.Close()
                 End If
 
             End If
@@ -318,14 +320,14 @@ Public Class FileDirectory
             Dim colour As String = ""
 
             ' Branch order matters: the first matching state decides the text and colour. A file
-            ' that was copied but kept lands in the red branch below, whether the sizes differed,
-            ' the delete threw, or DeleteOldFiles was off.
+            ' that was copied but kept while DeleteOldFiles is on lands in the red branch below,
+            ' whether the sizes differed or the delete threw.
             If files(i).WasCopied And files(i).WasRemoved Then
 
                 sztext = "Moved"
                 colour = "#2080FF"
 
-            ElseIf files(i).WasCopied And Not files(i).WasRemoved Then
+            ElseIf files(i).WasCopied And Not files(i).WasRemoved And delete_old_files Then
 
                 ' Holds the delete error from DeleteOld, since the copy itself succeeded. It is
                 ' empty when the sizes differed or no delete was tried.
