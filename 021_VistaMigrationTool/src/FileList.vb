@@ -45,6 +45,7 @@ Public Class FileList
                     'if the destination folder contains a backslash, save the index so the path structure may be mimiced at the destination
                     Dim iCtr As Integer = InStrRev(directoryList(directoryList.Count - 1).DestinationFolder, slash)
                     Dim directoryPattern As String = String.Empty
+                    Dim rootSource As String = directoryList(directoryList.Count - 1).SourceFolder
 
                     For j As Integer = 0 To dirs.Length - 1
                         directoryList.Add(New FileDirectory(dirs(j) & folderPattern))
@@ -59,14 +60,16 @@ Public Class FileList
                                 ' idx is 6, then 7, and Substring(11) gives "A\B".
                                 Dim idx As Integer = dirs(j).IndexOf(slash & destPath)
                                 ' A match at position 0 is ignored. With no match,
-                                ' directoryPattern keeps the value from the previous subfolder,
-                                ' which is empty for the first one.
+                                ' directoryPattern is the subfolder path relative to the
+                                ' source folder.
                                 If idx > 0 Then
                                     idx += 1
-                                    directoryPattern = dirs(j).Substring(idx + 1 + destPath.Length)
+                                    directoryPattern = dirs(j).Substring(Math.Min(idx + 1 + destPath.Length, dirs(j).Length))
                                     If directoryPattern.StartsWith(slash) Then
                                         directoryPattern = directoryPattern.TrimStart(slash)
                                     End If
+                                Else
+                                    directoryPattern = dirs(j).Substring(rootSource.Length).TrimStart(slash)
                                 End If
                             End If
 
