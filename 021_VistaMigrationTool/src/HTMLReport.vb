@@ -42,7 +42,7 @@ Public Class HTMLReport
 
         Set(ByVal newPath As String)
             Dim newDir As String = System.IO.Path.GetDirectoryName(newPath)
-            If System.IO.Directory.Exists(newDir) Then
+            If newDir = "" OrElse System.IO.Directory.Exists(newDir) Then
                 filePath = newPath
             Else
                 System.IO.Directory.CreateDirectory(newDir)
@@ -122,7 +122,7 @@ Public Class HTMLReport
     Public Sub Write(Optional ByVal append As Boolean = False)
         Dim orig As String = System.IO.Path.GetDirectoryName(filePath)
 
-        If System.IO.Directory.Exists(orig) = False Then
+        If orig <> "" AndAlso System.IO.Directory.Exists(orig) = False Then
             System.IO.Directory.CreateDirectory(orig)
         End If
 
@@ -143,6 +143,7 @@ Public Class HTMLReport
             sw.WriteLine(sections(i))
             sw.WriteLine("<br>")
         Next
+        sections.RemoveAt(0)
 
         sw.WriteLine("</body></html>")
 
@@ -163,6 +164,7 @@ Public Class HTMLReport
     Private Function ElapsedTime() As String
         If currentlyLogging Then endTime = GetCurrentMS()
         Dim intRun As Integer = endTime - startTime
+        If intRun < 0 Then intRun += 24 * 60 * 60 * 1000
         ' Example: a run of 1500 ms shows as "1.5 s", and 999 shows as "999 ms".
         If intRun > 999 Then
             Return Format(intRun / 1000, "#.#") & " s"
@@ -175,10 +177,11 @@ Public Class HTMLReport
     ''' This gives milliseconds since midnight. Example: 01:02:03.004 gives 3,723,004.
     ''' </summary>
     Private Function GetCurrentMS() As Long
-        Dim retVal As Long = Date.Now.Millisecond
-        retVal += Date.Now.Second * 1000
-        retVal += Date.Now.Minute * 60 * 1000
-        retVal += Date.Now.Hour * 60 * 60 * 1000
+        Dim now As Date = Date.Now
+        Dim retVal As Long = now.Millisecond
+        retVal += now.Second * 1000
+        retVal += now.Minute * 60 * 1000
+        retVal += now.Hour * 60 * 60 * 1000
 
         Return retVal
     End Function
