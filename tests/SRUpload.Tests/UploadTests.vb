@@ -53,6 +53,45 @@ Public Class UploadTests
     End Sub
 
     <Fact>
+    Public Sub Upload_refuses_a_work_order_with_no_store_and_writes_nothing()
+        Scalar("INSERT INTO WOPHDRS0 SELECT 'W100009', '', ACTI, EQMFSN, EQMFCD, SVMTHR, HRMII, SMUDA8, MCCC, CUNO, CUPONO, CABTY1, CUNM, PRMDT8, CUEQNO, EQMFMD, NONOTE FROM WOPHDRS0 WHERE WONO = 'W100001'")
+        Scalar("INSERT INTO WOPSEGS0 SELECT 'W100009', WOSGNO, JBCD, JBCDDS, CPTCD, CPTCDD, CSCC, STN1, MCCC, SMSSUI, MCRCCT, NONOTE FROM WOPSEGS0 WHERE WONO = 'W100001' AND WOSGNO = '01'")
+        Try
+            Dim c = NewController()
+            c.Options.LaborSetting = SRUpload.UploadOptions.DBSLaborUpload.DBSNoLabor
+            Dim aborted As Boolean
+            AddHandler c.UploadAborted, Sub(s, e) aborted = True
+
+            c.Upload(CObj(MakeReport("W100009")))
+
+            Assert.True(aborted)
+            Assert.Contains("The work order has no store assigned.", System.IO.File.ReadAllText(c.GetErrorLogFile()))
+            Assert.Equal(0, Count("WOPSIMS0", "WONO", "W100009"))
+        Finally
+            ClearUploads("W100009")
+            Scalar("DELETE FROM WOPSEGS0 WHERE WONO = 'W100009'")
+            Scalar("DELETE FROM WOPHDRS0 WHERE WONO = 'W100009'")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Upload_with_work_order_notes_takes_one_segment_that_has_an_operation()
+        ClearUploads("W100001")
+        Dim c = NewController()
+        c.Options.NotesLocation = SRUpload.UploadOptions.DBSNotesLocation.DBSNotesWorkOrder
+        Dim completed As Boolean
+        AddHandler c.UploadCompleted, Sub(s, e) completed = True
+        Dim file As String = MakeReport("W100001", "02")
+        Dim doc As New XmlDocument : doc.Load(file)
+        doc.SelectSingleNode("//SEGMENT").InnerXml &= "<OPERATIONS><OPERATION OPERATIONNO=""01"" OPERATIONDESC=""TEST HYDRAULIC PUMP""><REPAIRBKG /></OPERATION></OPERATIONS>"
+        doc.Save(file)
+
+        c.Upload(CObj(file))
+
+        Assert.True(completed, System.IO.File.ReadAllText(c.GetErrorLogFile()))
+    End Sub
+
+    <Fact>
     Public Sub Download_fills_the_template_with_the_work_order()
         Dim file As String = Path.Combine(Path.GetTempPath(), "W100001_dl.stw")
         Dim c = NewController()
@@ -71,6 +110,22 @@ Public Class UploadTests
         Assert.Equal(2, root.SelectNodes("SEGMENTS/SEGMENT").Count)
         Assert.Equal("01", root.SelectSingleNode("SEGMENTS/SEGMENT[@SEGMENTNO='02']/OPERATIONS/OPERATION/@OPERATIONNO").Value)
         Assert.Equal(2, root.SelectNodes("SEGMENTS/SEGMENT[@SEGMENTNO='01']/PARTORDERRECS/PARTORDERREC/PART").Count)
+    End Sub
+
+    <Fact>
+    Public Sub Download_of_a_serial_number_of_zeros_only_gives_a_blank_serial_number()
+        Scalar("INSERT INTO WOPHDRS0 SELECT 'W100008', STNO, ACTI, '0000000000', EQMFCD, SVMTHR, HRMII, SMUDA8, MCCC, CUNO, CUPONO, CABTY1, CUNM, PRMDT8, CUEQNO, EQMFMD, NONOTE FROM WOPHDRS0 WHERE WONO = 'W100001'")
+        Try
+            Dim file As String = Path.Combine(Path.GetTempPath(), "W100008_dl.stw")
+            Dim c = NewController()
+
+            Assert.True(c.Download("W100008", file), System.IO.File.ReadAllText(c.GetErrorLogFile()))
+
+            Dim doc As New XmlDocument : doc.Load(file)
+            Assert.Equal("", doc.SelectSingleNode("/STWSERVICEREPORT/REPHEADER/SERIALNUMBER").InnerText)
+        Finally
+            Scalar("DELETE FROM WOPHDRS0 WHERE WONO = 'W100008'")
+        End Try
     End Sub
 
     <Fact>
