@@ -192,12 +192,12 @@ Module ExecutionModule
 
             ' Relative to the document, this only matches when the root element is named
             ' ClientSettings. The node created below is appended to whatever the root element is.
-            Dim xpath As String = ClientSettingsTitle & "/ErrorDuringMigration"
+            Dim xpath As String = ClientSettingsTitle & "/" & MIGRATION_ERROR_XML_TAG
             Dim TestNode As XmlNode = ClientSettings.SelectSingleNode(xpath)
             If TestNode Is Nothing Then
                 'Node doesn't exist create it
                 If MigrationError Then
-                    Dim ErrorNode As XmlElement = ClientSettings.CreateElement("ErrorDuringMigration")
+                    Dim ErrorNode As XmlElement = ClientSettings.CreateElement(MIGRATION_ERROR_XML_TAG)
                     ErrorNode.InnerText = "1"
                     ClientSettings.DocumentElement.AppendChild(ErrorNode)
                 End If
@@ -211,7 +211,7 @@ Module ExecutionModule
             End If
 
             ' set the node in the client settings file that will tell the user if there was a migration error
-            xpath = ClientSettingsTitle & "/Settings/ShowMigrationErrorMessage"
+            xpath = ClientSettingsTitle & "/" & SETTINGS_SHOW_MIGRATION_ERROR_XML_TAG
             TestNode = ClientSettings.SelectSingleNode(xpath)
             If Not TestNode Is Nothing Then
                 If MigrationError Then
@@ -247,9 +247,9 @@ Module ExecutionModule
             'begin writing the client settings file
             writer.WriteStartDocument()
             writer.WriteStartElement(ClientSettingsTitle)
-            writer.WriteAttributeString("Version", "1.0")
+            writer.WriteAttributeString("Version", CLIENTSETTINGS_XML_FILEVERSION)
 
-            writer.WriteStartElement("ErrorDuringMigration")
+            writer.WriteStartElement(MIGRATION_ERROR_XML_TAG)
             writer.WriteValue("1")
             writer.WriteEndElement()
 

@@ -152,9 +152,8 @@ Public Class FileDirectory
             If (DestinationFolder.Contains("_DEBRAND_APP_DIR_PATH_")) Then
 
                 If String.IsNullOrEmpty(ApplicationClientPath) Then
-                    ' This is the same text as Constants.MIGRATION_RESULTS_FOLDER. The fallback is
-                    ' also stored in ApplicationClientPath, so later lines reuse it.
-                    ApplicationClientPath = "Offboard Information Products\TELDENIAMigrationResult"
+                    ' The fallback is also stored in ApplicationClientPath, so later lines reuse it.
+                    ApplicationClientPath = MIGRATION_RESULTS_FOLDER
                 End If
                 ' replace the _DEBRAND_APP_DIR_PATH_ with the actual path
                 DestinationFolder = DestinationFolder.Replace("_DEBRAND_APP_DIR_PATH_", ApplicationClientPath)

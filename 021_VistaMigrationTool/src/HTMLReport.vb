@@ -164,10 +164,10 @@ Public Class HTMLReport
     Private Function ElapsedTime() As String
         If currentlyLogging Then endTime = GetCurrentMS()
         Dim intRun As Integer = endTime - startTime
-        If intRun < 0 Then intRun += 24 * 60 * 60 * 1000
+        If intRun < 0 Then intRun += 24 * MINUTES_PER_HOUR * SECONDS_PER_MINUTE * MILLISECONDS_PER_SECOND
         ' Example: a run of 1500 ms shows as "1.5 s", and 999 shows as "999 ms".
         If intRun > 999 Then
-            Return Format(intRun / 1000, "#.#") & " s"
+            Return Format(intRun / MILLISECONDS_PER_SECOND, "#.#") & " s"
         Else
             Return intRun & " ms"
         End If
@@ -179,9 +179,9 @@ Public Class HTMLReport
     Private Function GetCurrentMS() As Long
         Dim now As Date = Date.Now
         Dim retVal As Long = now.Millisecond
-        retVal += now.Second * 1000
-        retVal += now.Minute * 60 * 1000
-        retVal += now.Hour * 60 * 60 * 1000
+        retVal += now.Second * MILLISECONDS_PER_SECOND
+        retVal += now.Minute * SECONDS_PER_MINUTE * MILLISECONDS_PER_SECOND
+        retVal += now.Hour * MINUTES_PER_HOUR * SECONDS_PER_MINUTE * MILLISECONDS_PER_SECOND
 
         Return retVal
     End Function

@@ -249,8 +249,8 @@ Public Class Key
             Me.KeySection = _set(1)
             ' This test reads KeyHive, so it must stay after root and hive are set above. Keys
             ' in this hive all share one short directory whatever their section.
-            If Me.KeyHive = "SOFTWARE\Bellatec Inc.\Communication Adapter II" Then
-                Me.ShortXMLDirectory = "CommunicationAdapterII"
+            If Me.KeyHive = SPECIAL_KEY_PARSELINE Then
+                Me.ShortXMLDirectory = SPECIAL_KEY_PARSELINE_REPLACEMENT
             Else
                 Me.ShortXMLDirectory = KeyList.noSpaces(_set(1))
             End If

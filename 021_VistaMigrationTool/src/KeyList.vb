@@ -221,10 +221,10 @@ Public Class KeyList
         xw.WriteStartDocument()
         xw.WriteStartElement(title)
         If targetFile = Key.xml_target.Client_Settings Then
-            xw.WriteAttributeString("Version", "1.0")
+            xw.WriteAttributeString("Version", CLIENTSETTINGS_XML_FILEVERSION)
 
         ElseIf targetFile = Key.xml_target.Common_Settings Then
-            xw.WriteAttributeString("Version", "1.0")
+            xw.WriteAttributeString("Version", COMMONSETTINGS_XML_FILEVERSION)
 
 
         End If
@@ -397,23 +397,23 @@ Public Class KeyList
         Dim subkeys() As String
         Dim i As Integer
         'corrects the xmldirectory for keys that use {CurrentFeature} that are required by CME
-        If tempKey.KeySection = "EngineTuning\{CurrentFeature}" And tempKey.Name = "_ALL_KEYS_" Then
+        If tempKey.KeySection = SPECIAL_KEYSECTION_2 And tempKey.Name = SPECIAL_PARSE_ALL_KEYS Then
             ' Each subkey of EngineTuning becomes its own section. A missing parent key or a
             ' subkey with no values adds nothing, and the template entry itself is never added.
-            EngineTuningAllkey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Bellatec Inc.\STW\Bellatec Electronic Technician\EngineTuning", False)
+            EngineTuningAllkey = Registry.LocalMachine.OpenSubKey(SPECIAL_OPENSUBKEY_2, False)
             If Not EngineTuningAllkey Is Nothing Then
                 subkeys = EngineTuningAllkey.GetSubKeyNames
                 If subkeys.Length > 0 Then
                     For i = 0 To subkeys.Length - 1
-                        Dim thisKeySection As String = "SOFTWARE\Bellatec Inc.\STW\Bellatec Electronic Technician\EngineTuning\" & subkeys(i)
+                        Dim thisKeySection As String = SPECIAL_OPENSUBKEY_2 & "\" & subkeys(i)
                         Dim tempThisSubKey As RegistryKey = Registry.LocalMachine.OpenSubKey(thisKeySection, False)
                         Dim tempStringArray() As String = tempThisSubKey.GetValueNames
                         For j As Integer = 0 To tempStringArray.Length - 1
-                            tempKey.KeyHive = "SOFTWARE\Bellatec Inc.\STW\Bellatec Electronic Technician"
+                            tempKey.KeyHive = SPECIAL_KEYHIVE_2
                             ' Spaces are removed and ":" becomes "_" for the element name: "Mode:
                             ' A 1" gives "EngineTuning\Mode_A1".
-                            tempKey.ShortXMLDirectory = "EngineTuning\" & Replace(noSpaces(subkeys(i)), ":", "_")
-                            tempKey.KeySection = "EngineTuning\" & subkeys(i)
+                            tempKey.ShortXMLDirectory = SPECIAL_XMLDIR_2 & Replace(noSpaces(subkeys(i)), SPECIAL_FIND_2, SPECIAL_REPLACE_2)
+                            tempKey.KeySection = SPECIAL_KEYSECTION_2B & subkeys(i)
                             tempKey.Name = tempStringArray(j)
 
                             tempKey.WasWrittenToXML = False
@@ -422,7 +422,7 @@ Public Class KeyList
                     Next
                 End If
             End If
-        ElseIf tempKey.Name = "_ALL_KEYS_" Then
+        ElseIf tempKey.Name = SPECIAL_PARSE_ALL_KEYS Then
             Dim tempSection As String
             tempSection = tempKey.KeySection
             Dim thisKeySection As String = tempKey.KeyHive & "\" & tempSection
