@@ -733,7 +733,7 @@ Friend Class DBS
                 End If
 
                 'Pad out the store num with a "0"
-                m_StoreNum = woReader.Item("STNO").ToString.Trim.PadLeft(2, "0")
+                m_StoreNum = woReader.Item("STNO").ToString.Trim.PadLeft(DBS_STNO_LENGTH, "0")
 
                 If woReader.Item("STNO").ToString.Trim = "" Then
                     woReader.Close()
@@ -997,7 +997,7 @@ ExitFunction:
                     ' Wrapped to 50 characters to fit the Char(50) NTDA column. Lines is used from
                     ' index 1 to UBound(Lines), so UBound is taken as the line count for the
                     ' limit, the log and m_NotesCount. Element 0 is never posted.
-                    Dim Lines() As String = LineWrap(SegNote, 50)
+                    Dim Lines() As String = LineWrap(SegNote, NOTES_LENGTH_MAX)
                     m_UploadOptions.ErrorLog.WriteInformationMessage(String.Format(My.Resources.RES_NOTES_LENGTH, UBound(Lines)))
 
                     m_NotesCount = m_NotesCount + UBound(Lines)
@@ -1038,7 +1038,7 @@ ExitFunction:
                         NotesCountVal = .ExecuteScalar
                     End With
 
-                    If (NotesCountVal + UBound(Lines)) > 999 Then
+                    If (NotesCountVal + UBound(Lines)) > NOTES_LINES_MAX Then
                         If SRSegment.OperationNumber = String.Empty Then
                             If SegVal.TrimEnd = String.Empty Then
                                 m_UploadOptions.ErrorLog.WriteValidateMessage(String.Format(My.Resources.RES_NOTES_WO_LIMITATION, sr.WorkOrderNumber), String.Empty, String.Empty)
@@ -1048,7 +1048,7 @@ ExitFunction:
                         Else
                             m_UploadOptions.ErrorLog.WriteValidateMessage(String.Format(My.Resources.RES_NOTES_OP_LIMITATION, SRSegment.OperationNumber, SRSegment.Number), String.Empty, String.Empty)
                         End If
-                        m_UploadOptions.ErrorLog.WriteValidateMessage(String.Format(My.Resources.RES_NOTES_LINES_MAX, 999), String.Empty, String.Empty)
+                        m_UploadOptions.ErrorLog.WriteValidateMessage(String.Format(My.Resources.RES_NOTES_LINES_MAX, NOTES_LINES_MAX), String.Empty, String.Empty)
 
                         Return False
                     End If
@@ -1165,7 +1165,7 @@ ExitFunction:
                     ' within 1 to 9. Example: StartIndex 4 with 6 new records uses 4 to 9, and 4 +
                     ' 6 = 10 passes. With 7 new records the sum is 11 and the segment is refused.
                     If ((oSegment.SIMSRecords.StartIndex + oSegment.SIMSRecords.Count) > 10) Then
-                        m_UploadOptions.ErrorLog.WriteValidateMessage(String.Format(My.Resources.RES_SIMS_MAX_ERR, oSegment.Number, CType((10 - 1), Int16)), String.Empty, String.Empty)
+                        m_UploadOptions.ErrorLog.WriteValidateMessage(String.Format(My.Resources.RES_SIMS_MAX_ERR, oSegment.Number, SIM_RECORD_MAX), String.Empty, String.Empty)
                         Return False
                     End If
 
@@ -2229,7 +2229,7 @@ Continue_uploadSMU:
                     Return False
                 End If
 
-                m_StoreNum = Convert.ToString(woReader("STNO")).PadLeft(2, "0")
+                m_StoreNum = Convert.ToString(woReader("STNO")).PadLeft(DBS_STNO_LENGTH, "0")
 
                 If Convert.ToString(woReader("STNO")).Trim = String.Empty Then
                     woReader.Close()
@@ -2454,7 +2454,7 @@ ExitPartCreate:
                     Dim sSegNo As String = Convert.ToString(oSReader.Item("WOSGNO"))
                     If modParseText.IsAlphaNumeric(sSegNo) = False Then
                         m_UploadOptions.ErrorLog.WriteWarningMessage(String.Format(My.Resources.RES_SEG_INVALID, sSegNo))
-                    ElseIf sSegNo.Trim.Length <> 2 Then
+                    ElseIf sSegNo.Trim.Length <> DBS_SEGMENT_LENGTH Then
                         m_UploadOptions.ErrorLog.WriteWarningMessage(String.Format(My.Resources.RES_SEG_SKIPPED, sSegNo.Trim))
                         m_UploadOptions.ErrorLog.WriteWarningMessage(String.Format(My.Resources.RES_SEG_LENGTH_INVALID, sSegNo.Trim))
                     Else
@@ -2480,7 +2480,7 @@ ExitPartCreate:
                                 Dim sOpNo As String = Convert.ToString(oReader.Item("WOOPNO"))
                                 If modParseText.IsAlphaNumeric(sOpNo) = False Then
                                     m_UploadOptions.ErrorLog.WriteWarningMessage(String.Format(My.Resources.RES_OPR_INVALID, sOpNo))
-                                ElseIf sOpNo.Trim.Length <> 2 Then
+                                ElseIf sOpNo.Trim.Length <> DBS_OPERATION_LENGTH Then
                                     m_UploadOptions.ErrorLog.WriteWarningMessage(String.Format(My.Resources.RES_OP_SKIPPED, sOpNo.Trim))
                                     m_UploadOptions.ErrorLog.WriteWarningMessage(String.Format(My.Resources.RES_OP_LENGTH_INVALID, sOpNo.Trim))
 

@@ -59,24 +59,24 @@ Public Class LaborRecords
             With Labor
 
                 'check employee size
-                If .EmployeeId.Length <> 4 Then
+                If .EmployeeId.Length <> LBR_EMP_LENGTH Then
                     fSuccess = False
                     ErrorLog.WriteValidateMessage(My.Resources.RES_EMPID_SIZE_INVALID & Space(1) & My.Resources.RES_EMPID_SIZE, My.Resources.modConstants_HC_EMPLOYEEID, .EmployeeId)
                 End If
 
                 'check labor code size
-                If .Code.Length > 3 Then
+                If .Code.Length > LBR_CODE_LENGTH Then
                     fSuccess = False
                     ' A labour code longer than 3 characters fails. Codes of 1 to 3 characters
                     ' pass.
-                    ErrorLog.WriteValidateMessage(My.Resources.RES_LBR_SIZE_INVALID & Space(1) & (String.Format(My.Resources.RES_VALUE_SIZE, CShort(3))), My.Resources.RES_LABOR_CODE, .Code)
+                    ErrorLog.WriteValidateMessage(My.Resources.RES_LBR_SIZE_INVALID & Space(1) & (String.Format(My.Resources.RES_VALUE_SIZE, LBR_CODE_LENGTH)), My.Resources.RES_LABOR_CODE, .Code)
                 End If
                 'check labor code size
                 If .Code.Length = 0 Then
                     fSuccess = False
                     ' An empty code is logged with its own message, separate from the too-long
                     ' message.
-                    ErrorLog.WriteValidateMessage(My.Resources.RES_LBR_NULL & Space(1) & (String.Format(My.Resources.RES_VALUE_SIZE, CShort(3))), My.Resources.RES_LABOR_CODE, .Code)
+                    ErrorLog.WriteValidateMessage(My.Resources.RES_LBR_NULL & Space(1) & (String.Format(My.Resources.RES_VALUE_SIZE, LBR_CODE_LENGTH)), My.Resources.RES_LABOR_CODE, .Code)
                 End If
 
                 'check overtime indicator size
@@ -84,13 +84,13 @@ Public Class LaborRecords
                     fSuccess = False
                     ' setRecord has already turned "0" into empty, so only indicators longer than
                     ' one character reach this message.
-                    ErrorLog.WriteValidateMessage(My.Resources.RES_LBR_OT_SIZE_INVALID & Space(1) & (String.Format(My.Resources.RES_VALUE_SIZE, CShort(1))), My.Resources.RES_OVERTIME_INDICATOR, .OvertimeIndicator)
+                    ErrorLog.WriteValidateMessage(My.Resources.RES_LBR_OT_SIZE_INVALID & Space(1) & (String.Format(My.Resources.RES_VALUE_SIZE, LBR_OTI_LENGTH)), My.Resources.RES_OVERTIME_INDICATOR, .OvertimeIndicator)
                 End If
 
                 'check man hours size
-                If .ManHours > 99.99D Then
+                If .ManHours > LBR_MAX_MANHOURS Then
                     fSuccess = False
-                    ErrorLog.WriteValidateMessage(My.Resources.RES_LBR_MANHOURS_INVALID & Space(1) & (String.Format(My.Resources.RES_LBR_MANHOURS_MAX, 99.99D)), My.Resources.RES_LBR_MANHOURS, CStr(.ManHours))
+                    ErrorLog.WriteValidateMessage(My.Resources.RES_LBR_MANHOURS_INVALID & Space(1) & (String.Format(My.Resources.RES_LBR_MANHOURS_MAX, LBR_MAX_MANHOURS)), My.Resources.RES_LBR_MANHOURS, CStr(.ManHours))
                 End If
             End With
         Next

@@ -59,7 +59,7 @@ Public Class MiscRecords
 
                 s = .EmployeeId
                 ' The employee id must be exactly 4 characters.
-                If s.Length <> 4 Then
+                If s.Length <> MCM_EMPID_LENGTH Then
                     fSuccess = False
                     ErrorLog.WriteValidateMessage(My.Resources.RES_EMPID_SIZE_INVALID & Space(1) & _
                                                    My.Resources.RES_EMPID_SIZE, My.Resources.modConstants_HC_EMPLOYEEID, s)
@@ -73,7 +73,7 @@ Public Class MiscRecords
 
                 s = .ChargeCode
                 ' The charge code must be exactly 3 characters.
-                If s.Length <> 3 Then
+                If s.Length <> MCM_CHRGCODE_LENGTH Then
                     fSuccess = False
                     ErrorLog.WriteValidateMessage(My.Resources.RES_CRG_SIZE_INVALID & Space(1) & My.Resources.RES_CRG_SIZE, My.Resources.RES_CHARGE_CODE, s)
                 End If
@@ -81,7 +81,7 @@ Public Class MiscRecords
                 s = .Quantity.ToString
                 ' The limit is on the text, sign included: 9999 passes, while 10000 and -1000
                 ' fail.
-                If s.Length > 4 Then
+                If s.Length > MCM_QTY_LENGTH Then
                     fSuccess = False
                     ErrorLog.WriteValidateMessage(My.Resources.RES_MSC_QTY_SIZE_INVALID & Space(1) & My.Resources.RES_MSC_QTY_SIZE, My.Resources.RES_QUANTITY, s)
                 End If
@@ -90,7 +90,7 @@ Public Class MiscRecords
                 ' Cost text may be at most 7 characters in the current culture, counting the
                 ' separator and any trailing zeros Decimal keeps. 1234.56 passes and 12345.67
                 ' fails.
-                If s.Length > 7 Then
+                If s.Length > MCM_COST_LENGTH Then
                     fSuccess = False
                     ErrorLog.WriteValidateMessage(My.Resources.RES_MSC_COST_SIZE_INVALID & Space(1) & My.Resources.RES_MSC_COST_SIZE, My.Resources.RES_COST, s)
                 End If

@@ -168,10 +168,10 @@ Public Class SIMSRecords
 				'	The rules for part numbers in SRUpload should be blank and empty not allowed, 20 maximum bytes.
 				If .PartNo.Length() = 0 Then
 					Validate = False
-                    ErrorLog.WriteValidateMessage(My.Resources.RES_PARTNO_NULL + Space(1) + String.Format(My.Resources.RES_VALUE_SIZE_EQUALORLESS, 20), My.Resources.RES_PARTNO, Rec.PartNo)
-                ElseIf .PartNo.Length > 20 Then
+                    ErrorLog.WriteValidateMessage(My.Resources.RES_PARTNO_NULL + Space(1) + String.Format(My.Resources.RES_VALUE_SIZE_EQUALORLESS, SIM_PARTNUM_LENGTH), My.Resources.RES_PARTNO, Rec.PartNo)
+                ElseIf .PartNo.Length > SIM_PARTNUM_LENGTH Then
                     Validate = False
-                    ErrorLog.WriteValidateMessage(My.Resources.RES_PARTNO_INVALID + Space(1) + String.Format(My.Resources.RES_VALUE_SIZE_EQUALORLESS, 20), My.Resources.RES_PARTNO, Rec.PartNo)
+                    ErrorLog.WriteValidateMessage(My.Resources.RES_PARTNO_INVALID + Space(1) + String.Format(My.Resources.RES_VALUE_SIZE_EQUALORLESS, SIM_PARTNUM_LENGTH), My.Resources.RES_PARTNO, Rec.PartNo)
                 End If
 
                 ' QTY, Required, numeric, must be integer
@@ -217,16 +217,16 @@ Public Class SIMSRecords
                 ' GroupNo is required, 20
                 If .GroupNo.Length = 0 Then
                     Validate = False
-                    ErrorLog.WriteValidateMessage(My.Resources.RES_GROUPNO_NULL + Space(1) + String.Format(My.Resources.RES_VALUE_SIZE, 20), My.Resources.RES_PARTNO + ": " + Rec.PartNo + Space(1) + My.Resources.RES_GROUPNO, Rec.GroupNo)
+                    ErrorLog.WriteValidateMessage(My.Resources.RES_GROUPNO_NULL + Space(1) + String.Format(My.Resources.RES_VALUE_SIZE, SIM_GROUPNO_LENGTH), My.Resources.RES_PARTNO + ": " + Rec.PartNo + Space(1) + My.Resources.RES_GROUPNO, Rec.GroupNo)
                 End If
-                If .GroupNo.Length > 20 Then
+                If .GroupNo.Length > SIM_GROUPNO_LENGTH Then
                     Validate = False
-                    ErrorLog.WriteValidateMessage(My.Resources.RES_GROUPNO_INVALID + Space(1) + String.Format(My.Resources.RES_VALUE_SIZE_EQUALORLESS, 20), My.Resources.RES_PARTNO + ": " + Rec.PartNo + Space(1) + My.Resources.RES_GROUPNO, Rec.GroupNo)
+                    ErrorLog.WriteValidateMessage(My.Resources.RES_GROUPNO_INVALID + Space(1) + String.Format(My.Resources.RES_VALUE_SIZE_EQUALORLESS, SIM_GROUPNO_LENGTH), My.Resources.RES_PARTNO + ": " + Rec.PartNo + Space(1) + My.Resources.RES_GROUPNO, Rec.GroupNo)
                 End If
                 ' Inoperable  flag
-                If .Inoperable.Length > 1 Then
+                If .Inoperable.Length > SIM_INOPERABLE_LENGTH Then
                     Validate = False
-                    ErrorLog.WriteValidateMessage(My.Resources.RES_PRDIOP_INVALID + Space(1) + String.Format(My.Resources.RES_VALUE_SIZE, 1), My.Resources.RES_PARTNO + ": " + Rec.PartNo + Space(1) + My.Resources.RES_PRODUCT_INOPERABLE, Rec.Inoperable)
+                    ErrorLog.WriteValidateMessage(My.Resources.RES_PRDIOP_INVALID + Space(1) + String.Format(My.Resources.RES_VALUE_SIZE, SIM_INOPERABLE_LENGTH), My.Resources.RES_PARTNO + ": " + Rec.PartNo + Space(1) + My.Resources.RES_PRODUCT_INOPERABLE, Rec.Inoperable)
                 End If
                 ' A blank flag matches neither letter, so a missing or unrecognised value is
                 ' reported here.
@@ -235,9 +235,9 @@ Public Class SIMSRecords
                     ErrorLog.WriteValidateMessage(My.Resources.RES_PRDIOP_INVALID + Space(1) + My.Resources.RES_RQD_YESNO, My.Resources.RES_PARTNO + ": " + Rec.PartNo + Space(1) + My.Resources.RES_PRODUCT_INOPERABLE, Rec.Inoperable)
                 End If
                 ' Comment is 20 alpha not required
-                If .Comment.Length > 20 Then
+                If .Comment.Length > SIM_COMMENTS_LENGTH Then
                     Validate = False
-                    ErrorLog.WriteValidateMessage(String.Format(My.Resources.RES_PCF_COMMENT_INVALID, 20), My.Resources.RES_PARTNO, Rec.PartNo)
+                    ErrorLog.WriteValidateMessage(String.Format(My.Resources.RES_PCF_COMMENT_INVALID, SIM_COMMENTS_LENGTH), My.Resources.RES_PARTNO, Rec.PartNo)
                 End If
             End With
 

@@ -53,7 +53,7 @@ Public Class Segment
 
             ' Number must already be set. A segment number passes only at exactly two characters:
             ' "01" passes, while "1" and "001" fail.
-            If Number.Length <> 2 Then
+            If Number.Length <> DBS_SEGMENT_LENGTH Then
                 bAns = False
                 objOptions.ErrorLog.WriteWarningMessage(String.Format(My.Resources.Resources.RES_SEG_LENGTH_INVALID, Number))
             End If
@@ -62,7 +62,7 @@ Public Class Segment
 
             objOptions.ErrorLog.WriteInformationMessage(My.Resources.Resources.RES_OP_VALIDATING & ": " & m_OperationNumber)
 
-            If m_OperationNumber.Length <> 2 Then
+            If m_OperationNumber.Length <> DBS_OPERATION_LENGTH Then
                 bAns = False
                 objOptions.ErrorLog.WriteWarningMessage(String.Format(My.Resources.Resources.RES_OP_LENGTH_INVALID, m_OperationNumber))
             End If

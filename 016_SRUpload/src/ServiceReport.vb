@@ -375,7 +375,7 @@ Public Class ServiceReport
                 objOptions.ErrorLog.WriteValidateMessage(My.Resources.RES_WO_BLANK, My.Resources.modConstants_HC_WORKORDER, m_WorkOrder)
             End If
             ' Work order numbers longer than 10 characters are rejected.
-            If m_WorkOrder.Length > 10 Then
+            If m_WorkOrder.Length > DBS_WORKORDER_LENGTH Then
                 bValidationSuccess = False
                 objOptions.ErrorLog.WriteValidateMessage(My.Resources.RES_WO_LENGTH_INVALID, My.Resources.modConstants_HC_WORKORDER, m_WorkOrder)
             End If
@@ -398,7 +398,7 @@ Public Class ServiceReport
                 objOptions.ErrorLog.WriteValidateMessage(My.Resources.RES_EMPID_BLANK, My.Resources.modConstants_HC_EMPLOYEEID, m_EmployeeID)
             End If
             ' Employee IDs longer than 4 characters are rejected.
-            If m_EmployeeID.Length > 4 Then
+            If m_EmployeeID.Length > DBS_EMPLOYEEID_LENGTH Then
                 bValidationSuccess = False
                 objOptions.ErrorLog.WriteValidateMessage(My.Resources.RES_EMPID_LENGTH_INVALID, My.Resources.modConstants_HC_EMPLOYEEID, m_EmployeeID)
             End If
@@ -422,7 +422,7 @@ Public Class ServiceReport
                 End If
                 ' MeterValue is the integer SMU as text, so a value of 10,000,000 or more has over
                 ' 7 characters and fails. For example 12345678 has 8.
-                If MeterValue.Length > 7 Then
+                If MeterValue.Length > DBS_SMU_LENGTH Then
                     objOptions.ErrorLog.WriteValidateMessage(My.Resources.RES_SMU_SIZE_INVALID + Space(1) + My.Resources.RES_SMU_SIZE, My.Resources.modConstants_HC_SMU, MeterValue)
                     bValidationSuccess = False
                 End If
@@ -438,7 +438,7 @@ Public Class ServiceReport
             ' This loop also visits operation entries, which carry their parent segment's Number.
             For Each XMLSegment In m_colSegs
                 'segment nubmer is always numeric or blank and has 1 or 2 letter
-                If XMLSegment.Number.Length > 2 Then
+                If XMLSegment.Number.Length > DBS_SEGMENT_LENGTH Then
                     bValidationSuccess = False
                     objOptions.ErrorLog.WriteValidateMessage(String.Format(My.Resources.RES_SEG_LENGTH_INVALID, XMLSegment.Number), My.Resources.RES_SEGMENT, XMLSegment.Number)
                 End If

@@ -738,7 +738,7 @@ Public Class UploadOptions
 
             ' One DISPLAY item is written for each of the 24 positions, with the position as ID,
             ' so a saved file always covers every column.
-            For intCount = 1 To 24
+            For intCount = 1 To TOTAL_HEADER_COLUMNS
                 .WriteStartElement("DISPLAY")
                 .WriteElementString("ID", intCount.ToString)
                 .WriteElementString("NAME", CStr(Me.m_Columns(intCount).Name))
@@ -766,7 +766,7 @@ Public Class UploadOptions
     Private Sub LoadDisplayObjects()
         Dim intCount As Int16
         m_Columns = New Collection
-        For intCount = 1 To 24
+        For intCount = 1 To TOTAL_HEADER_COLUMNS
             ' Items are added in order, so the position of each item equals its HeaderColumn
             ' value. Lookups by HeaderColumn and by the ID from the file rely on this.
             m_Columns.Add(New ReportColumn, CStr(intCount))
