@@ -487,10 +487,7 @@ Module ExecutionModule
 
     Public Function GetAllUserApplicationDataPath() As String
 
-        Dim allUsersApplicationDataPath As String = String.Empty
-        allUsersApplicationDataPath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-
-        Return allUsersApplicationDataPath
+        Return Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
 
     End Function
 

@@ -135,8 +135,7 @@ Public Class FileDirectory
 
             ElseIf (DestinationFolder.StartsWith("_DEFAULT_ALLUSERDATA_", System.StringComparison.CurrentCultureIgnoreCase)) Then
 
-                Dim APP_ALLUSERDATA_SHARED_PATH As String = String.Empty
-                APP_ALLUSERDATA_SHARED_PATH = GetAllUserDataSharedPath()
+                Dim APP_ALLUSERDATA_SHARED_PATH As String = GetAllUserDataSharedPath()
 
                 ' check to make sure that the path is present
                 If (Not String.IsNullOrEmpty(APP_ALLUSERDATA_SHARED_PATH)) Then

@@ -196,8 +196,6 @@ Public Class FileList
                 ' error.
                 Return strReply
             End Try
-
-            myZip.Dispose()
         End Using
 
         'Create a HTML table

@@ -208,7 +208,7 @@ Public Class KeyList
         Dim settings As New XmlWriterSettings()
         settings.Indent = True
         settings.NewLineOnAttributes = True
-        settings.IndentChars = (ControlChars.Tab)
+        settings.IndentChars = ControlChars.Tab
         settings.ConformanceLevel = ConformanceLevel.Auto
         'make sure the output directory exists
         parts = Split(fpath, Path.DirectorySeparatorChar)
@@ -270,9 +270,7 @@ Public Class KeyList
 
     End Sub
     Public Shared Function noSpaces(ByVal a As String) As String
-        Dim b As String
-        b = Replace(a, " ", "")
-        Return b
+        Return Replace(a, " ", "")
     End Function
     Public Function ToHTMLReport(ByVal sFont As String) As String
         'creates an html table representing all the information from the array
@@ -432,7 +430,6 @@ Public Class KeyList
             If Not tempThisSubKey Is Nothing Then
                 Dim tempStringArray() As String = tempThisSubKey.GetValueNames
                 For j As Integer = 0 To tempStringArray.Length - 1
-                    tempKey.KeyHive = tempKey.KeyHive
                     tempKey.ShortXMLDirectory = noSpaces(tempSection)
                     tempKey.KeySection = tempSection
                     tempKey.Name = tempStringArray(j)
