@@ -111,10 +111,10 @@ Public Class frmMain
         Dim ur As UploadRecord
         Dim statusDialogResult As DialogResult
         Dim frm As frmStatus
-        Dim bUploadSucceeded As Boolean
+        Dim bReportDone As Boolean
 
         Dim errDialog As New frmErrors
-        bUploadSucceeded = False
+        bReportDone = False
 
         ' setup counters to keep track of the number of files that fail, succeed and
         ' are still pending
@@ -126,7 +126,7 @@ Public Class frmMain
         ' empty or the user chooses to cancel the upload process
         While uploadQ.Count > 0
 
-            bUploadSucceeded = False
+            bReportDone = False
 
             ' get the next service report
             ur = CType(uploadQ.Dequeue(), UploadRecord)
@@ -148,7 +148,7 @@ Public Class frmMain
 
             ' Process a service report until user initiates a Cancel action or 
             ' until the service report is successfully uploaded.
-            While (Not bUploadSucceeded)
+            While (Not bReportDone)
 
 
                 Try
@@ -195,7 +195,7 @@ Public Class frmMain
                                              mController.SR.getFile.Path, g_UploadOptions.MoveServiceReportLocation _
                                              & "\" & mController.SR.getFile.Name), frmResults.MessageType.Message)
                             End If
-                            bUploadSucceeded = True
+                            bReportDone = True
                             iSuccess += 1
 
                         ' Reports still in the queue are left unprocessed. ProcessFiles still
@@ -220,7 +220,7 @@ Public Class frmMain
                                     frmRS.WriteLine(mController.SR.WorkOrderNumber, frmResults.MessageType.Ignored)
                                     ' Set only to leave the inner loop. The report is recorded as
                                     ' ignored, not as a success.
-                                    bUploadSucceeded = True
+                                    bReportDone = True
                                 Case frmErrors.ErrorStatus.Cancel
 
                                     Cursor = Cursors.Arrow
@@ -230,7 +230,7 @@ Public Class frmMain
                                     frmRS.WriteLine(mController.SR.WorkOrderNumber, frmResults.MessageType.Resubmitted)
                                     ' The inner loop runs again with the same record, which now
                                     ' goes through the status dialog.
-                                    bUploadSucceeded = False
+                                    bReportDone = False
                             End Select
 
 
@@ -243,7 +243,7 @@ Public Class frmMain
                             ' This only ends the inner loop for the report. iSuccess is not
                             ' incremented, and the record returns later through the deferred
                             ' branch.
-                            bUploadSucceeded = True
+                            bReportDone = True
 
                     End Select
 
@@ -251,7 +251,7 @@ Public Class frmMain
                 Catch ex As Exception
                     frmRS.WriteLine(ur.reportPath & ": " & ex.Message, frmResults.MessageType.Failed)
                     ' The report is recorded as failed and the inner loop ends.
-                    bUploadSucceeded = True
+                    bReportDone = True
                 End Try
 
             End While
@@ -873,7 +873,7 @@ SetFolderError:
         Dim bDefaultFilePath As Boolean
         Dim dlg As New SaveFileDialog
         Dim sFileErrorPath As String
-        Dim frmErrors As frmDownloadErrors
+        Dim downloadErrDialog As frmDownloadErrors
 
         ' Check to make sure the user entered a Work Order number
         If ValidateWorkOrderEntry() = False Then Return
@@ -963,9 +963,9 @@ SetFolderError:
             Else
                 ' Save mode always ends here, even on success. The success flag tells the dialog
                 ' which kind of result it is showing.
-                frmErrors = New frmDownloadErrors
-                frmErrors.setErrLog(sFileErrorPath, bSucceed)
-                frmErrors.ShowDialog()
+                downloadErrDialog = New frmDownloadErrors
+                downloadErrDialog.setErrLog(sFileErrorPath, bSucceed)
+                downloadErrDialog.ShowDialog()
 
             End If
         End If

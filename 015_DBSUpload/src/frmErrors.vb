@@ -48,11 +48,11 @@ Friend Class frmErrors
     Private Sub cmdMoreInfo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdMoreInfo.Click
         Try
             Dim errFileName As String = GetCommonApplicationDataPath() & "\UPLOADLOG.HTML"
-            Dim xmlFileName As String = GetCommonApplicationDataPath() & "\UploadLog.xsl"
+            Dim xslFileName As String = GetCommonApplicationDataPath() & "\UploadLog.xsl"
 
             ' Writes to the same UPLOADLOG.HTML as Load, differing only in the last argument, so
             ' it replaces the page already shown.
-            XMLLogToHTML(m_ErrorLogFileName, errFileName, xmlFileName, True)
+            XMLLogToHTML(m_ErrorLogFileName, errFileName, xslFileName, True)
 
             If IO.File.Exists(errFileName) Then
                 WebBrowser1.Navigate(errFileName)
@@ -80,9 +80,9 @@ Friend Class frmErrors
                 CopyResourceToApplicationDataPath()
 
                 Dim fileName As String = GetCommonApplicationDataPath() & "\UPLOADLOG.HTML"
-                Dim xmlFileName As String = GetCommonApplicationDataPath() & "\UploadLog.xsl"
+                Dim xslFileName As String = GetCommonApplicationDataPath() & "\UploadLog.xsl"
 
-                XMLLogToHTML(m_ErrorLogFileName, fileName, xmlFileName, False)
+                XMLLogToHTML(m_ErrorLogFileName, fileName, xslFileName, False)
 
                 ' If no page was written, the browser stays blank and no message is shown.
                 If IO.File.Exists(fileName) Then

@@ -507,11 +507,11 @@ Friend Class frmODBCLogon
     End Sub
 
     Private Sub GetDSNsAndDrivers()
-        Dim i1 As Short
-        Dim i2 As Short
-        Dim i3 As Short
+        Dim iResult As Short
+        Dim iDriverLength As Short
+        Dim iDSNLength As Short
         Dim env As IntPtr
-        Dim sDriver, sDesc, sDSN, sTmp As String
+        Dim sDriver, sDesc, sDSN, sDSNName As String
         ' Find the ODBC sources.
         sDSN = String.Empty
         sDriver = String.Empty
@@ -524,20 +524,20 @@ Friend Class frmODBCLogon
             ' Allocate the environment.
             If SQLAllocEnv(env) <> -1 Then
                 ' Set list of DSNs.
-                Do While i1 = SQL_SUCCESS
+                Do While iResult = SQL_SUCCESS
                     ' Each call gets fresh 1024-character buffers, matching the maximum lengths
                     ' passed. The returned lengths then cut the real text out of the padding.
                     sDSN = Space(1024)
                     sDriver = Space(1024)
                     ' Get the next DSN.
-                    i1 = SQLDataSources(env, SQL_FETCH_NEXT, sDSN, 1024, i3, sDriver, 1024, i2)
-                    sTmp = Microsoft.VisualBasic.Left(sDSN, i3)
-                    sDesc = Microsoft.VisualBasic.Left(sDriver, i2)
+                    iResult = SQLDataSources(env, SQL_FETCH_NEXT, sDSN, 1024, iDSNLength, sDriver, 1024, iDriverLength)
+                    sDSNName = Microsoft.VisualBasic.Left(sDSN, iDSNLength)
+                    sDesc = Microsoft.VisualBasic.Left(sDriver, iDriverLength)
                     ' A name that is all blanks is skipped. The final call that ends the loop may
-                    ' write nothing and leave i3 at its previous value, so this check keeps a
+                    ' write nothing and leave iDSNLength at its previous value, so this check keeps a
                     ' blank entry out of the list.
-                    If sTmp <> Space(i3) Then
-                        cboDSNList.Items.Add(sTmp)
+                    If sDSNName <> Space(iDSNLength) Then
+                        cboDSNList.Items.Add(sDSNName)
                     End If
                 Loop
             End If
@@ -590,7 +590,7 @@ Friend Class frmODBCLogon
         lblDisplayNote.Text = My.Resources.frmODBCLogon_lblDisplayNote_Text
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonODBC.Click
+    Private Sub ButtonODBC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonODBC.Click
         Try
             Dim processInfo As New ProcessStartInfo("odbcad32.exe")        'process start info for new process
 

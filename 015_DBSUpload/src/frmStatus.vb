@@ -84,20 +84,20 @@ Public Class frmStatus
 
         ' Eight base steps plus one per enabled optional upload. For example, mileage and labor
         ' enabled and notes set to anything but dbsNoNotes gives 8 + 3 = 11.
-        Dim tmp As Integer = 8
+        Dim stepCount As Integer = 8
         With m_Controller.Options
-            If .MileageUpload = UploadOptions.DBSMileageUpload.DBSUploadMileage Then tmp += 1
-            If .MiscellaneousUpload = UploadOptions.DBSMiscUpload.DBSUploadMisc Then tmp += 1
-            If .LaborSetting = UploadOptions.DBSLaborUpload.DBSUploadlabor Then tmp += 1
+            If .MileageUpload = UploadOptions.DBSMileageUpload.DBSUploadMileage Then stepCount += 1
+            If .MiscellaneousUpload = UploadOptions.DBSMiscUpload.DBSUploadMisc Then stepCount += 1
+            If .LaborSetting = UploadOptions.DBSLaborUpload.DBSUploadlabor Then stepCount += 1
 
             'SIMS and SMU Upload added - July 5, 2007
-            If .SIMSSetting = UploadOptions.DBSSIMSUpload.DBSUploadSIMS Then tmp += 1
-            If .SMUSetting = UploadOptions.DBSSMUUpload.DBSUploadSMU Then tmp += 1
+            If .SIMSSetting = UploadOptions.DBSSIMSUpload.DBSUploadSIMS Then stepCount += 1
+            If .SMUSetting = UploadOptions.DBSSMUUpload.DBSUploadSMU Then stepCount += 1
 
-            If .NotesSetting <> UploadOptions.DBSNotesUpload.dbsNoNotes Then tmp += 1
+            If .NotesSetting <> UploadOptions.DBSNotesUpload.dbsNoNotes Then stepCount += 1
         End With
 
-        ProgressBar1.Maximum = tmp
+        ProgressBar1.Maximum = stepCount
         ProgressBar1.Minimum = 0
         ProgressBar1.Step = 1
 
