@@ -1485,7 +1485,7 @@ Continue_uploadSMU:
                             SPerf = "9999"
                             LaborAct = oLbr.ManHours.ToString(usCulture)
                             ActPerf = oLbr.ManHours.ToString(usCulture)
-                            LaborR = CStr(0)
+                            LaborR = "0"
                             m_UploadOptions.ErrorLog.WriteWarningMessage(My.Resources.RES_LBR_START_END_SAME)
                         Else
                             DontImportLabor = True
@@ -2316,7 +2316,6 @@ Continue_uploadSMU:
     Private Function DownloadParts(ByVal SR As ServiceReport) As Boolean
         Dim oCommand As OdbcCommand
         Dim oReader As OdbcDataReader = Nothing
-        Dim oReader2 As OdbcDataReader = Nothing
 
         ' Reads WOPPART0 ordered by segment and RFDCNO. Each part is added to every Segments entry
         ' whose Number matches the part's segment, which includes that segment's operations.
@@ -2324,8 +2323,7 @@ Continue_uploadSMU:
         Try
             Dim Seg As Segment
             Dim partrec As PartRecord
-            Dim partrecs As New PartRecords
-            Dim newpartrec As New PartRecord
+            Dim newpartrec As PartRecord
             Dim partno As String
             Dim partname As String
             Dim segno As String

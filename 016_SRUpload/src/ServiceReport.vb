@@ -127,12 +127,11 @@ Public Class ServiceReport
             ' No resolver is set, so external DTDs and entities are not fetched while loading.
             XMLDoc.XmlResolver = Nothing
             XMLDoc.Load(fstrm)
+            'Grab the document root element
             XMLElement = XMLDoc.DocumentElement()
             ' The document is fully in memory after Load, so the stream is closed at once and the
             ' file is not held open.
             fstrm.Close()
-            'Grab the document root element
-            XMLElement = CType(XMLDoc.DocumentElement(), XmlElement)
 
             'Version
             sValue = XMLElement.GetAttribute("version")

@@ -158,14 +158,14 @@ Public Class UploadController
             ' Each indicator is True only if its option is enabled and, after the loop below, at
             ' least one matching record exists. For example, labor upload enabled with 0 labor
             ' records across all segments sends LaborIndicator=False.
-            bSIMS = CBool(IIf(Me.m_UploadOptions.SIMSSetting = UploadOptions.DBSSIMSUpload.DBSUploadSIMS, True, False))
-            bSMU = CBool(IIf(Me.m_UploadOptions.SMUSetting = UploadOptions.DBSSMUUpload.DBSUploadSMU, True, False))
-            bLabor = CBool(IIf(Me.m_UploadOptions.LaborSetting = UploadOptions.DBSLaborUpload.DBSUploadlabor, True, False))
+            bSIMS = Me.m_UploadOptions.SIMSSetting = UploadOptions.DBSSIMSUpload.DBSUploadSIMS
+            bSMU = Me.m_UploadOptions.SMUSetting = UploadOptions.DBSSMUUpload.DBSUploadSMU
+            bLabor = Me.m_UploadOptions.LaborSetting = UploadOptions.DBSLaborUpload.DBSUploadlabor
             ' Notes count as enabled for any NotesSetting above zero, and their count comes from
             ' DBS rather than from the segments.
-            bNotes = CBool(IIf(Me.m_UploadOptions.NotesSetting > 0, True, False))
-            bMisc = CBool(IIf(Me.m_UploadOptions.MiscellaneousUpload = UploadOptions.DBSMiscUpload.DBSUploadMisc, True, False))
-            bMileage = CBool(IIf(Me.m_UploadOptions.MileageUpload = UploadOptions.DBSMileageUpload.DBSUploadMileage, True, False))
+            bNotes = Me.m_UploadOptions.NotesSetting > 0
+            bMisc = Me.m_UploadOptions.MiscellaneousUpload = UploadOptions.DBSMiscUpload.DBSUploadMisc
+            bMileage = Me.m_UploadOptions.MileageUpload = UploadOptions.DBSMileageUpload.DBSUploadMileage
             For Each objSegment In Me.m_SR.Segments
                 iLaborCount += objSegment.LaborRecords.Count
                 iSIMSCount += objSegment.SIMSRecords.Count
