@@ -125,23 +125,23 @@ Public Class FileDirectory
 
                 ' As with the source placeholders, an empty result leaves the placeholder text in
                 ' place.
-                Dim APPLICATION_ALLUSERDATA_PATH As String = GetAllUserApplicationDataPath()
+                Dim allUserApplicationDataPath As String = GetAllUserApplicationDataPath()
                 ' check to make sure that the path is present
-                If (Not String.IsNullOrEmpty(APPLICATION_ALLUSERDATA_PATH)) Then
+                If (Not String.IsNullOrEmpty(allUserApplicationDataPath)) Then
 
                     ' replace the _DEFAULT_APPLICATIONDATA_ with the actual path
-                    DestinationFolder = DestinationFolder.Replace("_DEFAULT_APPLICATIONDATA_", APPLICATION_ALLUSERDATA_PATH)
+                    DestinationFolder = DestinationFolder.Replace("_DEFAULT_APPLICATIONDATA_", allUserApplicationDataPath)
                 End If
 
             ElseIf (DestinationFolder.StartsWith("_DEFAULT_ALLUSERDATA_", System.StringComparison.CurrentCultureIgnoreCase)) Then
 
-                Dim APP_ALLUSERDATA_SHARED_PATH As String = GetAllUserDataSharedPath()
+                Dim allUserDataSharedPath As String = GetAllUserDataSharedPath()
 
                 ' check to make sure that the path is present
-                If (Not String.IsNullOrEmpty(APP_ALLUSERDATA_SHARED_PATH)) Then
+                If (Not String.IsNullOrEmpty(allUserDataSharedPath)) Then
 
                     ' replace the _DEFAULT_ALLUSERDATA_ with the actual path
-                    DestinationFolder = DestinationFolder.Replace("_DEFAULT_ALLUSERDATA_", APP_ALLUSERDATA_SHARED_PATH)
+                    DestinationFolder = DestinationFolder.Replace("_DEFAULT_ALLUSERDATA_", allUserDataSharedPath)
                 End If
 
             End If

@@ -36,14 +36,14 @@ Public Class FileList
                     'Start recursively adding subdirectories under the original path
                     Dim dirs() As String = System.IO.Directory.GetDirectories(directoryList(directoryList.Count - 1).SourceFolder, "*", IO.SearchOption.AllDirectories)
 
-                    Dim oldFolders() As String = Split(InputData.InputDataFiles(i), "|")
+                    Dim ruleFields() As String = Split(InputData.InputDataFiles(i), "|")
                     ' folderPattern is the input line minus the text before the first "|", so it
                     ' starts with "|". Example: "C:\Data|D:\Out|*.txt" gives "|D:\Out|*.txt".
                     ' Every subfolder entry gets the same remaining fields.
-                    Dim folderPattern As String = Right(InputData.InputDataFiles(i), Len(InputData.InputDataFiles(i)) - Len(oldFolders(0)))
+                    Dim folderPattern As String = Right(InputData.InputDataFiles(i), Len(InputData.InputDataFiles(i)) - Len(ruleFields(0)))
 
                     'if the destination folder contains a backslash, save the index so the path structure may be mimiced at the destination
-                    Dim iCtr As Integer = InStrRev(directoryList(directoryList.Count - 1).DestinationFolder, slash)
+                    Dim lastSlashPos As Integer = InStrRev(directoryList(directoryList.Count - 1).DestinationFolder, slash)
                     Dim directoryPattern As String = String.Empty
                     Dim rootSource As String = directoryList(directoryList.Count - 1).SourceFolder
 
@@ -52,11 +52,11 @@ Public Class FileList
                         If System.IO.Directory.Exists(directoryList(directoryList.Count - 1).SourceFolder) Then
 
                             'replicates the original folder structure
-                            If iCtr > 0 Then
-                                Dim destPath As String = directoryList(directoryList.Count - 1).DestinationFolder.Substring(iCtr)
+                            If lastSlashPos > 0 Then
+                                Dim destPath As String = directoryList(directoryList.Count - 1).DestinationFolder.Substring(lastSlashPos)
                                 ' This finds the last segment of the destination folder inside the
                                 ' subfolder path, then keeps what follows it. Example: destination
-                                ' "D:\Out" gives iCtr 3 and destPath "Out". For "C:\Src\Out\A\B",
+                                ' "D:\Out" gives lastSlashPos 3 and destPath "Out". For "C:\Src\Out\A\B",
                                 ' idx is 6, then 7, and Substring(11) gives "A\B".
                                 Dim idx As Integer = dirs(j).IndexOf(slash & destPath)
                                 ' A match at position 0 is ignored. With no match,

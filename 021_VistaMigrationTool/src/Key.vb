@@ -203,7 +203,7 @@ Public Class Key
     ''' the reason that makes copying a Key impossible to resolve with a simple assigment. The function
     ''' merely initializes a new' Key object and creates a copy of all its previous ICs.
     ''' </summary>
-    Public Function getCopy() As KEY
+    Public Function getCopy() As Key
         ' Both flags are copied too, so a copy starts in the same found and written state as
         ' its source.
         Dim new_copy As New Key
