@@ -29,7 +29,7 @@ Public Class FileList
             ' folder still stays in directoryList and is reported during migration.
             If System.IO.Directory.Exists(directoryList(directoryList.Count - 1).SourceFolder) = True Then
 
-                'Recursive directory search. The tilde in the input file will activate recursive directory searching
+                'Recursive directory search. A fourth field of "1" in the input line will activate recursive directory searching
                 directoryList(directoryList.Count - 1).GetList()
                 If directoryList(directoryList.Count - 1).SearchSubdirectories = True Then
 

@@ -31,7 +31,7 @@ Public Class Key
 
     Private destinationFile As xml_target = xml_target.Unknown
     ''' <summary>
-    ''' Used in scan.vb as a temporary flag to signal if the key was found (or not) in the specified directory of the registry.
+    ''' Used in KeyList.ReadRegistryValues as a temporary flag to signal if the key was found (or not) in the specified directory of the registry.
     ''' </summary>
     Private keyWasFound As Boolean
 
@@ -134,7 +134,7 @@ Public Class Key
     End Property
 
     ''' <summary>
-    ''' Temporary flag used in scan.vb when trying to locate a section or a key inside the registry directory specified.
+    ''' Temporary flag used in KeyList.ReadRegistryValues when trying to locate a section or a key inside the registry directory specified.
     ''' </summary>
     Public Property IsFoundInRegistry() As Boolean
         Get
