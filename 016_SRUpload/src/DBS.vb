@@ -2328,7 +2328,7 @@ Continue_uploadSMU:
             Dim partname As String
             Dim segno As String
             Dim sSMCS As String
-            Dim iorderdisp As Integer
+            Dim iSegment As Integer
             Dim bOrderIDFound As Boolean
             Dim sOrderID As String
             Dim sORQY As String
@@ -2362,10 +2362,10 @@ Continue_uploadSMU:
 
                         sSMCS = ""
 
-                        ' iorderdisp follows Seg's 1-based position in SR.Segments, so
-                        ' SR.Segments(iorderdisp) is the entry the For Each is on. It advances on
+                        ' iSegment follows Seg's 1-based position in SR.Segments, so
+                        ' SR.Segments(iSegment) is the entry the For Each is on. It advances on
                         ' every pass, matched or not.
-                        iorderdisp = 1
+                        iSegment = 1
 
                         For Each Seg In SR.Segments
                             'Does the segments number match the part's segment
@@ -2382,7 +2382,7 @@ Continue_uploadSMU:
                                     'Does the orderid match
 
                                     If sOrderID = partrec.OrderId Then
-                                        newpartrec = SR.Segments(iorderdisp).PartRecords(iOrderSeq)
+                                        newpartrec = SR.Segments(iSegment).PartRecords(iOrderSeq)
                                         bOrderIDFound = True
                                         GoTo ExitPartCreate
                                     End If
@@ -2394,7 +2394,7 @@ Continue_uploadSMU:
 ExitPartCreate:
 
                                 'Add new part to the part collection
-                                newpartrec = SR.Segments(iorderdisp).PartRecords.Add("")
+                                newpartrec = SR.Segments(iSegment).PartRecords.Add("")
                                 'Transfer data into the part collection
                                 newpartrec.OrderId = sOrderID
                                 newpartrec.PartName = partname
@@ -2403,7 +2403,7 @@ ExitPartCreate:
                                 newpartrec.SMCS = sSMCS
 
                             End If
-                            iorderdisp = iorderdisp + 1
+                            iSegment = iSegment + 1
                         Next
                     End If
 
