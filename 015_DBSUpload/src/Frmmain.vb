@@ -644,8 +644,8 @@ Public Class frmMain
                 ' above.
                 Left = Math.Max(0, .PositionLeft)
                 Top = Math.Max(0, .PositionTop)
-                Width = CInt(Math.Max(500, .Width))
-                Height = CInt(Math.Max(425, .Height))
+                Width = Math.Max(500, .Width)
+                Height = Math.Max(425, .Height)
             End If
             ' A stored width of 0 means no width was saved, so the designer width is kept.
             If .FolderListWidth > 0 Then dirFolderList.Width = .FolderListWidth

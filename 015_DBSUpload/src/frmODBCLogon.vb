@@ -594,11 +594,9 @@ Friend Class frmODBCLogon
         Try
             Dim processInfo As New ProcessStartInfo("odbcad32.exe")        'process start info for new process
 
-            Dim os As OperatingSystem = Environment.OSVersion
-            Dim vs As Version = os.Version
             ' Version 6 and later launches the ODBC administrator with an elevation prompt. If the
             ' user declines it, Start throws and the empty Catch ignores it.
-            If vs.Major >= 6 Then
+            If Environment.OSVersion.Version.Major >= 6 Then
                 processInfo.Verb = "runas"
             End If
 

@@ -170,7 +170,7 @@ Public Class frmStatus
     Private Sub WriteLine(ByVal line As String)
 
         ' Null and empty both become "Blank Line", so every event adds a visible line.
-        If String.IsNullOrEmpty(line) Then line = New String("")
+        If String.IsNullOrEmpty(line) Then line = String.Empty
         If line.Length = 0 Then line = "Blank Line"
 
         line += Environment.NewLine
