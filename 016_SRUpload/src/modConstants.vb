@@ -384,7 +384,7 @@ Module modConstants
     ' Segment element
     Public Const SR_XML_SEGMENTS As String = "SEGMENTS" : ' segments element
     Public Const SR_XML_SEGMENT As String = "SEGMENT" : ' / element for a segment in the XML file
-    Public Const SR_XML_SEGNUM As String = "SEGMENTNO" : ' RGAN-1416
+    Public Const SR_XML_SEGNUM As String = "SEGMENTNO"
     Public Const SR_XML_SEGDESC As String = "SEGMENTDESC"
     Public Const SR_XML_SEGMENTINFO As String = "SEGMENTINFO" : ' / element for segment information
     Public Const SR_XML_JOBCODE As String = "JOBCODE" : ' / job code Category of complaint
@@ -446,7 +446,7 @@ Module modConstants
     Public Const SR_XML_LBRHOURS As String = "MANHOURS" : ' labor field manhours
     Public Const SR_XML_LBRSHIFT As String = "SHIFT" : ' labor field shift (blank = day shift)"4" = night shift
 
-    ' Misc Cost Records ' rgan-598
+    ' Misc Cost Records
     Public Const SR_XML_MISCCOSTSRECS As String = "MISCCOST"
     Public Const SR_XML_MISCCOSTSREC As String = "MISCCOSTSREC"
     Public Const SR_XML_MISCEMPLOYEEID As String = "EMPLOYEEID" ' employee id
