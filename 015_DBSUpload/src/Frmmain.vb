@@ -335,7 +335,7 @@ Public Class frmMain
             If .IsCustomColumnSet Then
                 ' The Columns collection is 1-based. Slots 1 to 3 are built-in grid columns, so
                 ' only slots 4 onward are added as custom columns.
-                For i = 4 To (.Columns.Count())
+                For i = STARTING_CUSTOM_COLUMN To (.Columns.Count())
 
                     If .Columns(i).Visible Then
 
@@ -352,15 +352,15 @@ Public Class frmMain
 
 
             ' Set the column width
-            gridSR.SetColumnWidth(HC_NAME, frmMain.INDEX_UPLOAD_REPORT, CInt(.Columns(1).Width))
-            gridSR.SetColumnWidth(HC_SIZE, frmMain.INDEX_UPLOAD_REPORT, CInt(.Columns(2).Width))
-            gridSR.SetColumnWidth(HC_MODIFIED, frmMain.INDEX_UPLOAD_REPORT, CInt(.Columns(3).Width))
+            gridSR.SetColumnWidth(HC_NAME, frmMain.INDEX_UPLOAD_REPORT, CInt(.Columns(HeaderColumn.Name).Width))
+            gridSR.SetColumnWidth(HC_SIZE, frmMain.INDEX_UPLOAD_REPORT, CInt(.Columns(HeaderColumn.Size).Width))
+            gridSR.SetColumnWidth(HC_MODIFIED, frmMain.INDEX_UPLOAD_REPORT, CInt(.Columns(HeaderColumn.Modified).Width))
             ' Depending on the view, the grid shows either "Modified" or "Date Modified". Both
             ' take their width from slot 3.
-            gridSR.SetColumnWidth(HC_DATEMODIFIED, frmMain.INDEX_UPLOAD_REPORT, CInt(.Columns(3).Width))
+            gridSR.SetColumnWidth(HC_DATEMODIFIED, frmMain.INDEX_UPLOAD_REPORT, CInt(.Columns(HeaderColumn.Modified).Width))
 
             'Handle the cases to hide the Name Column
-            If Not .Columns(1).Visible Then gridSR.SetColumnWidth(HC_NAME, frmMain.INDEX_UPLOAD_REPORT, 0)
+            If Not .Columns(HeaderColumn.Name).Visible Then gridSR.SetColumnWidth(HC_NAME, frmMain.INDEX_UPLOAD_REPORT, 0)
 
             gridSR.RefreshView()
 
@@ -497,30 +497,30 @@ Public Class frmMain
             ' Fixed column slots: 1 to 3 are the built-in Name, Size and Modified columns, and 4
             ' to 24 are custom report fields. The indexes used in CreateReportColumns,
             ' SaveSettings, gridSR_AfterItemAdd and gridSR_BeforeColumnAdd depend on this order.
-            .Columns(1).Name = HC_NAME
-            .Columns(2).Name = HC_SIZE
-            .Columns(3).Name = HC_MODIFIED
-            .Columns(4).Name = HC_WORKORDER
-            .Columns(5).Name = HC_EMPLOYEEID
-            .Columns(6).Name = HC_CUSTOMER
-            .Columns(7).Name = HC_DEALERCODE
-            .Columns(8).Name = HC_MANUFACTURER
-            .Columns(9).Name = HC_SERVICEDATE
-            .Columns(10).Name = HC_MODEL
-            .Columns(11).Name = HC_CUSTOMEREQNO
-            .Columns(12).Name = HC_SERIALNO
-            .Columns(13).Name = HC_SMU
-            .Columns(14).Name = HC_EQUIPMENTLOC
-            .Columns(15).Name = HC_INDATE
-            .Columns(16).Name = HC_PROMISEDATE
-            .Columns(17).Name = HC_OUTDATE
-            .Columns(18).Name = HC_INSTRUCTIONS
-            .Columns(19).Name = HC_VIN
-            .Columns(20).Name = HC_CABTYPE
-            .Columns(21).Name = HC_VEHICLECONFIG
-            .Columns(22).Name = HC_SMUUNIT
-            .Columns(23).Name = HC_ISJOBCOMPLETED
-            .Columns(24).Name = HC_ISTHEREADDITIONALSERVICE
+            .Columns(HeaderColumn.Name).Name = HC_NAME
+            .Columns(HeaderColumn.Size).Name = HC_SIZE
+            .Columns(HeaderColumn.Modified).Name = HC_MODIFIED
+            .Columns(HeaderColumn.WorkOrder).Name = HC_WORKORDER
+            .Columns(HeaderColumn.EmployeeId).Name = HC_EMPLOYEEID
+            .Columns(HeaderColumn.Customer).Name = HC_CUSTOMER
+            .Columns(HeaderColumn.DealerCode).Name = HC_DEALERCODE
+            .Columns(HeaderColumn.Manufacturer).Name = HC_MANUFACTURER
+            .Columns(HeaderColumn.ServiceDate).Name = HC_SERVICEDATE
+            .Columns(HeaderColumn.Model).Name = HC_MODEL
+            .Columns(HeaderColumn.CustomerEqNo).Name = HC_CUSTOMEREQNO
+            .Columns(HeaderColumn.SerialNo).Name = HC_SERIALNO
+            .Columns(HeaderColumn.SMU).Name = HC_SMU
+            .Columns(HeaderColumn.EquipmentLoc).Name = HC_EQUIPMENTLOC
+            .Columns(HeaderColumn.InDate).Name = HC_INDATE
+            .Columns(HeaderColumn.PromiseDate).Name = HC_PROMISEDATE
+            .Columns(HeaderColumn.OutDate).Name = HC_OUTDATE
+            .Columns(HeaderColumn.Instructions).Name = HC_INSTRUCTIONS
+            .Columns(HeaderColumn.VIN).Name = HC_VIN
+            .Columns(HeaderColumn.CabType).Name = HC_CABTYPE
+            .Columns(HeaderColumn.VehicleConfig).Name = HC_VEHICLECONFIG
+            .Columns(HeaderColumn.SMUUnit).Name = HC_SMUUNIT
+            .Columns(HeaderColumn.IsJobCompleted).Name = HC_ISJOBCOMPLETED
+            .Columns(HeaderColumn.IsThereAdditionalService).Name = HC_ISTHEREADDITIONALSERVICE
 
         End With
 
@@ -598,11 +598,11 @@ Public Class frmMain
         ShComboBox1.Dock = DockStyle.Top
         dirFolderList.Dock = DockStyle.Left
         Splitter1.Dock = DockStyle.Left
-        Splitter1.MinExtra = 100
-        Splitter1.MinSize = 75
+        Splitter1.MinExtra = SPLITTER_DEFAULT_MIN_EXTRA
+        Splitter1.MinSize = SPLITTER_DEFAULT_MIN_SIZE
         gridSR.Dock = DockStyle.Fill
         ' The work order entry is limited to 10 characters.
-        txtWorkOrder.MaxLength = 10
+        txtWorkOrder.MaxLength = DBS_WORKORDER_LENGTH
 
         ' Docking is laid out in reverse collection order. Putting the Fill grid first makes it
         ' take only the space left by the top combo, the folder tree and the splitter.
@@ -632,7 +632,7 @@ Public Class frmMain
             dirFolderList.SelectNode(g_UploadOptions.StickyPath, dirFolderList.StartingPIDL, True)
         End If
 
-        Me.MinimumSize = New System.Drawing.Size(500, 425)
+        Me.MinimumSize = New System.Drawing.Size(WINDOW_DEFAULT_WIDTH, WINDOW_DEFAULT_HEIGHT)
         With g_UploadOptions
             WindowState = .WindowState
             ' Only resize the window if the
@@ -644,8 +644,8 @@ Public Class frmMain
                 ' above.
                 Left = Math.Max(0, .PositionLeft)
                 Top = Math.Max(0, .PositionTop)
-                Width = Math.Max(500, .Width)
-                Height = Math.Max(425, .Height)
+                Width = Math.Max(WINDOW_DEFAULT_WIDTH, .Width)
+                Height = Math.Max(WINDOW_DEFAULT_HEIGHT, .Height)
             End If
             ' A stored width of 0 means no width was saved, so the designer width is kept.
             If .FolderListWidth > 0 Then dirFolderList.Width = .FolderListWidth
@@ -783,27 +783,27 @@ SetFolderError:
             End If
             With g_UploadOptions
                 ' Each index must match the slot given to its HC_ name in AssignCurrentCulture.
-                If .Columns(4).Visible Then e.Item.SetColumnText(HC_WORKORDER, -1, sr.WorkOrderNumber)
-                If .Columns(5).Visible Then e.Item.SetColumnText(HC_EMPLOYEEID, -1, sr.EmployeeId)
-                If .Columns(6).Visible Then e.Item.SetColumnText(HC_CUSTOMER, -1, sr.Customer)
-                If .Columns(7).Visible Then e.Item.SetColumnText(HC_DEALERCODE, -1, sr.DealerCode)
-                If .Columns(9).Visible Then e.Item.SetColumnText(HC_SERVICEDATE, -1, CStr(sr.ServiceDate))
-                If .Columns(8).Visible Then e.Item.SetColumnText(HC_MANUFACTURER, -1, sr.Manufacturer)
-                If .Columns(10).Visible Then e.Item.SetColumnText(HC_MODEL, -1, sr.Model)
-                If .Columns(11).Visible Then e.Item.SetColumnText(HC_CUSTOMEREQNO, -1, sr.CustomerEqNo)
-                If .Columns(12).Visible Then e.Item.SetColumnText(HC_SERIALNO, -1, sr.SerialNo)
-                If .Columns(14).Visible Then e.Item.SetColumnText(HC_EQUIPMENTLOC, -1, sr.EquipmentLocation)
-                If .Columns(13).Visible Then e.Item.SetColumnText(HC_SMU, -1, sr.MeterValue)
-                If .Columns(15).Visible Then e.Item.SetColumnText(HC_INDATE, -1, CStr(sr.InDate))
-                If .Columns(16).Visible Then e.Item.SetColumnText(HC_PROMISEDATE, -1, CStr(sr.PromiseDate))
-                If .Columns(17).Visible Then e.Item.SetColumnText(HC_OUTDATE, -1, CStr(sr.OutDate))
-                If .Columns(18).Visible Then e.Item.SetColumnText(HC_INSTRUCTIONS, -1, sr.Instructions)
-                If .Columns(19).Visible Then e.Item.SetColumnText(HC_VIN, -1, sr.VIN)
-                If .Columns(20).Visible Then e.Item.SetColumnText(HC_CABTYPE, -1, sr.CabType)
-                If .Columns(21).Visible Then e.Item.SetColumnText(HC_VEHICLECONFIG, -1, sr.VehicleConfig)
-                If .Columns(22).Visible Then e.Item.SetColumnText(HC_SMUUNIT, -1, sr.SMUUnit)
-                If .Columns(23).Visible Then e.Item.SetColumnText(HC_ISJOBCOMPLETED, -1, sr.IsJobCompleted)
-                If .Columns(24).Visible Then e.Item.SetColumnText(HC_ISTHEREADDITIONALSERVICE, -1, sr.IsThereAdditionalService)
+                If .Columns(HeaderColumn.WorkOrder).Visible Then e.Item.SetColumnText(HC_WORKORDER, -1, sr.WorkOrderNumber)
+                If .Columns(HeaderColumn.EmployeeId).Visible Then e.Item.SetColumnText(HC_EMPLOYEEID, -1, sr.EmployeeId)
+                If .Columns(HeaderColumn.Customer).Visible Then e.Item.SetColumnText(HC_CUSTOMER, -1, sr.Customer)
+                If .Columns(HeaderColumn.DealerCode).Visible Then e.Item.SetColumnText(HC_DEALERCODE, -1, sr.DealerCode)
+                If .Columns(HeaderColumn.ServiceDate).Visible Then e.Item.SetColumnText(HC_SERVICEDATE, -1, CStr(sr.ServiceDate))
+                If .Columns(HeaderColumn.Manufacturer).Visible Then e.Item.SetColumnText(HC_MANUFACTURER, -1, sr.Manufacturer)
+                If .Columns(HeaderColumn.Model).Visible Then e.Item.SetColumnText(HC_MODEL, -1, sr.Model)
+                If .Columns(HeaderColumn.CustomerEqNo).Visible Then e.Item.SetColumnText(HC_CUSTOMEREQNO, -1, sr.CustomerEqNo)
+                If .Columns(HeaderColumn.SerialNo).Visible Then e.Item.SetColumnText(HC_SERIALNO, -1, sr.SerialNo)
+                If .Columns(HeaderColumn.EquipmentLoc).Visible Then e.Item.SetColumnText(HC_EQUIPMENTLOC, -1, sr.EquipmentLocation)
+                If .Columns(HeaderColumn.SMU).Visible Then e.Item.SetColumnText(HC_SMU, -1, sr.MeterValue)
+                If .Columns(HeaderColumn.InDate).Visible Then e.Item.SetColumnText(HC_INDATE, -1, CStr(sr.InDate))
+                If .Columns(HeaderColumn.PromiseDate).Visible Then e.Item.SetColumnText(HC_PROMISEDATE, -1, CStr(sr.PromiseDate))
+                If .Columns(HeaderColumn.OutDate).Visible Then e.Item.SetColumnText(HC_OUTDATE, -1, CStr(sr.OutDate))
+                If .Columns(HeaderColumn.Instructions).Visible Then e.Item.SetColumnText(HC_INSTRUCTIONS, -1, sr.Instructions)
+                If .Columns(HeaderColumn.VIN).Visible Then e.Item.SetColumnText(HC_VIN, -1, sr.VIN)
+                If .Columns(HeaderColumn.CabType).Visible Then e.Item.SetColumnText(HC_CABTYPE, -1, sr.CabType)
+                If .Columns(HeaderColumn.VehicleConfig).Visible Then e.Item.SetColumnText(HC_VEHICLECONFIG, -1, sr.VehicleConfig)
+                If .Columns(HeaderColumn.SMUUnit).Visible Then e.Item.SetColumnText(HC_SMUUNIT, -1, sr.SMUUnit)
+                If .Columns(HeaderColumn.IsJobCompleted).Visible Then e.Item.SetColumnText(HC_ISJOBCOMPLETED, -1, sr.IsJobCompleted)
+                If .Columns(HeaderColumn.IsThereAdditionalService).Visible Then e.Item.SetColumnText(HC_ISTHEREADDITIONALSERVICE, -1, sr.IsThereAdditionalService)
             End With
         End If
 
@@ -814,11 +814,11 @@ SetFolderError:
             ' Both the localized name and the English name are checked, because the column may
             ' arrive under either one. The Type column is always suppressed.
             If e.ColumnName = HC_SIZE Or e.ColumnName = "Size" Then
-                e.Cancel = Not .Columns(2).Visible
+                e.Cancel = Not .Columns(HeaderColumn.Size).Visible
             ElseIf e.ColumnName = HC_MODIFIED Or e.ColumnName = "Modified" Then
-                e.Cancel = Not .Columns(3).Visible
+                e.Cancel = Not .Columns(HeaderColumn.Modified).Visible
             ElseIf e.ColumnName = HC_DATEMODIFIED Or e.ColumnName = "Date Modified" Then
-                e.Cancel = Not .Columns(3).Visible
+                e.Cancel = Not .Columns(HeaderColumn.Modified).Visible
             ElseIf e.ColumnName = HC_TYPE Or e.ColumnName = "Type" Then
                 e.Cancel = True
             End If
@@ -833,7 +833,7 @@ SetFolderError:
         gridSR.SetColumnName("Modified", frmMain.INDEX_UPLOAD_REPORT, HC_MODIFIED)
         gridSR.SetColumnName("Date Modified", frmMain.INDEX_UPLOAD_REPORT, HC_DATEMODIFIED)
         'Handle the cases to hide the Name Column
-        If Not g_UploadOptions.Columns(1).Visible Then gridSR.SetColumnWidth(HC_NAME, frmMain.INDEX_UPLOAD_REPORT, 0)
+        If Not g_UploadOptions.Columns(HeaderColumn.Name).Visible Then gridSR.SetColumnWidth(HC_NAME, frmMain.INDEX_UPLOAD_REPORT, 0)
 
     End Sub
     Private Sub cmdSaveReport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSaveReport.Click

@@ -61,8 +61,7 @@ Friend Class frmODBCLogon
     End Property
 
     ''' <summary>
-    ''' These match the order of tab pages in SSTab1. The code selects tabs with the literals 0, 1
-    ''' and 2 in the same order.
+    ''' These match the order of tab pages in SSTab1. The code selects tabs by these names.
     ''' </summary>
     Const INDEX_DBS_SETTING As Short = 0
     Const INDEX_FILE_MANAGEMENT As Short = 1
@@ -76,7 +75,7 @@ Friend Class frmODBCLogon
 
         ' The designer leaves the second tab selected, so the dialog is switched to the first tab
         ' on every load.
-        SSTab1.SelectedIndex = 0
+        SSTab1.SelectedIndex = INDEX_DBS_SETTING
         txtUID.Text = g_UploadOptions.UserName
         txtPWD.Text = g_UploadOptions.Password
 
@@ -212,17 +211,17 @@ Friend Class frmODBCLogon
             ' When no DSN is chosen, any entered username or password is rejected rather than
             ' silently dropped.
             If UCase(cboDSNList.Text) = "(NONE)" And (txtUID.Text <> String.Empty Or txtPWD.Text <> String.Empty) Then
-                SSTab1.SelectedIndex = 0
+                SSTab1.SelectedIndex = INDEX_DBS_SETTING
                 cboDSNList.Focus()
                 MessageBox.Show(My.Resources.frmODBCLogon_RES_SELECT_DSN, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             ElseIf UCase(cboDSNList.Text) <> "(NONE)" And txtUID.Text = String.Empty Then
-                SSTab1.SelectedIndex = 0
+                SSTab1.SelectedIndex = INDEX_DBS_SETTING
                 txtUID.Focus()
                 MessageBox.Show(My.Resources.frmODBCLogon_RES_ENTER_USERID, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             ElseIf UCase(cboDSNList.Text) <> "(NONE)" And txtPWD.Text = String.Empty Then
-                SSTab1.SelectedIndex = 0
+                SSTab1.SelectedIndex = INDEX_DBS_SETTING
                 txtPWD.Focus()
                 MessageBox.Show(My.Resources.frmODBCLogon_RES_ENTER_PASSWORD, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
@@ -239,7 +238,7 @@ Friend Class frmODBCLogon
             If g_UploadOptions.DBSUpload = True Then
                 ' With upload on, at least one report section must be selected.
                 If Not chkBackground.Checked And Not chkSIMS.Checked And Not chkSMU.Checked And Not chkLabor.Checked And Not chkMileage.Checked And Not chkMiscellaneous.Checked Then
-                    SSTab1.SelectedIndex = 0
+                    SSTab1.SelectedIndex = INDEX_DBS_SETTING
                     chkLabor.Focus()
                     MessageBox.Show(My.Resources.frmODBCLogon_RES_NO_SECTION_SELECTED, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
@@ -247,7 +246,7 @@ Friend Class frmODBCLogon
 
                 If chkBackground.Checked Then
                     If cboNotes.SelectedIndex = -1 Then
-                        SSTab1.SelectedIndex = 0
+                        SSTab1.SelectedIndex = INDEX_DBS_SETTING
                         cboNotes.Focus()
                         MessageBox.Show(My.Resources.frmODBCLogon_RES_NOTETYPE_NOT_SELECTED, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         Exit Sub
@@ -257,7 +256,7 @@ Friend Class frmODBCLogon
                     iNotes = cboNotes.SelectedIndex + 1
 
                     If cboApply.SelectedIndex = -1 Then
-                        SSTab1.SelectedIndex = 0
+                        SSTab1.SelectedIndex = INDEX_DBS_SETTING
                         cboApply.Focus()
                         MessageBox.Show(My.Resources.frmODBCLogon_RES_NOTETYPE_NOT_SELECTED, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         Exit Sub
@@ -275,14 +274,14 @@ Friend Class frmODBCLogon
 
             If chkMoveFile.Checked Then
                 If txtLocation.Text = "" Then
-                    SSTab1.SelectedIndex = 1
+                    SSTab1.SelectedIndex = INDEX_FILE_MANAGEMENT
                     txtLocation.Focus()
                     MessageBox.Show(My.Resources.frmODBCLogon_RES_NO_LOCATION_SELECTED, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
 
                 If Not Directory.Exists(txtLocation.Text) Then
-                    SSTab1.SelectedIndex = 1
+                    SSTab1.SelectedIndex = INDEX_FILE_MANAGEMENT
                     txtLocation.Focus()
                     MessageBox.Show(My.Resources.frmODBCLogon_RES_COMPLETED_FOLDER_NOT_VALID, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
@@ -291,14 +290,14 @@ Friend Class frmODBCLogon
 
             If chkDefaultLocation.Checked Then
                 If txtDefaultLocation.Text.Trim = "" Then
-                    SSTab1.SelectedIndex = 1
+                    SSTab1.SelectedIndex = INDEX_FILE_MANAGEMENT
                     txtDefaultLocation.Focus()
                     MessageBox.Show(My.Resources.frmODBCLogon_RES_DEFAULT_LOCATION_NOT_PROVIDED, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
 
                 If Not Directory.Exists(txtDefaultLocation.Text) Then
-                    SSTab1.SelectedIndex = 1
+                    SSTab1.SelectedIndex = INDEX_FILE_MANAGEMENT
                     txtDefaultLocation.Focus()
                     MessageBox.Show(My.Resources.frmODBCLogon_RES_DEFAULT_LOCATION_NOT_VALID, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
@@ -307,14 +306,14 @@ Friend Class frmODBCLogon
 
             If chkDefaultDownloadLocation.Checked Then
                 If txtDefaultDownloadLocation.Text.Trim = "" Then
-                    SSTab1.SelectedIndex = 1
+                    SSTab1.SelectedIndex = INDEX_FILE_MANAGEMENT
                     txtDefaultDownloadLocation.Focus()
                     MessageBox.Show(My.Resources.frmODBCLogon_RES_DEFAULT_DOWNLOAD_LOCATION_NOT_PROVIDED, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
 
                 If Not Directory.Exists(txtDefaultDownloadLocation.Text) Then
-                    SSTab1.SelectedIndex = 1
+                    SSTab1.SelectedIndex = INDEX_FILE_MANAGEMENT
                     txtDefaultDownloadLocation.Focus()
                     MessageBox.Show(My.Resources.frmODBCLogon_RES_DEFAULT_DOWNLOAD_LOCATION_NOT_VALID, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
@@ -324,7 +323,7 @@ Friend Class frmODBCLogon
 
             ' At least one column must remain visible in the report list.
             If lstDisplay.Items.Count = 0 Then
-                SSTab1.SelectedIndex = 2
+                SSTab1.SelectedIndex = INDEX_DISPLAY_SETTING
                 MessageBox.Show(My.Resources.frmODBCLogon_RES_NO_COLUMN_SELECTED, My.Resources.frmODBCLogon_RES_DBS_UPLOAD_SETTINGS, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
