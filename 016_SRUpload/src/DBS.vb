@@ -2322,17 +2322,14 @@ Continue_uploadSMU:
         ' Returns False when the work order has no parts.
         Try
             Dim Seg As Segment
-            Dim partrec As PartRecord
             Dim newpartrec As PartRecord
             Dim partno As String
             Dim partname As String
             Dim segno As String
             Dim sSMCS As String
             Dim iSegment As Integer
-            Dim bOrderIDFound As Boolean
             Dim sOrderID As String
             Dim sORQY As String
-            Dim iOrderSeq As Integer
             m_UploadOptions.ErrorLog.WriteDebugMessage("Downloading Parts", System.Reflection.MethodBase.GetCurrentMethod.Name)
 
             oCommand = CreatePartsSelectCommand()
@@ -2371,28 +2368,6 @@ Continue_uploadSMU:
                             'Does the segments number match the part's segment
 
                             If segno = Seg.Number Then
-                                bOrderIDFound = False
-                                ' iOrderSeq is likewise the 1-based position of partrec in
-                                ' Seg.PartRecords, so PartRecords(iOrderSeq) is the record just
-                                ' compared.
-                                iOrderSeq = 1
-
-                                For Each partrec In Seg.PartRecords
-
-                                    'Does the orderid match
-
-                                    If sOrderID = partrec.OrderId Then
-                                        newpartrec = SR.Segments(iSegment).PartRecords(iOrderSeq)
-                                        bOrderIDFound = True
-                                        GoTo ExitPartCreate
-                                    End If
-
-                                    iOrderSeq = iOrderSeq + 1
-
-                                Next
-
-ExitPartCreate:
-
                                 'Add new part to the part collection
                                 newpartrec = SR.Segments(iSegment).PartRecords.Add("")
                                 'Transfer data into the part collection
