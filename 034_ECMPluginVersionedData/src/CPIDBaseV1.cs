@@ -181,8 +181,8 @@ namespace ECMPlugin.VersionedData
         }
       }
 
-      // Padding to fNewSize is appended after the significant bytes, but the switch below uses the
-      // unpadded fSize.
+      // Padding to fNewSize goes in front of the significant bytes, so the value is kept; for
+      // example 0x30000F541 becomes {00, 00, 00, 03, 00, 00, F5, 41}, a qualified identifier.
       if (fSize >= 5)   // Qualified
         fNewSize = 8;
       else if (fSize >= 3) // Sublisted 2-byte
@@ -193,11 +193,10 @@ namespace ECMPlugin.VersionedData
         fNewSize = 1;
 
       for (int i = fSize; i < fNewSize; i++)
-        fPIDAttribute.Add(0);
+        fPIDAttribute.Insert(0, 0);
 
-      // Counts 5 to 7 reach the default case and keep only the first byte; 0 reaches it too and
-      // reads the zero padding byte, giving base identifier 0.
-      switch (fSize)
+      // A count of 0 is padded to one zero byte and gives base identifier 0.
+      switch (fNewSize)
       {
         case 8:
           fRetVal = new CQualifiedPIDV1((ushort)((fPIDAttribute[0] << 8) | fPIDAttribute[1]),

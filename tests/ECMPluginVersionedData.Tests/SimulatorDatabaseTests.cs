@@ -259,6 +259,21 @@ public class SimulatorDatabaseTests
     }
 
     [Fact]
+    public void APIDWithFiveSignificantBytesIsAQualifiedPIDOfTheSameValue()
+    {
+        WithDatabase(Database =>
+        {
+            CPluginDatabaseV1 CDL = Database.CreatePluginDatabase(0, DATALINK.CDL, Application, CDLECM, 1);
+            IPIDBaseV1 Value;
+
+            // Qualifier parameter 0, sublist 3, reference PID 0xF541: no value stored, so the PID object is made from the tag.
+            CDL.GetPIDValue(DATALINK.CDL, 0x30000F541, out Value);
+            Assert.IsType<CQualifiedPIDV1>(Value);
+            Assert.Equal(0x30000F541ul, Value.PID);
+        });
+    }
+
+    [Fact]
     public void SimulatesTheJ1939EngineSpeedRisingEachSecond()
     {
         WithDatabase(Database =>
