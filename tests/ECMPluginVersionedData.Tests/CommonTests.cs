@@ -1,4 +1,6 @@
+using System;
 using System.Collections.Generic;
+using System.Reflection;
 using System.Windows.Forms;
 using Common;
 using Common.DataType;
@@ -24,6 +26,17 @@ public class CommonTests
         // From index 4: a six-byte header whose substructure length of 4 needs 10 bytes, but only 8 follow.
         List<byte> Bytes = new List<byte> { 0xAA, 0xAA, 0xAA, 0xAA, 1, 0, 0, 8, 0, 4, 0, 0 };
         Assert.False(CGIDEncoding.ContainsEncoding(Bytes, 4, null, out Count));
+    }
+
+    [Fact]
+    public void AnOffsetOfTwoBytesIsReadMostSignificantFirst()
+    {
+        CGIDEncoding Encoding = (CGIDEncoding)Activator.CreateInstance(typeof(CGIDEncoding), true);
+
+        // 16-bit unsigned with offset: scaling 1, unit 0, sign byte 0x80, offset bytes 0x01 0x02.
+        typeof(CGIDEncoding).GetField("m_Encoding", BindingFlags.NonPublic | BindingFlags.Instance)
+            .SetValue(Encoding, new List<byte> { 2, 0, 0, 16, 4, 5, 1, 0, 0x80, 1, 2 });
+        Assert.Equal(-258, Encoding.Offset);
     }
 
     [Fact]

@@ -374,11 +374,11 @@ namespace Common.DataType
                     {
                         Multiplier = 1;
                     }
-                    // The offset is the sum of bytes 3 and up, not a positional value; for example
-                    // bytes 0x01, 0x02 give 3, and with byte 2 at 0x80 the result is -3.
+                    // Bytes 3 and up hold the offset, most significant first; for example bytes
+                    // 0x01, 0x02 give 258, and with byte 2 at 0x80 the result is -258.
                     for (int i = 3; i < SubstructureLength; i++)
                     {
-                        Offset += Substructure[i];
+                        Offset = (Offset << 8) + Substructure[i];
                     }
                 }
                 return Offset * Multiplier;
