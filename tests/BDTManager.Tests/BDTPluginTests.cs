@@ -157,6 +157,18 @@ public class BDTPluginTests : IDisposable
         Assert.Equal(FromJ1939 + "8D 20 10 01 31 FF FF FF", Ask(J1939, ToJ1939 + "8C 10 20 01 31"));
     }
 
+    [Fact]
+    public void ADependentValueBlockWritesItsCountBeforeItsValues()
+    {
+        // GID 7: unsigned 16-bit values with scale index 1 and unit index 0 of the simulator database.
+        Common.Static.Managers.Manager<IPluginDatabaseInterfaceV1, BDTManager.CBDTPluginManager>.ManagedObject = SimulatorProgram.ECMs(Trainer)[0].DataManager;
+        BDTManager.CDependentVarBlock Block = new BDTManager.CDependentVarBlock(7, new List<byte> { 2, 0, 0, 0x10, 3, 2, 1, 0 }, 2);
+        Block.SetDecodedData(new List<double> { 5, 6 });
+
+        // Block 0x4220, the GID (ID, then its encoding), the count 2, then the two values.
+        Assert.Equal("42 20 00 00 00 07 02 00 00 10 03 02 01 00 00 02 00 05 00 06", Hex(Block.GetRawData().ToArray()));
+    }
+
     // The CDL ECM (instance 0) and the domain its BDT plug-in (the Plugins row) was loaded into.
     private static readonly Guid BDTPlugin = new Guid("AE9F1FFA-FFEC-4971-93DA-C8A7DE2D3C06");
 

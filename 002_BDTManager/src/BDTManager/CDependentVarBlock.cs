@@ -106,17 +106,16 @@ namespace BDTManager
         {
             List<byte> ReturnValue = new List<byte>();
 
-            // Layout: block ID, GID raw data, each encoded value, then the count written at the
-            // end.
+            // Layout: block ID, GID raw data, the count, then each encoded value.
             ReturnValue.AddRange(Common.CConversions.UInt16ToList(m_BLOCKID, true));
             ReturnValue.AddRange(this.m_BaseGID.GetRawData());
+            ReturnValue.AddRange(Common.CConversions.UInt16ToList(this.m_NumberCount, true));
             // Requires DataPoints to hold at least NumberCount values.
             for (int Counter = 0; Counter < this.NumberCount; Counter++)
             {
                 ReturnValue.AddRange(this.m_BaseGID.Encode(this.m_DataPoints[Counter]));
             }
 
-            ReturnValue.AddRange(Common.CConversions.UInt16ToList(this.m_NumberCount, true));
             return ReturnValue;
         }
 
