@@ -208,6 +208,20 @@ namespace MasterInstaller.Tests
         }
 
         [Fact]
+        public void Uninstall_LeavesTheProductFolderOnTheMedia()
+        {
+            string path = LaunchpadMedia();
+            media.Installed(Launchpad, "10.1.0.0", "");
+            InstallTool tool = media.Tool();
+            Media.App(tool, "STW Launchpad").Action = STWInstallActions.Uninstall;
+
+            Media.Install(tool);
+
+            Assert.Null(media.InstalledProduct(Launchpad));
+            Assert.True(File.Exists(Path.Combine(path, "Setup.exe")));
+        }
+
+        [Fact]
         public void EtUpgrade_RemovesTheOldStandaloneEtFirst()
         {
             EtMedia();

@@ -413,9 +413,9 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
             {
                 InstallingState = STWInstallerState.Failed;
             }
-            // EmptyMedia is true when the media was copied to a temp folder, or when the action
-            // was Uninstall or Ignore. After a successful run SourcePath is deleted, and delete
-            // errors are ignored so they cannot change the result.
+            // EmptyMedia is true only when the media was copied to a temp folder. After a
+            // successful run SourcePath is deleted, and delete errors are ignored so they cannot
+            // change the result.
             if (EmptyMedia && InstallingState == STWInstallerState.Completed)
             {
                 logger.Add("Deleting the local directory: " + SourcePath);
@@ -777,7 +777,7 @@ namespace Bellatec.MasterInstaller.BusinessLogic.Installers
         protected virtual bool CopyInstallLocally()
         {
             if (Action == STWInstallActions.Ignore || Action == STWInstallActions.Uninstall)
-                return true;
+                return false;
 
             DriveType mediaType;
 
