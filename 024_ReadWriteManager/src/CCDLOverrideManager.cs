@@ -159,10 +159,10 @@ namespace ReadWriteManager
                             {
                                 continue;
                             }
-                            // The high bit of the first data byte turns the override on, and a
-                            // clear bit turns it off. Each PID is tracked once, so it can be
-                            // released in End.
-                            if ((Data.GetByte(0) & 128) == 128)
+                            // The high bit of the most significant data byte (the last one when
+                            // LSBFirst is set) turns the override on, and a clear bit turns it
+                            // off. Each PID is tracked once, so it can be released in End.
+                            if ((Data.GetByte(PIDAttributes.LSBFirst ? Data.Count - 1 : 0) & 128) == 128)
                             {
                                 if (!PID.Overridden)
                                 {

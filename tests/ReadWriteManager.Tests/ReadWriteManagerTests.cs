@@ -23,7 +23,14 @@ public class ReadWriteManagerTests : IDisposable
 {
     private const T_DATALINK CDL = T_DATALINK.T_DATALINK_CDL, ATA = T_DATALINK.T_DATALINK_TA, J1939 = T_DATALINK.T_DATALINK_J1939;
     private static readonly Guid ReadWrite = new Guid("2B6E8F96-B111-4E57-89BF-934EF26BF6E7");
-    private static readonly string ProgramDirectory = SimulatorProgram.Create("");
+    // Added to the shipped database: an overridable PID kept least significant byte first (0xF543), linked through
+    // the custom string of its item to item 103 (0xF544).
+    private static readonly string ProgramDirectory = SimulatorProgram.Create(
+        "INSERT INTO PIDAttributes VALUES (3, 0, 0xF543, 2, 'N', 'N', 0, 0, 0, 1, 1, 'N', 'N', 0, 4000, 0, 4000, 0, 4000, 'N', 'Y', 0, 'Y');\n" +
+        "INSERT INTO PIDAttributes VALUES (3, 0, 0xF544, 2, 'N', 'N', 0, 0, 0, 1, 1, 'N', 'N', 0, 4000, 0, 4000, 0, 4000, 'N', 'N', 0, 'Y');\n" +
+        "INSERT INTO PIDValues VALUES (3, 1001, 0xF543, 'B80B');\nINSERT INTO PIDValues VALUES (3, 1001, 0xF544, '6400');\n" +
+        "INSERT INTO Items VALUES (3, 1, 103, 1);\nINSERT INTO Items VALUES (3, 1, 104, 1);\n" +
+        "INSERT INTO ItemAttributes VALUES (3, 0, 103, 1, 0xF544, '', 2);\nINSERT INTO ItemAttributes VALUES (3, 0, 104, 1, 0xF543, '103', 2);");
     private readonly CComTrainer Trainer = SimulatorProgram.Start(ProgramDirectory);
     private WindowDriver Driver;
     private Thread UI;
@@ -213,6 +220,19 @@ public class ReadWriteManagerTests : IDisposable
         Assert.False(Desired.Overridden || Linked.Overridden);
         // Released, 0xF540 has its value from before the session again.
         Assert.Equal("24 80 F5 40 0B B8", Ask(CDL, "80 24 60 F5 40"));
+    }
+
+    [Fact]
+    public void AnOverrideOfAPIDKeptLeastSignificantByteFirstFindsItsFlagInTheLastByte()
+    {
+        IPIDBaseV1 Linked;
+
+        Ask(CDL, "80 24 B2 00 F0 11 AA");
+        // 50 87 is 0x8750: 0x0750 with the override bit.
+        Assert.Equal("24 80 F5 43 50 87", Ask(CDL, "80 24 B2 00 F5 43 50 87"));
+        ECMs[0].DataManager.GetPIDValue(DATALINK.CDL, 0xF544, out Linked);
+        Assert.True(Linked.Overridden);
+        Assert.Equal("50 07", SimulatorProgram.Value(Trainer, 0, 0xF544));
     }
 
     [Fact]
