@@ -47,7 +47,7 @@ namespace ReadWriteManager
                     m_RealTimeClock = DateTime.FromFileTimeUtc((long)lPIDData.PIDData.GetQWORD(0));
                 // Baseline for the first elapsed-time step. It must be set before the timer
                 // starts, or the first tick would add a wrong interval.
-                m_LastClockUpdate = DateTime.Now;
+                m_LastClockUpdate = DateTime.UtcNow;
 
                 SetupTimer(m_SECONDTIMER, 1000);
             }
@@ -105,8 +105,8 @@ namespace ReadWriteManager
             {
                 case m_SECONDTIMER: //Update the real time clock with the current time and update the Plugin DB.
                     lDataStream = Manager<IObjectFactoryV1, ReadWritePluginManager>.ManagedObject.CreateObject<IByteDataV1>();
-                    lCurrentClockUpdate = DateTime.Now;
-                    // Moves the clock forward by the measured wall time since the last tick
+                    lCurrentClockUpdate = DateTime.UtcNow;
+                    // Moves the clock forward by the measured UTC time since the last tick
                     // instead of setting it to now. This keeps any offset a service tool wrote,
                     // and late timer ticks don't add drift. For example, a clock set to 08:00
                     // stays one hour behind when the host reaches 09:00.
