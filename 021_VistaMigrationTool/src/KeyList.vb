@@ -149,7 +149,9 @@ Public Class KeyList
             If keyArray(i).KeySection <> "" Then
                 keySection &= "\" & keyArray(i).KeySection
             End If
-            keyArray(i).IsFoundInRegistry = ExecutionModule.keyExists(keyArray(i).KeyRoot, keySection, keyArray(i).Name)
+            ' A key's default (unnamed) value, which _ALL_KEYS_ also lists, has no name to write as
+            ' an element, so it is left out.
+            keyArray(i).IsFoundInRegistry = keyArray(i).Name <> "" AndAlso ExecutionModule.keyExists(keyArray(i).KeyRoot, keySection, keyArray(i).Name)
             If keyArray(i).IsFoundInRegistry Then
                 storedString = ExecutionModule.getKeyValue(keyArray(i).KeyRoot, keySection, keyArray(i).Name)
                 ' XML element names cannot start with a digit. The renamed Name is kept in the

@@ -59,6 +59,22 @@ Public Class MigrationTests
     End Sub
 
     <Fact>
+    Public Sub A_default_value_in_an_all_keys_section_does_not_stop_the_registry_copy()
+        Using toolbar = Registry.LocalMachine.OpenSubKey(DebrandKey & "\Toolbar", True)
+            toolbar.SetValue("", "Toolbar")
+            toolbar.Flush()
+            Try
+                RunToEnd(FullRun())
+            Finally
+                toolbar.DeleteValue("", False)
+            End Try
+        End Using
+
+        Dim client As New XmlDocument : client.Load(Path.Combine(Out, "ClientSettings.xml"))
+        Assert.Equal("Flash", client.SelectSingleNode("/ClientSettings/Toolbar/Button1").InnerText)
+    End Sub
+
+    <Fact>
     Public Sub Old_data_files_are_zipped_and_moved_to_the_shared_folders()
         Dim mpd = OldFile("engine.mpd"), trial = OldFile("Sea Trial/2008/trial0.txt"), user = OldFile("Data/STPLUser1.ocd")
         Dim kept = OldFile("readme.txt")
