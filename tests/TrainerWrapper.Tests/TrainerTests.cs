@@ -130,6 +130,39 @@ public class TrainerTests : IDisposable
     }
 
     [Fact]
+    public void APluginWhoseAssemblyCannotBeLoadedIsLeftOutAndTheOthersLoad()
+    {
+        Trainer.CloseTrainer();
+        Closed = true;
+        string Program = SimulatorProgram.Create(
+            "INSERT INTO Plugins VALUES ('6D1B3A52-3C84-4A43-9E39-0E0C3B7C1A03', 'Broken.Plugin', 'Test', 'Broken.dll', 1, 'Y');\n" +
+            "INSERT INTO Plugins VALUES ('" + ReadAnswerID + "', 'TrainerWrapperTests.ReadAnswerPlugin', 'Test', 'TrainerWrapper.Tests.dll', 5, 'Y');\n");
+        File.WriteAllText(Path.Combine(Program, "Broken.dll"), "not an assembly");
+
+        CComTrainer Other = SimulatorProgram.Start(Program);
+        try
+        {
+            Assert.Equal(CDLAnswer, Ask(T_DATALINK.T_DATALINK_CDL, CDLRead));
+        }
+        finally
+        {
+            Other.StopCurrentApplication();
+            Other.CloseTrainer();
+        }
+    }
+
+    [Fact]
+    public void AMessageWaitedForWithATimeOutReachesTheCaller()
+    {
+        Common.CMessageQueue Queue = new Common.CMessageQueue();
+        ECMPlugin.Views.Interfaces.IDataLinkMessageV1 Sent = new ECMPlugin.VersionedData.Messages.CCDLMessageV1(CDLRead, CDLRead.Length), Received = null;
+
+        Queue.Enqueue(Sent);
+        Assert.Equal((int)Common.CMessageQueue.Handles.QueueHandle, Queue.WaitForMessage(TimeOut, ref Received));
+        Assert.Same(Sent, Received);
+    }
+
+    [Fact]
     public void StopCurrentApplicationStopsTheECMs()
     {
         Trainer.StartApplication(1);

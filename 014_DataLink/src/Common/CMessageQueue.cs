@@ -45,10 +45,9 @@ namespace Common
         }
 
         /// <summary>
-        /// Message is passed by value, so a dequeued message is lost to the caller. The return
-        /// value is WaitHandle.WaitTimeout when the time runs out.
+        /// The return value is WaitHandle.WaitTimeout when the time runs out.
         /// </summary>
-        public int WaitForMessage(int TimeOut, IDataLinkMessageV1 Message)
+        public int WaitForMessage(int TimeOut, ref IDataLinkMessageV1 Message)
         {
             int Index = -1;
             Index = WaitHandle.WaitAny(m_Handles, TimeOut, false);

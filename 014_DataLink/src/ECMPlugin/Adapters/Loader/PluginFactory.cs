@@ -384,8 +384,16 @@ namespace ECMPlugin.Adapters.Loader
                     if (!ThisPluginFactory.m_AllPlugins.ContainsKey(UniqueID) && File.Exists(Path.Combine(ThisPluginFactory.m_ExecutionPath, ThisPlugin.PluginPath)))
                     {
                         // PluginPath is taken as relative to ExecutionPath. If it is already
-                        // absolute, Path.Combine returns it unchanged.
-                        PluginAssembly = Assembly.LoadFrom(Path.Combine(ThisPluginFactory.m_ExecutionPath, ThisPlugin.PluginPath));
+                        // absolute, Path.Combine returns it unchanged. A file that is no loadable
+                        // assembly is left out like one that is not installed.
+                        try
+                        {
+                            PluginAssembly = Assembly.LoadFrom(Path.Combine(ThisPluginFactory.m_ExecutionPath, ThisPlugin.PluginPath));
+                        }
+                        catch (Exception)
+                        {
+                            continue;
+                        }
                         PluginType = PluginAssembly.GetType(ThisPlugin.PluginName, false);
 
                         // A plugin is left out without an error in three cases: the type name is
