@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using ECMPlugin.Adapters;
 using ECMPlugin.Adapters.Loader;
 using ECMPlugin.VersionedData.Messages;
@@ -69,6 +70,13 @@ namespace ECMPluginAdapters.Tests
             {
                 AppDomain.Unload(Domain);
             }
+        }
+
+        [Fact]
+        public void EachFPSModeIsShownByItsOwnName()
+        {
+            // As a list of the modes (the read/write window's FPS mode box) shows them.
+            Assert.Equal(Enum.GetNames(typeof(FPSMODE)), Enum.GetValues(typeof(FPSMODE)).Cast<FPSMODE>().Select(Mode => Mode.ToString()));
         }
     }
 }

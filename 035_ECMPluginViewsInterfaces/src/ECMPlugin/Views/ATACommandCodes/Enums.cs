@@ -196,10 +196,6 @@ namespace ECMPlugin.Views.Enums
     NONE = 8
   }//End Enum
 
-  /// <summary>
-  /// Auto and ErrorStatus both equal 2, so the two cannot be told apart from the value alone, and
-  /// ToString gives only one of the names.
-  /// </summary>
   public enum FPSMODE : int
   {
     /// <summary>
@@ -220,7 +216,7 @@ namespace ECMPlugin.Views.Enums
     /// <summary>
     /// Error status; ErrorSeed == ErrorValidation == false. -> Communication fail, invalid state transition
     /// </summary>
-    ErrorStatus = 2,
+    ErrorStatus = 5,
 
     /// <summary>
     /// Error seed; ErrorValidation == false. -> Incorrect seed length, invalid seed (Refer 4.8.4.2.6 of J1939-71)
@@ -232,7 +228,7 @@ namespace ECMPlugin.Views.Enums
     /// </summary>
     ErrorValidation = 4,
 
-    FPS = 5
+    FPS = 6
   }//End Enum
 
   /// <summary>
