@@ -565,6 +565,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
         /// </summary>
         public void SaveToDB()
         {
+            fileOperationSucceeded = false;
             try
             {
                 foreach (DataRow dr in mDataTable.Rows)
@@ -578,6 +579,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 }
 
                 mDataAccess.Update();
+                fileOperationSucceeded = true;
                 // Refresh the table,so that we are not left with extra columns used in preferences
                 RetrieveFromDB();
             }

@@ -441,6 +441,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 		/// </summary>
 		public void SaveToDB()
 		{
+			fileOperationSucceeded = false;
 			try
 			{
                 foreach (DataRow row in mDataTable.Rows)
@@ -452,6 +453,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 }
 
 				mDataAccess.Update();
+				fileOperationSucceeded = true;
 	
 				//retrieve the data with the updated values
 				RetrieveFromDB();

@@ -792,6 +792,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 		/// </summary>
 		public void SaveToDB()
 		{
+			fileOperationSucceeded = false;
 			try 
 			{
 				// Add the foreign key to the table before saving
@@ -808,6 +809,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
                     }
 				}
 				mDataAccess.Update();
+				fileOperationSucceeded = true;
 				//After save again retrieve from table
 				RetrieveFromDB();
 			}

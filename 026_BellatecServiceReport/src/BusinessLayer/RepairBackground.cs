@@ -428,6 +428,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 		/// </summary>
 		public void SaveToDB()
 		{
+			this.fileOperationSucceeded = false;
 			try
 			{
 				foreach(DataRow dr in mDataTable.Rows)
@@ -440,6 +441,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 					}
 				}
 				mDataAccess.Update();
+				this.fileOperationSucceeded = true;
 				// Retrieve the Dataset from the DB after saving the data
 				RetrieveFromDB();
 			}

@@ -1337,7 +1337,8 @@ namespace Bellatec.ServiceReport.BusinessLayer
 					SegmentInfoSection.SaveToDB();
 
 				// These sections log a failed save and clear their flag instead of throwing.
-				if (!MiscCostsSection.FileOperationSucceeded || !SegmentInfoSection.FileOperationSucceeded)
+				if (!MiscCostsSection.FileOperationSucceeded || !SegmentInfoSection.FileOperationSucceeded || !LaborSection.FileOperationSucceeded
+					|| !MileageSection.FileOperationSucceeded || !PCFSection.FileOperationSucceeded || !RepairBackgroundSection.FileOperationSucceeded)
 					throw new Exception("A section could not be saved");
 
 				// Throws if the current selection was removed by the save; the exception is logged
