@@ -114,6 +114,36 @@ namespace ServiceReport.Tests
             Assert.Equal(1, Db("SELECT COUNT(*) FROM WorkOrder WHERE WorkOrder = @wo", wo));
         }
 
+        /// <summary>A section whose stored row another program removed cannot be written: the save says so.</summary>
+        [Fact]
+        public void SaveToDB_FailsWhenASectionCannotBeWritten()
+        {
+            string wo = WorkOrder("WO-GONE");
+            ComboBox jobCompleted = null;
+            fx.Ui(() =>
+            {
+                NewReport(wo);
+                jobCompleted = Find<ComboBox>(Find<Control>(fx.Editor, "mWorkOrderClosingUC"), "cboIsJobCompleted");
+                Type(Field("mRepairBackgroundUC", "txtCustomerComplaint"), "Engine stalls");
+                Assert.True(fx.Editor.SaveToDB());
+            });
+            Db("DELETE FROM RepairBackground WHERE WOID = " + LastReport, wo);
+            fx.Ui(() =>
+            {
+                Type(Field("mRepairBackgroundUC", "txtCustomerComplaint"), "Engine stalls when hot");
+                Assert.False(fx.Editor.SaveToDB());
+                NewReport(wo);
+                Assert.True(fx.Editor.SaveToDB());
+            });
+            Db("DELETE FROM WorkorderClosing WHERE WOID = " + LastReport, wo);
+            fx.Ui(() =>
+            {
+                jobCompleted.SelectedValue = "Yes";
+                jobCompleted.DataBindings["SelectedValue"].WriteValue();
+                Assert.False(fx.Editor.SaveToDB());
+            });
+        }
+
         /// <summary>Labour and a parts order (a SIS parts file) in the selected segment.</summary>
         private void AddLaborAndParts(string segment)
         {

@@ -643,7 +643,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 		// insert and delete operation of Application Data Table
 		public void SaveToDB()
 		{
-		
+			fileOperationSucceeded = false;
 			try
 			{
 				// Set the WOID of application data
@@ -656,6 +656,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 				}
 				
 				mDataAccess.Update();
+				fileOperationSucceeded = true;
 				
 				// Reloads so rows carry the database-assigned IDs, with the handlers attached to
 				// the new table.

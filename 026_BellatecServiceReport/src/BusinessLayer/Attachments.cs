@@ -318,6 +318,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 		//Save the data to the database
 		public void SaveToDB()
 		{
+			fileOperationSucceeded = false;
 			try
 			{
 				//First of all set the WOID
@@ -329,6 +330,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
 					}
 				}
 				mDataAccess.Update();
+				fileOperationSucceeded = true;
 				//refresh data
 				RetrieveFromDB();
 			}

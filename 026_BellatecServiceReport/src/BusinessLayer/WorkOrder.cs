@@ -368,7 +368,8 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 mSegment.SaveToDB();
 
                 // These sections log a failed save and clear their flag instead of throwing.
-                if (!mTruck.FileOperationSucceeded || !mAdditionalOpportunities.FileOperationSucceeded)
+                if (!mTruck.FileOperationSucceeded || !mAdditionalOpportunities.FileOperationSucceeded || !mWorkOrderClosing.FileOperationSucceeded
+                    || !mAttachments.FileOperationSucceeded || !mAppData.FileOperationSucceeded)
                     throw new Exception("A section could not be saved");
             }
             catch (Exception exp)

@@ -206,6 +206,7 @@ namespace Bellatec.ServiceReport.BusinessLayer
         }
         public void SaveToDB()
         {
+            fileOperationSucceeded = false;
             try
             {
                 foreach (DataRow dr in mDataTable.Rows)
@@ -216,9 +217,10 @@ namespace Bellatec.ServiceReport.BusinessLayer
                     }
                 }
 
-                // Reloading after the update gets back generated IDs; a failure is logged only,
-                // and WorkOrder.SaveToDB then carries on with the next section.
+                // Reloading after the update gets back generated IDs; a failure is logged and
+                // leaves the flag false, which WorkOrder.SaveToDB checks after the last section.
                 this.mDataAccess.Update();
+                fileOperationSucceeded = true;
                 this.RetrieveFromDB();
             }
             catch (Exception exp)
