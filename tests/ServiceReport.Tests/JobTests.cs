@@ -77,6 +77,17 @@ namespace ServiceReport.Tests
             answered.Wait();
         }
 
+        [Fact]
+        public void Open_AReportWithAnSmuThatIsNoNumberKeepsTheHeader()
+        {
+            string file = Path.Combine(fx.Dir, "smu.stw");
+            File.WriteAllText(file, ReportXml.Replace("<SMU>0</SMU>", "<SMU>12 hrs</SMU>"));
+            var answered = fx.Click("MsgBox", "OK");
+            Assert.True(fx.Ui(() => fx.Editor.OpenReport(file)));
+            answered.Wait();
+            Assert.Equal("Bellatec Inc.", SavedReport("smu-saved.stw").SelectSingleNode("//REPHEADER/MANUFACTURER").InnerText);
+        }
+
         /// <summary>A work order of this run (the report database keeps the reports of earlier runs).</summary>
         private static string WorkOrder(string name)
         {

@@ -176,14 +176,6 @@ namespace Bellatec.ServiceReport.BusinessLayer
             mDataTable.ColumnChanged -= new DataColumnChangeEventHandler(mDataTable_ColumnChanged);
             try
             {
-                // The old row is marked Deleted before anything is read from the input. If the
-                // input has no rows, the Rows[0] access below throws, the error is logged, and the
-                // table is left with no live row.
-                for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
-                {
-                    if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
-                        mDataTable.Rows[i].Delete();
-                }
                 DataRow newRow = mDataTable.NewRow();
                 // Only the first row of the input table is used. Any further rows are ignored.
                 DataRow drConvert = dtReportHeader.Rows[0];
@@ -290,6 +282,13 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 // does not supply it.
                 newRow["SessionID"] = mintSessionID;
                 newRow.EndEdit();
+                // The old row is marked Deleted only once the new one is built, so an input with
+                // no rows or a bad SMU is logged and leaves the old row in place.
+                for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
+                {
+                    if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
+                        mDataTable.Rows[i].Delete();
+                }
                 // The row is added only after EndEdit, so a failure partway through leaves no
                 // half-filled row in the table. It goes first, ahead of the deleted old row.
                 mDataTable.Rows.InsertAt(newRow, 0);

@@ -119,15 +119,10 @@ namespace Bellatec.ServiceReport.BusinessLayer
 
             try
             {
-                for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
-                {
-                    if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
-                        mDataTable.Rows[i].Delete();
-                }
                 DataRow row = mDataTable.NewRow();
 
                 // Only the first source row is used. An empty source table throws, which is logged
-                // and leaves this table with no live row.
+                // and leaves the old row in place.
                 DataRow sourceRow = dtReportHeader.Rows[0];
                 row.BeginEdit();
 
@@ -158,6 +153,11 @@ namespace Bellatec.ServiceReport.BusinessLayer
                 }
 
                 row.EndEdit();
+                for (int i = mDataTable.Rows.Count - 1; i >= 0; i--)
+                {
+                    if (mDataTable.Rows[i].RowState != DataRowState.Deleted)
+                        mDataTable.Rows[i].Delete();
+                }
                 mDataTable.Rows.InsertAt(row, 0);
 
                 fileOperationSucceeded = true; //Data is updated without any error
