@@ -526,6 +526,21 @@ namespace ServiceReport.Tests
             });
         }
 
+        [Fact]
+        public void PageDown_ScrollsTheSectionsOneStep()
+        {
+            fx.Ui(() =>
+            {
+                fx.Editor.ExpandAll();
+                ScrollProperties scroll = Find<Panel>(fx.Editor, "mSectionsPanel").VerticalScroll;
+                scroll.Value = 0;
+                Message msg = new Message();
+                object[] args = { msg, Keys.Next };
+                typeof(Control).GetMethod("ProcessCmdKey", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(fx.Editor, args);
+                Assert.Equal(200, scroll.Value);
+            });
+        }
+
         private ListBox Segments()
         {
             return Section<ListBox>(fx.Editor, "mSegmentManagerUC", "lstSegments");

@@ -1242,6 +1242,8 @@ namespace Bellatec.ServiceReport.UserControls
                 {
                     ExceptionWriter.WriteToDBLog(Bellatec.ServiceReport.Exceptions.AppID.ServiceReport, LogLevel.ERROR, System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message);
                     MsgBox.Show(ERR_MSG_FILESAVE_XMLGENERATION, MsgBoxButtons.OK);
+                    System.Windows.Forms.Cursor.Current = Cursors.Default;
+                    return false;
                 }
                 catch (System.UnauthorizedAccessException exAccess)
                 {
@@ -2520,15 +2522,17 @@ namespace Bellatec.ServiceReport.UserControls
                     // the base handler afterwards.
                     if (mSectionsPanel.VerticalScroll.Value + nonefieldvalue <= mSectionsPanel.VerticalScroll.Maximum)
                     {
-                        this.mSectionsPanel.VerticalScroll.Value = mSectionsPanel.VerticalScroll.Value + nonefieldvalue;  
-                        this.mSectionsPanel.VerticalScroll.Value =  mSectionsPanel.VerticalScroll.Value + nonefieldvalue;
+                        int newValue = mSectionsPanel.VerticalScroll.Value + nonefieldvalue;
+                        this.mSectionsPanel.VerticalScroll.Value = newValue;  
+                        this.mSectionsPanel.VerticalScroll.Value = newValue;
                     }
                     break;
                 case (Keys.Prior): // page up
                     if (mSectionsPanel.VerticalScroll.Value - nonefieldvalue >= 0)
                     {
-                        mSectionsPanel.VerticalScroll.Value = mSectionsPanel.VerticalScroll.Value - nonefieldvalue;
-                        mSectionsPanel.VerticalScroll.Value = mSectionsPanel.VerticalScroll.Value - nonefieldvalue;
+                        int newValue = mSectionsPanel.VerticalScroll.Value - nonefieldvalue;
+                        mSectionsPanel.VerticalScroll.Value = newValue;
+                        mSectionsPanel.VerticalScroll.Value = newValue;
                     }
                     else
                     {
@@ -2539,15 +2543,17 @@ namespace Bellatec.ServiceReport.UserControls
                 case (Keys.Control | Keys.Space | Keys.RButton | Keys.MButton):  // ctrl + space + right - down
                     if (mSectionsPanel.VerticalScroll.Value - fieldvalue >= 0)
                     {
-                        mSectionsPanel.VerticalScroll.Value = mSectionsPanel.VerticalScroll.Value - fieldvalue;
-                        mSectionsPanel.VerticalScroll.Value = mSectionsPanel.VerticalScroll.Value - fieldvalue;
+                        int newValue = mSectionsPanel.VerticalScroll.Value - fieldvalue;
+                        mSectionsPanel.VerticalScroll.Value = newValue;
+                        mSectionsPanel.VerticalScroll.Value = newValue;
                     }
                     break;
                 case (Keys.Control | Keys.Space | Keys.Back ): // ctrl + space + Backspace
                     if (mSectionsPanel.VerticalScroll.Value + fieldvalue <= mSectionsPanel.VerticalScroll.Maximum)
                     {
-                        this.mSectionsPanel.VerticalScroll.Value = mSectionsPanel.VerticalScroll.Value + fieldvalue;
-                        this.mSectionsPanel.VerticalScroll.Value = mSectionsPanel.VerticalScroll.Value + fieldvalue;
+                        int newValue = mSectionsPanel.VerticalScroll.Value + fieldvalue;
+                        this.mSectionsPanel.VerticalScroll.Value = newValue;
+                        this.mSectionsPanel.VerticalScroll.Value = newValue;
                     }
                     break;
                 case (Keys.Control | Keys.Space | Keys.LButton | Keys.RButton | Keys.MButton): // ctrl + space + down
