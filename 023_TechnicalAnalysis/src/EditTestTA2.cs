@@ -476,9 +476,9 @@ namespace TechnicalAnalysis
 						DataRow[] drarray = TACommon.dsUnits.Tables["type"].Select("value = '"+strDataValueUnit.Replace("'","''")+"'");
 						if(drarray != null)
 						{
-							// The Select result is never null, so an empty match throws on [0] and
-							// is caught by the outer handler.
-							string strType_ID = drarray[0]["type_id"].ToString();
+							// The Select result is never null. A type that is not in the list gets
+							// every unit, as a blank type does.
+							string strType_ID = drarray.Length > 0 ? drarray[0]["type_id"].ToString() : "";
 							this.cboUnits.SelectedIndexChanged -= new System.EventHandler(this.cboUnits_SelectedIndexChanged);
 							this.cboUnits.DataSource = GetDistinctValues(TACommon.dsUnits.Tables["unit"],"unit_Text",strType_ID);
 						}
@@ -549,6 +549,9 @@ namespace TechnicalAnalysis
 
 				}
 		
+				// The detached handlers did not copy the loaded type and unit, which a save writes back.
+				strTypeCombo = this.cboType.Text;
+				strUnitsCombo = this.cboUnits.Text;
 				this.cboType.SelectedIndexChanged += new System.EventHandler(this.cboType_SelectedIndexChanged);
 				this.cboUnits.SelectedIndexChanged += new System.EventHandler(this.cboUnits_SelectedIndexChanged);
 			
@@ -964,6 +967,7 @@ namespace TechnicalAnalysis
 					if(strUpperTolerance!="0" && strUpperTolerance!="" || strLowerTolerance !="0" && strLowerTolerance!="" || strSpecification!="0" && strSpecification!="" || strObservation !="0" && strObservation!="")
 					{
 						MessageBox.Show("Please select a Unit.");
+						return;
 					}
 					else
 					{
@@ -984,7 +988,7 @@ namespace TechnicalAnalysis
 			{
 				ExceptionWriter.WriteToLog(2002,Constants.EM_Error_3006_SystemTest_TestEdit_Load,String.Empty,ex.Message);
 			}
-			// Set after every click, even when "Please select a Unit." stopped the save.
+			// Set after a save; "Please select a Unit." returns before it, so the edits stay unsaved.
 			this.bIsSavedTA2 = true;
 		}
 		private void EditTestTA2_Closed(object sender, EventArgs e)

@@ -183,6 +183,44 @@ public class PocketTATests : IDisposable
             Assert.Equal("28100", TestRow("Pump pressure")["observation"].ToString());
             Assert.Equal("Action", TestRow("Pump pressure")["status"]);
             Assert.Equal("Action", Grid(app).Rows[0]["status"]);
+            Assert.Equal(new object[] { "Pressure", "kPa" }, new[] { Grid(app).Rows[0][2], Grid(app).Rows[0][3] });
+        }
+    }
+
+    [Fact]
+    public void EditTestTA2AsksToSaveWhenASaveWithoutUnitWasRefused()
+    {
+        using (var app = PocketTaApp.Start())
+        {
+            EnterSerial(app, "1LW123");
+            SelectSystem(app, "TA2", "Hydraulics");
+            app.Answer = DialogResult.Yes;
+            EditRow(app, 0, f =>
+            {
+                F<ComboBox>(f, "cboUnits").SelectedIndex = 0; // the blank unit
+                F<TextBox>(f, "txtObservation").Text = "28100";
+                Tap(F<Button>(f, "btnSave"));
+            });
+            Assert.Contains("Do you want to save the changes?", app.Messages.SkipWhile(m => m != "Please select a Unit."));
+            Assert.Equal("28100", TestRow("Pump pressure")["observation"].ToString());
+        }
+    }
+
+    [Fact]
+    public void EditTestTA2LoadsATestWhoseTypeIsNotInTheList()
+    {
+        using (var app = PocketTaApp.Start())
+        {
+            EnterSerial(app, "1LW123");
+            SelectSystem(app, "TA2", "Hydraulics");
+            var grid = Grid(app);
+            app.Do(() => grid.Rows[0][2] = "Flow");
+            EditRow(app, 0, f =>
+            {
+                Assert.Equal("Pump pressure", F<TextBox>(f, "txtDesc").Text);
+                Assert.Equal("27500", F<TextBox>(f, "txtSpecification").Text);
+                Assert.Equal("Save", F<Button>(f, "btnSave").Text);
+            });
         }
     }
 
