@@ -3170,12 +3170,13 @@ namespace TechnicalAnalysis
 				{
 					txtCustomer.Text=string.Empty;
 				}
-				// The zero test decides whether the saved value or NUMERICNULLTEXT is shown. A
-				// non-numeric value throws, which abandons the load after the fields already
-				// filled.
-				if(decimal.Parse(dsTADataFileOpen.Tables[Literals.Constants.HEADER].Rows[0][Literals.Constants.TEMPERATURE].ToString())!=0)
+				// The zero test decides whether the saved value or NUMERICNULLTEXT is shown. The
+				// saving machine's culture wrote the separator (21.5 or 21,5), so either is read
+				// as the decimal point. A non-numeric value throws, which abandons the load after
+				// the fields already filled.
+				if(decimal.Parse(dsTADataFileOpen.Tables[Literals.Constants.HEADER].Rows[0][Literals.Constants.TEMPERATURE].ToString().Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture)!=0)
 				{
-					txtTemperature.Text= decimal.Parse(dsTADataFileOpen.Tables[Literals.Constants.HEADER].Rows[0][Literals.Constants.TEMPERATURE].ToString()).ToString();
+					txtTemperature.Text= decimal.Parse(dsTADataFileOpen.Tables[Literals.Constants.HEADER].Rows[0][Literals.Constants.TEMPERATURE].ToString().Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture).ToString();
 				}
 				else
 				{
@@ -3212,9 +3213,9 @@ namespace TechnicalAnalysis
 						txtSpecifyOther.Text=string.Empty;
 					}
 				}
-				if (decimal.Parse(dsTADataFileOpen.Tables[Literals.Constants.HEADER].Rows[0][Literals.Constants.SMU].ToString()) != 0)
+				if (decimal.Parse(dsTADataFileOpen.Tables[Literals.Constants.HEADER].Rows[0][Literals.Constants.SMU].ToString().Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture) != 0)
 				{
-					txtSMU.Text = decimal.Parse(dsTADataFileOpen.Tables[Literals.Constants.HEADER].Rows[0][Literals.Constants.SMU].ToString()).ToString();
+					txtSMU.Text = decimal.Parse(dsTADataFileOpen.Tables[Literals.Constants.HEADER].Rows[0][Literals.Constants.SMU].ToString().Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture).ToString();
 				}
 				else
 				{

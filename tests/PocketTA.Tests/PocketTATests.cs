@@ -306,6 +306,8 @@ public class PocketTATests : IDisposable
             app.Wait(app.Post(() => PocketTaApp.Click(app.Ctl<MenuItem>("mnuSaveAs"))));
         }
         var saved = Xml(file);
+        // A temperature saved where the decimal separator is a comma.
+        File.WriteAllText(file, File.ReadAllText(file).Replace("<temperature>0</temperature>", "<temperature>21,5</temperature>"));
         Assert.Equal("Cold Planer", saved.SelectSingleNode("/analysis/productdescription").InnerText);
         Assert.Equal("1LW123", saved.SelectSingleNode("/analysis/header/serialnumber").InnerText);
         Assert.Equal("Quarry Co", saved.SelectSingleNode("/analysis/header/customer").InnerText);
@@ -319,6 +321,7 @@ public class PocketTATests : IDisposable
             app.Wait(app.Post(() => PocketTaApp.Click(app.Ctl<MenuItem>("mnuOpen"))));
             Assert.Equal("1LW123", app.Get(() => app.Ctl<TextBox>("txtSerialNumber").Text));
             Assert.Equal("Quarry Co", app.Get(() => app.Ctl<TextBox>("txtCustomer").Text));
+            Assert.Equal(21.5m.ToString(), app.Get(() => app.Ctl<TextBox>("txtTemperature").Text));
             SelectSystem(app, "TA1", "Engine");
             Assert.Equal("Leak at oil pan", Grid(app).Rows[0]["comments"]);
 
