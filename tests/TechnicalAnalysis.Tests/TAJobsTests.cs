@@ -130,6 +130,9 @@ namespace TechnicalAnalysis.Tests
             Assert.Equal("1LW00123", saved.SelectSingleNode("analysis/header/serialnumber").InnerText);
             Assert.Equal("Action", saved.SelectSingleNode("analysis/inspections[@type='TA1']/system[@name='Engine']/test/status").InnerText);
             Assert.Equal(4, saved.SelectNodes("analysis/inspections").Count);
+            // A temperature saved where the decimal separator is a comma.
+            saved.SelectSingleNode("analysis/header/temperature").InnerText = "21,5";
+            saved.Save(file);
 
             // Opened as the program's argument, as a file association would start it.
             TAHeader.strSerialNo = "";
@@ -140,6 +143,7 @@ namespace TechnicalAnalysis.Tests
                 Application.DoEvents();
                 Assert.Equal("1LW00123", TAHeader.strSerialNo);
                 Assert.Equal("J. Smith", TAHeader.strInspector);
+                Assert.Equal(21.5m, TAHeader.decTemparature);
                 TAInspectionNavigationUI openedNavigation = Ui.Find<TAInspectionNavigationUI>(opened, "TANavigationInspection");
                 Assert.Equal("Wheel Loader", openedNavigation.cboProductTypes.SelectedItem);
                 Assert.Equal(4, Ui.Find<TreeView>(opened, "tvwInspections").Nodes.Count);

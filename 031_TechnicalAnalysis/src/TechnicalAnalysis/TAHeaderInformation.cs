@@ -1070,9 +1070,9 @@ namespace TechnicalAnalysis
 
                 if (dsInspections.Tables[TACommonXMLString.strEleHeader].Rows[0][TACommonXMLString.strEleTemp].ToString().Trim() != "") 
                 {                                  
-                    // Parsed with decimal.Parse under the current culture. A value this culture
-                    // cannot read throws and ends the load here.
-                    txtTemperature.Text = (decimal.Parse(dsInspections.Tables[TACommonXMLString.strEleHeader].Rows[0][TACommonXMLString.strEleTemp].ToString())).ToString();
+                    // The saving machine's culture wrote the separator (21.5 or 21,5), so either is
+                    // read as the decimal point.
+                    txtTemperature.Text = (decimal.Parse(dsInspections.Tables[TACommonXMLString.strEleHeader].Rows[0][TACommonXMLString.strEleTemp].ToString().Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture)).ToString();
                 }
                 else
                 {
@@ -1132,7 +1132,7 @@ namespace TechnicalAnalysis
                 if (dsInspections.Tables[TACommonXMLString.strEleHeader].Rows[0][TACommonXMLString.strEleSMU].ToString().Trim() != "")
                 {
 
-                    txtSMU.Text = (decimal.Parse(dsInspections.Tables[TACommonXMLString.strEleHeader].Rows[0][TACommonXMLString.strEleSMU].ToString())).ToString(); 
+                    txtSMU.Text = (decimal.Parse(dsInspections.Tables[TACommonXMLString.strEleHeader].Rows[0][TACommonXMLString.strEleSMU].ToString().Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture)).ToString(); 
                 }
                 else
                 {
