@@ -1383,6 +1383,7 @@ namespace TechnicalAnalysis
 						strPara = string.Empty;
 						strSISSearchCriteria = string.Empty;
 						strSISSearchManual = string.Empty;
+						lblTA2TechTip.Text = string.Empty;
 
 						if(!Convert.IsDBNull(TALaunch.dtTestsData.Rows[intTestNumber]["Id"])) 
 							{
@@ -1440,8 +1441,6 @@ namespace TechnicalAnalysis
 												strTipsTitle = this.oTALanguage.RetrieveCaption("TA:TA-037");
 												strTechTip = strTechTip + "\n\n" + strTipsTitle + "\n" + this.strSISSearchManual;
 											}
-										// The label is replaced only when at least one section has
-										// text.
 										if(strTechTip != string.Empty)
 											{
 												lblTA2TechTip.Text = strTechTip;

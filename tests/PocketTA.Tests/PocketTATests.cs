@@ -188,6 +188,27 @@ public class PocketTATests : IDisposable
     }
 
     [Fact]
+    public void EditTestTA2ShowsNoTipForATestWithoutOne()
+    {
+        using (var app = PocketTaApp.Start())
+        {
+            EnterSerial(app, "1LW123");
+            SelectSystem(app, "TA2", "Hydraulics");
+            app.Do(() => TACommon.dsTA.Tables["techtip"].Rows[Convert.ToInt32(TALaunch.dtTestsData.Rows[0]["Id"])]["para"] = "Check the relief valve.");
+            string[] tips = null;
+            EditRow(app, 0, f =>
+            {
+                var tip = F<Label>(f, "lblTA2TechTip");
+                string first = tip.Text;
+                F<ComboBox>(f, "cboTestsDescription").SelectedIndex = 1; // Oil temperature, no tip
+                tips = new[] { first, tip.Text };
+            });
+            Assert.Contains("Check the relief valve.", tips[0]);
+            Assert.Equal("", tips[1]);
+        }
+    }
+
+    [Fact]
     public void EditTestTA2AsksToSaveWhenASaveWithoutUnitWasRefused()
     {
         using (var app = PocketTaApp.Start())
