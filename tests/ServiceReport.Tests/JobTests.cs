@@ -265,7 +265,7 @@ namespace ServiceReport.Tests
             string outbox = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Outbox");
             Directory.CreateDirectory(outbox);
             var before = Directory.GetFiles(outbox, "*.eml");
-            fx.Ui(() => NewReport("WO-MAIL"));
+            fx.Ui(() => NewReport("WO/MAIL")); // a slash, which no file name can hold
             Assert.True(fx.Ui(() => fx.Editor.SendAsXML()));
             Assert.True(fx.Ui(() => fx.Editor.SendAsPDF()));
             var files = Directory.GetFiles(outbox, "*.eml").Except(before).ToList();

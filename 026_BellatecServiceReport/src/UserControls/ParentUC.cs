@@ -1374,6 +1374,12 @@ namespace Bellatec.ServiceReport.UserControls
                 {
                     strTemp += strDate;
                 }
+                // A character that cannot stand in a file name, such as a slash in the work
+                // order, is written as a dash.
+                foreach (char invalidChar in System.IO.Path.GetInvalidFileNameChars())
+                {
+                    strTemp = strTemp.Replace(invalidChar, '-');
+                }
                 return strTemp;
             }
             catch (System.Exception e)
