@@ -268,11 +268,11 @@ namespace Bellatec.ServiceReport.UserControls
 		{
             try
             {
-                // The spell-checker ActiveX is disposed on both the dispose and finalizer paths,
-                // before the base control tears down its children.
-                this.mAxWSpell.Dispose();
+                // The spell-checker ActiveX is disposed on the dispose path only, not by the
+                // finalizer, before the base control tears down its children.
                 if (disposing)
                 {
+                    this.mAxWSpell.Dispose();
                     if (components != null)
                     {
                         components.Dispose();
